@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.IO;
 
-namespace BriveLia
+namespace SelleNex
 {
     public partial class clsTin
     {

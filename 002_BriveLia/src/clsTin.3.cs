@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Windows.Forms;
-namespace BriveLia
+namespace SelleNex
 {
 	public partial class clsTin
 	{

@@ -7,7 +7,7 @@ using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using static BriveLia.tCommon;
 
-namespace BriveLia
+namespace SelleNex
 {
     public partial class clsTin
     {

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 
-namespace BriveLia {
+namespace SelleNex {
     public partial class clsTin {
         /// <summary>
         /// Collects every interior edge longer than edgeLimit around the fans of vertices 4 to 7,

@@ -46,15 +46,15 @@ Module LineRasterizer
                 nZend = z1
             End If
 
-            ' Single column: rows are walked inclusively; rows 2 to 5 with z 10 to 16 give z 10,
-            ' 12, 14, 16.
+            ' Single column: rows are walked inclusively, up or down; rows 2 to 5 (or 5 to 2) with
+            ' z 10 to 16 give z 10, 12, 14, 16.
             If Math.Floor(nXstart) = Math.Floor(nXend) Then
                 nCurX = CInt(Math.Floor(nXstart))
                 nCurY = CInt(Math.Floor(nZstart))
                 nStepX = CInt(Math.Floor(nYend))
                 nStep = nStepX - nCurY
                 If nStep <> 0 Then
-                    nDeltaZ = (nZend - nYstart) / (nStep)
+                    nDeltaZ = (nZend - nYstart) / Math.Abs(nStep)
                 Else
                     nDeltaZ = 0
                 End If
@@ -126,7 +126,9 @@ Module LineRasterizer
                     nZstart = nZstart + nJXX
                     nJZ = nJZ + nJXY * nJDX
                 ElseIf nJY < 0 Then
-                    nJXX = nCellY - nZstart
+                    ' Steps just past the row edge, so the next cell is the row below and this
+                    ' cell is not listed twice.
+                    nJXX = nCellY - nZstart - 0.0000000001
                     ' Forces a minimal move so the loop still advances when y sits exactly on a
                     ' row edge.
                     If nJXX > -0.0000000001 Then
