@@ -1,12 +1,16 @@
 // Stand-in for the host's data access library (ESRI.ArcGIS.Geodatabase): feature classes held in
-// memory, filled from shapefiles through NetTopologySuite. Types are partial so that each part of
-// the stand-in adds the members its callers use.
+// memory, filled from shapefiles through NetTopologySuite, with cursors over their rows; added
+// fields and updated attributes are written back to the shapefile's table. Types are partial so
+// that each part of the stand-in adds the members its callers use.
 using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using ESRI.ArcGIS.Geometry;
+using System.Runtime.CompilerServices;
 using NetTopologySuite.IO.Esri;
+using NetTopologySuite.IO.Esri.Dbf;
+using NetTopologySuite.IO.Esri.Dbf.Fields;
 using Nts = NetTopologySuite.Geometries;
 
 namespace ESRI.ArcGIS.Geodatabase
@@ -14,7 +18,8 @@ namespace ESRI.ArcGIS.Geodatabase
     public enum esriFieldType
     {
         esriFieldTypeSmallInteger = 0, esriFieldTypeInteger = 1, esriFieldTypeSingle = 2, esriFieldTypeDouble = 3,
-        esriFieldTypeString = 4, esriFieldTypeDate = 5, esriFieldTypeOID = 6, esriFieldTypeGeometry = 7
+        esriFieldTypeString = 4, esriFieldTypeDate = 5, esriFieldTypeOID = 6, esriFieldTypeGeometry = 7,
+        esriFieldTypeBlob = 8, esriFieldTypeXML = 12
     }
 
     public partial interface IField
@@ -24,12 +29,25 @@ namespace ESRI.ArcGIS.Geodatabase
         int Length { get; }
     }
 
+    public partial interface IFieldEdit : IField
+    {
+        new string Name { get; set; }
+        new esriFieldType Type { get; set; }
+    }
+
     public partial interface IFields
     {
         int FieldCount { get; }
         IField Field(int index);
         int FindField(string name);
     }
+
+    public partial interface IFieldsEdit : IFields
+    {
+        void AddField(IField field);
+    }
+
+    public partial interface IQueryFilter { }
 
     public partial interface IDataset
     {
@@ -46,6 +64,14 @@ namespace ESRI.ArcGIS.Geodatabase
     {
         int OID { get; }
         IGeometry Shape { get; set; }
+        [IndexerName("Value")] object this[int index] { get; set; }
+    }
+
+    public partial interface IFeatureCursor
+    {
+        IFeature NextFeature();
+        void UpdateFeature(IFeature feature);
+        void Flush();
     }
 
     public partial interface IFeatureClass
@@ -56,22 +82,40 @@ namespace ESRI.ArcGIS.Geodatabase
         string OIDFieldName { get; }
         IFields Fields { get; }
         int FindField(string name);
+        void AddField(IField field);
+        IFeatureCursor Search(IQueryFilter filter, bool recycling);
+        IFeatureCursor Update(IQueryFilter filter, bool recycling);
     }
 
-    public partial class FieldClass : IField
+    public partial class FieldClass : IFieldEdit
     {
         public string Name { get; set; }
         public esriFieldType Type { get; set; }
         public int Length { get; set; }
     }
 
-    public partial class FieldsClass : IFields
+    /// <summary>A field as a parameter value (of a field parameter): its text is the field's name.</summary>
+    public partial class Field : FieldClass, ESRI.ArcGIS.Geodatabase.IGPValue
+    {
+        public bool IsEmpty() => string.IsNullOrEmpty(Name);
+        public string GetAsText() => Name ?? "";
+        public IGPMessage SetAsText(string text) { Name = text; return null; }
+    }
+
+    public partial class FieldsClass : IFieldsEdit
     {
         internal readonly List<IField> Items = new List<IField>();
         public int FieldCount => Items.Count;
         public IField Field(int index) => Items[index];
         public int FindField(string name) =>
             Items.FindIndex(f => string.Equals(f.Name, name, StringComparison.OrdinalIgnoreCase));
+        public void AddField(IField field) => Items.Add(field);
+        internal FieldsClass Copy()
+        {
+            var copy = new FieldsClass();
+            copy.Items.AddRange(Items.Select(f => new FieldClass { Name = f.Name, Type = f.Type, Length = f.Length }));
+            return copy;
+        }
     }
 
     /// <summary>A folder of shapefiles.</summary>
@@ -104,6 +148,60 @@ namespace ESRI.ArcGIS.Geodatabase
         public string OIDFieldName => "FID";
         public IFields Fields => FieldList;
         public int FindField(string name) => FieldList.FindField(name);
+
+        /// <summary>Adds a field (empty in every row); a shapefile's table gets it at once.</summary>
+        public void AddField(IField field)
+        {
+            if (FindField(field.Name) >= 0) throw new ArgumentException("A field named " + field.Name + " exists already");
+            FieldList.Items.Add(new FieldClass { Name = field.Name, Type = field.Type, Length = field.Length });
+            foreach (var row in Rows) Array.Resize(ref row.Values, FieldList.FieldCount);
+            WriteTable();
+        }
+
+        /// <summary>All rows, in order (query filters are not supported by the stand-in).</summary>
+        public IFeatureCursor Search(IQueryFilter filter, bool recycling)
+        {
+            if (filter != null) throw new NotSupportedException("The stand-in's cursors take no query filter");
+            return new FeatureCursor(this);
+        }
+
+        public IFeatureCursor Update(IQueryFilter filter, bool recycling) => Search(filter, recycling);
+
+        /// <summary>
+        /// Writes the rows' attributes back to the shapefile's table (.dbf), keeping the fields'
+        /// definitions as the file had them and adding the new ones; the shapes stay as they are.
+        /// </summary>
+        internal void WriteTable()
+        {
+            if (!(Workspace is ShapefileWorkspace)) return;
+            var dbfPath = Path.Combine(Workspace.PathName, Name + ".dbf");
+            List<DbfField> dbfFields;
+            System.Text.Encoding encoding;
+            using (var reader = new DbfReader(dbfPath))
+            {
+                dbfFields = reader.Fields.ToList();
+                encoding = reader.Encoding;
+            }
+            foreach (var f in FieldList.Items.Where(f => f.Type != esriFieldType.esriFieldTypeOID && f.Type != esriFieldType.esriFieldTypeGeometry))
+                if (!dbfFields.Any(d => string.Equals(d.Name, f.Name, StringComparison.OrdinalIgnoreCase)))
+                    dbfFields.Add(DbfField.Create(f.Name, ClrTypeOf(f.Type)));
+            using (var writer = new DbfWriter(dbfPath, dbfFields, encoding))
+                foreach (var row in Rows)
+                    writer.Write(dbfFields.ToDictionary(d => d.Name, d => row.Values[FindField(d.Name)]));
+        }
+
+        private static Type ClrTypeOf(esriFieldType type)
+        {
+            switch (type)
+            {
+                case esriFieldType.esriFieldTypeSmallInteger:
+                case esriFieldType.esriFieldTypeInteger: return typeof(int);
+                case esriFieldType.esriFieldTypeSingle:
+                case esriFieldType.esriFieldTypeDouble: return typeof(double);
+                case esriFieldType.esriFieldTypeDate: return typeof(DateTime);
+                default: return typeof(string);
+            }
+        }
 
         /// <summary>Reads a shapefile (.shp with its .dbf) into a feature class.</summary>
         public static FeatureClass Open(string shpPath)
@@ -175,10 +273,34 @@ namespace ESRI.ArcGIS.Geodatabase
         }
 
         public int OID { get; }
+        [IndexerName("Value")]
+        public object this[int index] { get => Values[index]; set => Values[index] = value; }
         public IGeometry Shape
         {
             get => (IGeometry)Values[Owner.FindField(Owner.ShapeFieldName)];
             set => Values[Owner.FindField(Owner.ShapeFieldName)] = value;
+        }
+    }
+
+    /// <summary>
+    /// A cursor over a feature class's rows. The rows it gives are the stored rows; the ones
+    /// handed to UpdateFeature are written back to the shapefile by Flush.
+    /// </summary>
+    public partial class FeatureCursor : IFeatureCursor
+    {
+        private readonly FeatureClass _owner;
+        private int _next;
+        private bool _updated;
+
+        internal FeatureCursor(FeatureClass owner) { _owner = owner; }
+
+        public IFeature NextFeature() => _next < _owner.Rows.Count ? _owner.Rows[_next++] : null;
+        public void UpdateFeature(IFeature feature) => _updated = true;
+
+        public void Flush()
+        {
+            if (_updated) _owner.WriteTable();
+            _updated = false;
         }
     }
 
