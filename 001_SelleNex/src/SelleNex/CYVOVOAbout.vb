@@ -6,7 +6,7 @@ Namespace SelleNex
 ''' The Guid here must stay identical to ClassId below, and the class must keep BaseCommand as its
 ''' base, or ArcMap will no longer find the command under its registered identity.
 ''' </summary>
-<Guid("ac658b72-0dbd-43cc-9e19-0a49915cfa83"), ProgId("VelriVan.CYVOVOAbout"), ComClass(CYVOVOAbout.ClassId, CYVOVOAbout.InterfaceId, CYVOVOAbout.EventsId)> _
+<ProgId("VelriVan.CYVOVOAbout"), ComClass("ac658b72-0dbd-43cc-9e19-0a49915cfa83", CYVOVOAbout.InterfaceId, CYVOVOAbout.EventsId)> _
 Public NotInheritable Class CYVOVOAbout
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

@@ -2,7 +2,6 @@ Imports System.Runtime.InteropServices
 Imports Microsoft.VisualBasic.CallType
 Imports App.GraphicElements
 Namespace SelleNex
-<Guid("9f5c3fb7-9516-46eb-b470-1c8f5f2efc31")> _
 <ProgId("VelriVan101.CYVOVOAlternative")> _
 <ComClass(CYVOVOAlternative.ClassId, CYVOVOAlternative.InterfaceId, CYVOVOAlternative.EventsId)> _
 Public NotInheritable Class CYVOVOAlternative

@@ -7,8 +7,7 @@ Imports Microsoft.VisualBasic.CallType
 Imports App.GraphicElements
 
 Namespace SelleNex
-<ClassInterface(ClassInterfaceType.None), _
-Guid("2258066f-27c7-4cc4-8ffc-d321a661dc6a"), ProgId("VelriVan.CYVOVOCommand"), ComClass(CYVOVOCommand.ClassId, CYVOVOCommand.InterfaceId, CYVOVOCommand.EventsId)> _
+<ProgId("VelriVan.CYVOVOCommand"), ComClass("2258066f-27c7-4cc4-8ffc-d321a661dc6a", CYVOVOCommand.InterfaceId, CYVOVOCommand.EventsId)> _
 Public NotInheritable Class CYVOVOCommand
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
     Implements ESRI.ArcGIS.SystemUI.IToolControl

@@ -87,7 +87,7 @@ Namespace SelleNex
 				
 				'Check if form is out of current working area and get new X,Y coordinates
 				'for the form. New coordinates are set by ref to X and Y
-				setxy = ArcMapHelper.CheckFormOffScreen(X, Y, w, h)
+				setxy = ArcMapHelper.SetFormPosition(X, Y, w, h)
 				' When the helper returns False, the dialog keeps the position it was created
 				' with.
 				If setxy Then

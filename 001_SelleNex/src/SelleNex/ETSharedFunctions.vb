@@ -521,4 +521,20 @@ Namespace SelleNex
 			End Set
 		End Property
 	End Class
+
+	''' <summary>
+	''' Texts shared by the toolbar commands.
+	''' </summary>
+	Public Module ETSharedFunctions
+		''' <summary>
+		''' A command's caption and tooltip, by the command's number (9: the log viewer).
+		''' </summary>
+		Public Function CYVOVOCommandsTooltips(ByVal index As Integer) As String
+			Select Case index
+				Case 9
+					Return "View the log"
+			End Select
+			Return String.Empty
+		End Function
+	End Module
 End Namespace

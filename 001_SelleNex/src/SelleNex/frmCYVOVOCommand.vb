@@ -1,0 +1,26 @@
+Namespace SelleNex
+''' <summary>
+''' The toolbar control's form. The host places its drop-down button on the toolbar; the button
+''' opens a menu of the plug-in's wizards, to which each wizard adds its item.
+''' </summary>
+Public Class frmCYVOVOCommand
+    Inherits Form
+
+#Region "Controls"
+    Friend WithEvents btnDropDown As New Button With {.Text = gc_commandCat & " " & ChrW(&H25BE), .AutoSize = True, .Location = New Point(0, 0)}
+    Friend mnuWizards As New ContextMenuStrip
+#End Region
+
+    Public Sub New()
+        Text = gc_commandCat
+        FormBorderStyle = FormBorderStyle.FixedToolWindow
+        ClientSize = New Size(160, 32)
+        Controls.Add(btnDropDown)
+    End Sub
+
+    Private Sub btnDropDown_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDropDown.Click
+        mnuWizards.Show(btnDropDown, New Point(0, btnDropDown.Height))
+    End Sub
+
+End Class
+End Namespace
