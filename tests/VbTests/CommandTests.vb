@@ -74,6 +74,7 @@ Public Class CommandTests
     <Fact>
     Public Sub CheckCommandRefusesDuringAnEditSessionAndOpensItsDialogOtherwise()
         Dim check As New CYVOVOAlternative()
+        ' The message box keeps its prompt in a field of its own.
         Dim texts As Func(Of Form, String()) =
             Function(f) f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic) _
                 .Where(Function(fi) fi.FieldType Is GetType(String)) _

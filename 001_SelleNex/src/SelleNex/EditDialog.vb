@@ -8,9 +8,6 @@ Public Class EditDialog
 
     Public Sub New()
         Text = gc_ethnicCompositionCheckTitleCmd
-        FormBorderStyle = FormBorderStyle.FixedDialog
-        MaximizeBox = False
-        MinimizeBox = False
         StartPosition = FormStartPosition.CenterScreen
         ClientSize = New Size(320, 160)
     End Sub
