@@ -132,15 +132,13 @@ namespace ESRI.ArcGIS.ADF.BaseClasses
 
 namespace ESRI.ArcGIS.ADF.CATIDs
 {
-    /// <summary>The host's command category: a command class is listed in it under its CLSID key.</summary>
+    /// <summary>The host's command category, where COM registration lists a command class.</summary>
     public static class MxCommands
     {
-        private const string CategoryKey = @"\Implemented Categories\{B56A7C42-83D4-11D2-A2E9-080009B6F22B}";
-
         public static void Register(string regKey) =>
-            Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(regKey + CategoryKey)?.Close();
+            throw new System.PlatformNotSupportedException("COM registration is not run here: " + regKey);
 
         public static void Unregister(string regKey) =>
-            Microsoft.Win32.Registry.ClassesRoot.DeleteSubKey(regKey + CategoryKey, false);
+            throw new System.PlatformNotSupportedException("COM registration is not run here: " + regKey);
     }
 }

@@ -6,12 +6,15 @@
 //   MapHost.exe [--plugin SelleNex.dll] [--layer file.shp]... list
 //   MapHost.exe [--layer file.shp]... [--editing] command <ProgId>
 //   MapHost.exe [--layer file.shp]... tool <name> [value]...
+// With --unattended (a run with nobody at the screen, as under xvfb-run) every dialog the plug-in
+// opens is printed and closed instead of waiting for a click.
 using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.InteropServices;
+using System.Windows.Forms;
 using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.Geodatabase;
 
@@ -34,6 +37,7 @@ namespace MapHost
                 if (args[i] == "--plugin" && i + 1 < args.Length) plugin = args[++i];
                 else if (args[i] == "--layer" && i + 1 < args.Length) AddLayer(args[++i]);
                 else if (args[i] == "--editing") Editing = true;
+                else if (args[i] == "--unattended") Application.Idle += CloseDialogs;
                 else rest.Add(args[i]);
             }
             if (rest.Count == 0) rest.Add("list");
@@ -60,7 +64,7 @@ namespace MapHost
                     RunTool(assembly, rest[1], rest.Skip(2).ToList(), ref rc);
                     break;
                 default:
-                    Console.Error.WriteLine("usage: MapHost [--plugin dll] [--layer file.shp]... [--editing] list | command <ProgId> | tool <name> [value]...");
+                    Console.Error.WriteLine("usage: MapHost [--plugin dll] [--layer file.shp]... [--editing] [--unattended] list | command <ProgId> | tool <name> [value]...");
                     break;
             }
             return rc;
@@ -71,6 +75,21 @@ namespace MapHost
             var fc = FeatureClass.Open(shpPath);
             Map.AddLayer(new FeatureLayerClass { Name = fc.AliasName, FeatureClass = fc });
             Console.WriteLine("Layer: " + fc.AliasName);
+        }
+
+        /// <summary>Prints and closes each dialog that is open (for --unattended).</summary>
+        private static void CloseDialogs(object sender, EventArgs e)
+        {
+            foreach (var form in Application.OpenForms.Cast<Form>().Where(f => f.Modal && f.Visible).ToList())
+            {
+                // A message box paints its text itself and keeps it in a field of its own.
+                var texts = form.GetType().GetFields(BindingFlags.Instance | BindingFlags.NonPublic)
+                    .Where(f => f.FieldType == typeof(string)).Select(f => (string)f.GetValue(form))
+                    .Concat(form.Controls.Cast<Control>().Select(c => c.Text))
+                    .Where(t => !string.IsNullOrEmpty(t));
+                Console.WriteLine("Dialog: " + string.Join(" | ", new[] { form.Text }.Concat(texts)));
+                form.Close();
+            }
         }
 
         /// <summary>Lists the plug-in's geoprocessing tools (Tools.cs).</summary>
