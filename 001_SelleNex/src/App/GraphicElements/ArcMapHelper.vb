@@ -50,5 +50,40 @@ Partial Module ArcMapHelper
         Return IO.Path.GetDirectoryName(GetType(IApplication).Assembly.Location)
     End Function
 
+    ''' <summary>
+    ''' Releases a host object that the caller no longer uses (a COM object's reference count; other
+    ''' objects are left to the garbage collector).
+    ''' </summary>
+    Public Sub ReleaseObject(ByVal o As Object)
+        If o IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(o) Then
+            Runtime.InteropServices.Marshal.ReleaseComObject(o)
+        End If
+    End Sub
+
+    Public Sub ReleaseVariant(ByVal o As Object)
+        ReleaseObject(o)
+    End Sub
+
+    Public Sub FreeComObject(ByVal o As Object)
+        ReleaseObject(o)
+    End Sub
+
+    Public Sub KillKompelMemory(ByVal o As Object)
+        ReleaseObject(o)
+    End Sub
+
+    Public Sub releaseComObject(ByVal o As Object)
+        ReleaseObject(o)
+    End Sub
+
+    ''' <summary>The line break of the plug-in's messages.</summary>
+    Public Function GetNewLine() As String
+        Return Environment.NewLine
+    End Function
+
+    Public Function gsVbNewLine() As String
+        Return GetNewLine()
+    End Function
+
 End Module
 End Namespace

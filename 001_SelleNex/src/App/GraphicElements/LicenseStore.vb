@@ -46,5 +46,20 @@ Partial Module LicenseStore
         Return False
     End Function
 
+    ''' <summary>
+    ''' The folder for the plug-in's temporary files (KMZ contents), without a trailing separator.
+    ''' </summary>
+    Public Function GetTempPath() As String
+        Return IO.Path.GetTempPath().TrimEnd(IO.Path.DirectorySeparatorChar)
+    End Function
+
+    Public Function GetWorkFolder() As String
+        Return GetTempPath()
+    End Function
+
+    Public Function TempFolder() As String
+        Return GetTempPath()
+    End Function
+
 End Module
 End Namespace
