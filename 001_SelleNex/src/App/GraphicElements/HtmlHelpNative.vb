@@ -19,5 +19,25 @@ Friend Module HtmlHelpNative
     ''' </summary>
     Private Declare Ansi Function HtmlHelp Lib "hhctrl.ocx" Alias "HtmlHelpA" (ByVal hwndCaller As Integer, ByVal pszFile As String, ByVal uCommand As Integer, ByVal dwData As String) As Integer
 
+    ''' <summary>
+    ''' Shows a topic of the plug-in's help file over the given window. hhctrl.ocx is a Windows
+    ''' library: where it is missing, no help is shown.
+    ''' </summary>
+    Public Sub showHTMLHelpTopicID(ByVal hwnd As Integer, ByVal topic As String)
+        If m_HelpFile Is Nothing Then m_HelpFile = My.Application.Info.DirectoryPath & "\Help\LORBEVANWizards.chm"
+        Try
+            HtmlHelp(hwnd, m_HelpFile, HH_DISPLAY_TOPIC, topic)
+        Catch ex As DllNotFoundException
+        End Try
+    End Sub
+
+    Public Sub HTML_Help(ByVal hwnd As Integer, ByVal topic As String)
+        showHTMLHelpTopicID(hwnd, topic)
+    End Sub
+
+    Public Sub ShowHelp(ByVal hwnd As Integer, ByVal topic As String)
+        showHTMLHelpTopicID(hwnd, topic)
+    End Sub
+
 End Module
 End Namespace
