@@ -209,22 +209,28 @@ namespace ESRI.ArcGIS.Geodatabase
             var features = Shapefile.ReadAllFeatures(shpPath);
             var dbfFields = Shapefile.OpenRead(shpPath);
             esriGeometryType type;
+            bool hasZ;
+            ISpatialReference sr;
             List<(string name, esriFieldType t, int len)> fields;
             try
             {
                 type = ShapeTypeOf(dbfFields.ShapeType.ToString());
+                hasZ = dbfFields.ShapeType.ToString().EndsWith("Z") || dbfFields.ShapeType.ToString().EndsWith("ZM");
+                sr = SpatialReferenceEnvironmentClass.FromPrj(dbfFields.Projection);
                 fields = dbfFields.Fields.Select(f => (f.Name, FieldTypeOf(f.FieldType.ToString(), f.NumericScale), f.Length)).ToList();
             }
             finally { dbfFields.Dispose(); }
 
             var fc = new FeatureClass(Path.GetFileNameWithoutExtension(shpPath), type,
                 new ShapefileWorkspace(Path.GetDirectoryName(Path.GetFullPath(shpPath))));
+            fc.HasZ = hasZ;
+            fc.SpatialReference = sr;
             foreach (var f in fields)
                 fc.FieldList.Items.Add(new FieldClass { Name = f.name, Type = f.t, Length = f.len });
             foreach (var nf in features)
             {
                 var row = fc.NewFeature();
-                row.Shape = GeometryConvert.FromNts(nf.Geometry);
+                row.Shape = GeometryConvert.FromNts(nf.Geometry, hasZ, sr);
                 foreach (var f in fields)
                     row.Values[fc.FindField(f.name)] = nf.Attributes[f.name];
             }
@@ -307,16 +313,64 @@ namespace ESRI.ArcGIS.Geodatabase
     /// <summary>Converts between NetTopologySuite geometries and the stand-in's geometries.</summary>
     internal static class GeometryConvert
     {
-        public static IGeometry FromNts(Nts.Geometry g)
+        /// <summary>A shapefile's shape as the host's geometry: a point, multipoint, polyline (its
+        /// lines as paths) or polygon (shells and holes as rings), Z-aware when the file has Z.</summary>
+        public static IGeometry FromNts(Nts.Geometry g, bool hasZ, ISpatialReference sr)
         {
-            if (g is Nts.Point p)
+            GeometryObject result;
+            switch (g)
             {
-                var pt = new PointClass();
-                pt.PutCoords(p.X, p.Y);
-                if (!double.IsNaN(p.Z)) pt.Z = p.Z;
-                return pt;
+                case null: return null;
+                case Nts.Point p:
+                    result = ToPoint(p.Coordinate);
+                    break;
+                case Nts.MultiPoint mp:
+                    var multipoint = new MultipointClass();
+                    multipoint.Points.AddRange(mp.Coordinates.Select(ToPoint));
+                    result = multipoint;
+                    break;
+                case Nts.LineString _:
+                case Nts.MultiLineString _:
+                    var polyline = new PolylineClass();
+                    for (int i = 0; i < g.NumGeometries; i++) polyline.Parts.Add(ToPart(g.GetGeometryN(i).Coordinates, new PathClass()));
+                    result = polyline;
+                    break;
+                case Nts.Polygon _:
+                case Nts.MultiPolygon _:
+                    var polygon = new PolygonClass();
+                    for (int i = 0; i < g.NumGeometries; i++)
+                    {
+                        var part = (Nts.Polygon)g.GetGeometryN(i);
+                        polygon.Parts.Add(ToPart(part.Shell.Coordinates, new RingClass()));
+                        foreach (var hole in part.Holes) polygon.Parts.Add(ToPart(hole.Coordinates, new RingClass()));
+                    }
+                    result = polygon;
+                    break;
+                default: throw new NotSupportedException("The stand-in does not read " + g.GeometryType);
             }
-            return null;
+            SetZAwareAndReference(result, hasZ, sr);
+            return result;
+        }
+
+        private static PointClass ToPoint(Nts.Coordinate c)
+        {
+            var p = PointClass.At(c.X, c.Y, double.IsNaN(c.Z) ? 0 : c.Z);
+            p.M = c.M;
+            return p;
+        }
+
+        private static PathClass ToPart(Nts.Coordinate[] coordinates, PathClass part)
+        {
+            part.Points.AddRange(coordinates.Select(ToPoint));
+            return part;
+        }
+
+        internal static void SetZAwareAndReference(GeometryObject g, bool hasZ, ISpatialReference sr)
+        {
+            g.ZAware = hasZ;
+            g.SpatialReference = sr;
+            if (g is Polycurve pc)
+                foreach (var part in pc.Parts) { part.ZAware = hasZ; part.SpatialReference = sr; }
         }
     }
 }
