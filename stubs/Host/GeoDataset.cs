@@ -18,9 +18,9 @@ namespace ESRI.ArcGIS.Geodatabase
 
     public partial class FeatureClass : IGeoDataset
     {
-        /// <summary>Whether the shapes have Z values (a Z shapefile).</summary>
-        internal bool HasZ;
-        public ISpatialReference SpatialReference { get; internal set; }
+        /// <summary>The shape field's definition: shape type, Z values, spatial reference.</summary>
+        internal IGeometryDef ShapeDef => FieldList.Field(FindField(ShapeFieldName)).GeometryDef;
+        public ISpatialReference SpatialReference => ShapeDef.SpatialReference;
 
         /// <summary>The envelope of all shapes.</summary>
         public IEnvelope Extent

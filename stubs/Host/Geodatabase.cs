@@ -113,7 +113,7 @@ namespace ESRI.ArcGIS.Geodatabase
         internal FieldsClass Copy()
         {
             var copy = new FieldsClass();
-            copy.Items.AddRange(Items.Select(f => new FieldClass { Name = f.Name, Type = f.Type, Length = f.Length }));
+            copy.Items.AddRange(Items.Select(FieldClass.From));
             return copy;
         }
     }
@@ -137,7 +137,11 @@ namespace ESRI.ArcGIS.Geodatabase
             ShapeType = shapeType;
             Workspace = workspace;
             FieldList.Items.Add(new FieldClass { Name = OIDFieldName, Type = esriFieldType.esriFieldTypeOID, Length = 4 });
-            FieldList.Items.Add(new FieldClass { Name = ShapeFieldName, Type = esriFieldType.esriFieldTypeGeometry });
+            FieldList.Items.Add(new FieldClass
+            {
+                Name = ShapeFieldName, Type = esriFieldType.esriFieldTypeGeometry,
+                GeometryDef = new GeometryDefClass { GeometryType = shapeType, SpatialReference = new UnknownCoordinateSystemClass() }
+            });
         }
 
         public string Name { get; }
@@ -153,17 +157,15 @@ namespace ESRI.ArcGIS.Geodatabase
         public void AddField(IField field)
         {
             if (FindField(field.Name) >= 0) throw new ArgumentException("A field named " + field.Name + " exists already");
-            FieldList.Items.Add(new FieldClass { Name = field.Name, Type = field.Type, Length = field.Length });
+            var added = FieldClass.From(field);
+            added.Name = ShapefileWorkspace.DbfFieldName(field.Name);
+            FieldList.Items.Add(added);
             foreach (var row in Rows) Array.Resize(ref row.Values, FieldList.FieldCount);
             WriteTable();
         }
 
-        /// <summary>All rows, in order (query filters are not supported by the stand-in).</summary>
-        public IFeatureCursor Search(IQueryFilter filter, bool recycling)
-        {
-            if (filter != null) throw new NotSupportedException("The stand-in's cursors take no query filter");
-            return new FeatureCursor(this);
-        }
+        /// <summary>The rows that pass the filter (all rows without one), in order.</summary>
+        public IFeatureCursor Search(IQueryFilter filter, bool recycling) => new FeatureCursor(this, filter);
 
         public IFeatureCursor Update(IQueryFilter filter, bool recycling) => Search(filter, recycling);
 
@@ -206,27 +208,29 @@ namespace ESRI.ArcGIS.Geodatabase
         /// <summary>Reads a shapefile (.shp with its .dbf) into a feature class.</summary>
         public static FeatureClass Open(string shpPath)
         {
+            WritePending(shpPath);
             var features = Shapefile.ReadAllFeatures(shpPath);
             var dbfFields = Shapefile.OpenRead(shpPath);
             esriGeometryType type;
             bool hasZ;
             ISpatialReference sr;
-            List<(string name, esriFieldType t, int len)> fields;
+            List<(string name, esriFieldType t, int len, int scale)> fields;
             try
             {
                 type = ShapeTypeOf(dbfFields.ShapeType.ToString());
                 hasZ = dbfFields.ShapeType.ToString().EndsWith("Z") || dbfFields.ShapeType.ToString().EndsWith("ZM");
                 sr = SpatialReferenceEnvironmentClass.FromPrj(dbfFields.Projection);
-                fields = dbfFields.Fields.Select(f => (f.Name, FieldTypeOf(f.FieldType.ToString(), f.NumericScale), f.Length)).ToList();
+                fields = dbfFields.Fields.Select(f => (f.Name, FieldTypeOf(f.FieldType.ToString(), f.NumericScale), f.Length, f.NumericScale)).ToList();
             }
             finally { dbfFields.Dispose(); }
 
             var fc = new FeatureClass(Path.GetFileNameWithoutExtension(shpPath), type,
                 new ShapefileWorkspace(Path.GetDirectoryName(Path.GetFullPath(shpPath))));
-            fc.HasZ = hasZ;
-            fc.SpatialReference = sr;
+            var shapeDef = (GeometryDefClass)fc.ShapeDef;
+            shapeDef.HasZ = hasZ;
+            shapeDef.SpatialReference = sr;
             foreach (var f in fields)
-                fc.FieldList.Items.Add(new FieldClass { Name = f.name, Type = f.t, Length = f.len });
+                fc.FieldList.Items.Add(new FieldClass { Name = f.name, Type = f.t, Length = f.len, Precision = f.len, Scale = f.scale });
             foreach (var nf in features)
             {
                 var row = fc.NewFeature();
@@ -295,12 +299,21 @@ namespace ESRI.ArcGIS.Geodatabase
     public partial class FeatureCursor : IFeatureCursor
     {
         private readonly FeatureClass _owner;
+        private readonly IQueryFilter _filter;
         private int _next;
         private bool _updated;
 
-        internal FeatureCursor(FeatureClass owner) { _owner = owner; }
+        internal FeatureCursor(FeatureClass owner, IQueryFilter filter) { _owner = owner; _filter = filter; }
 
-        public IFeature NextFeature() => _next < _owner.Rows.Count ? _owner.Rows[_next++] : null;
+        public IFeature NextFeature()
+        {
+            while (_next < _owner.Rows.Count)
+            {
+                var row = _owner.Rows[_next++];
+                if (QueryFilterClass.Passes(_filter, row)) return row;
+            }
+            return null;
+        }
         public void UpdateFeature(IFeature feature) => _updated = true;
 
         public void Flush()
@@ -311,7 +324,7 @@ namespace ESRI.ArcGIS.Geodatabase
     }
 
     /// <summary>Converts between NetTopologySuite geometries and the stand-in's geometries.</summary>
-    internal static class GeometryConvert
+    internal static partial class GeometryConvert
     {
         /// <summary>A shapefile's shape as the host's geometry: a point, multipoint, polyline (its
         /// lines as paths) or polygon (shells and holes as rings), Z-aware when the file has Z.</summary>
