@@ -22,7 +22,7 @@ namespace ESRI.ArcGIS.Framework
         string Name { get; }
     }
 
-    public interface IApplication
+    public partial interface IApplication
     {
         IDocument Document { get; }
         IExtension FindExtensionByName(string extensionName);
@@ -31,7 +31,7 @@ namespace ESRI.ArcGIS.Framework
 
 namespace ESRI.ArcGIS.ArcMapUI
 {
-    public interface IMxDocument
+    public partial interface IMxDocument
     {
         IMap FocusMap { get; }
     }
@@ -39,14 +39,14 @@ namespace ESRI.ArcGIS.ArcMapUI
     public interface IMxApplication { }
 
     /// <summary>A map document showing one map.</summary>
-    public class MxDocumentClass : IMxDocument, IDocument
+    public partial class MxDocumentClass : IMxDocument, IDocument
     {
         public MxDocumentClass(IMap map) { FocusMap = map; }
         public IMap FocusMap { get; }
     }
 
     /// <summary>The map application: one document and its extensions (the editor).</summary>
-    public class ApplicationClass : IApplication, IMxApplication
+    public partial class ApplicationClass : IApplication, IMxApplication
     {
         private readonly List<IExtension> _extensions = new List<IExtension>();
 
@@ -70,7 +70,7 @@ namespace ESRI.ArcGIS.Editor
         esriStateNotEditing = 0, esriStateEditing = 1, esriStateEditingUnfocused = 2
     }
 
-    public interface IEditor
+    public partial interface IEditor
     {
         esriEditState EditState { get; }
         IWorkspace EditWorkspace { get; }
@@ -78,7 +78,7 @@ namespace ESRI.ArcGIS.Editor
     }
 
     /// <summary>The editor extension: not editing until an edit session is started on a workspace.</summary>
-    public class EditorClass : IEditor, IExtension
+    public partial class EditorClass : IEditor, IExtension
     {
         public string Name => "ESRI Object Editor";
         public esriEditState EditState { get; private set; } = esriEditState.esriStateNotEditing;
