@@ -253,7 +253,7 @@ Public Class GenerateWizard
 
             Dim pLeft As Integer = MainWizard.Left + FieldsPage.Left + FieldGrid.Left + pRect.Left
             Dim pTop As Integer = MainWizard.Top + FieldsPage.Top + FieldGrid.Top + pRect.Top
-            Dim pSize As System.Drawing.Size = FieldGrid(pFG_Column, pFG_Row).Size
+            Dim pSize As System.Drawing.Size = FieldGrid(e.ColumnIndex, e.RowIndex).Size
 
             Dim pLineWidth As Integer = pSize.Width
             '-------------------------------------------------------------------
@@ -569,7 +569,7 @@ Public Class GenerateWizard
                 If Len(line) = 0 Then
                     Do While Len(line) = 0 And Not stringReader.EndOfStream
                         line = stringReader.ReadLine()
-                        If stringReader.EndOfStream = True Then
+                        If Len(line) = 0 And stringReader.EndOfStream = True Then
                             Wizard_LD_Countline = StringTable.LookupString(144104)
                             Exit Function
                         End If 'Next Record
@@ -581,7 +581,7 @@ Public Class GenerateWizard
                 L1 = 0
 
                 For i = 0 To 100
-                    If stringReader.EndOfStream = True Then
+                    If line Is Nothing Then
                         Exit For
                     End If
                     '------------------------------------------------------------------------------------------
@@ -831,7 +831,7 @@ Public Class GenerateWizard
                         'Attribute name should be unique. If it has already been used, add a numeric suffix.
                         la = 1
                         Do While pNewBez.ContainsKey(pField)
-                            pField = Microsoft.VisualBasic.Left(pFieldClass, 8) & la
+                            pField = Replace(Microsoft.VisualBasic.Left(pFieldClass, 8), StringTable.LookupString(67168), StringTable.LookupString(67104)) & la
                             la = la + 1
                             If la > 98 Then Exit Do
                         Loop
@@ -857,7 +857,7 @@ Public Class GenerateWizard
                         'Attribute name should be unique. If it has already been used, add a numeric suffix.
                         la = 1
                         Do While pNewBez.ContainsKey(pField)
-                            pField = pFieldClass & la
+                            pField = Replace(pFieldClass, StringTable.LookupString(67168), StringTable.LookupString(67104)) & la
                             la = la + 1
                             If la > 98 Then Exit Do
                         Loop

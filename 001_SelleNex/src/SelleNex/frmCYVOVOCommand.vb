@@ -16,6 +16,7 @@ Public Class frmCYVOVOCommand
         FormBorderStyle = FormBorderStyle.FixedToolWindow
         ClientSize = New Size(160, 32)
         Controls.Add(btnDropDown)
+        mnuWizards.Items.Add("Convert Textfile to Feature Class", Nothing, Sub() Call New GenerateWizard().Show())
     End Sub
 
     Private Sub btnDropDown_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDropDown.Click

@@ -1,0 +1,150 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.Editor
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+
+''' <summary>
+''' The generate wizard, opened as the toolbar control's menu opens it. Its separators and type
+''' names are hidden strings, so the text files are written with the same lookups.
+''' </summary>
+Public Class GenerateWizardTests
+
+    Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "gen" & Guid.NewGuid().ToString("N"))).FullName
+    Private ReadOnly map As New MapClass()
+    ''' <summary>What each modal form showed while Finish ran: the status label, or a message's texts.</summary>
+    Private ReadOnly shown As New List(Of String)
+    ''' <summary>The file path the next file dialog is given.</summary>
+    Private fileAnswers As New Queue(Of String)
+
+    Public Sub New()
+        SharedState.MxApplication = New ApplicationClass(map, New EditorClass())
+    End Sub
+
+    ''' <summary>Answers file dialogs from fileAnswers, notes and closes every other modal form.</summary>
+    Private Sub OnIdle(ByVal sender As Object, ByVal e As EventArgs)
+        Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Modal AndAlso x.Visible AndAlso Not x.InvokeRequired)
+        If f Is Nothing Then Return
+        Dim nameBox = AllControls(f).OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+        If nameBox IsNot Nothing AndAlso fileAnswers.Count > 0 Then
+            nameBox.Text = fileAnswers.Dequeue()
+            DirectCast(f.AcceptButton, Button).PerformClick()
+            Return
+        End If
+        If TypeOf f Is ExportStatusForm Then
+            shown.Add(DirectCast(f, ExportStatusForm).labInfo.Text)
+        Else
+            shown.AddRange(f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(fi) fi.FieldType Is GetType(String)).Select(Function(fi) CStr(fi.GetValue(f))))
+        End If
+        f.Close()
+    End Sub
+
+    Private Shared Function AllControls(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))
+    End Function
+
+    ''' <summary>Writes the lines joined by separator SID sep.</summary>
+    Private Function TextFile(ByVal sep As Integer, ParamArray rows()() As String) As String
+        Dim p As String = Path.Combine(folder, "in" & sep & ".txt")
+        File.WriteAllLines(p, rows.Select(Function(r) String.Join(StringTable.LookupString(sep), r)))
+        Return p
+    End Function
+
+    ''' <summary>
+    ''' Opens the wizard from the control's menu, picks the source and the new class through their
+    ''' dialogs and the type; with attach, fills the field grid and types the lengths.
+    ''' </summary>
+    Private Function Fill(ByVal source As String, ByVal typeSid As Integer, ByVal attach As Boolean, Optional ByVal result As String = "out") As GenerateWizard
+        Dim item = SharedState.CommandForm.mnuWizards.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Convert Textfile to Feature Class")
+        item.PerformClick()
+        Dim w = Application.OpenForms.OfType(Of GenerateWizard)().Last()
+        fileAnswers = New Queue(Of String)({source, Path.Combine(folder, result & ".shp")})
+        AddHandler Application.Idle, AddressOf OnIdle
+        Try
+            w.cmdSource.PerformClick()
+            w.TypeComboBox.Text = StringTable.LookupString(typeSid)
+            w.cmdResultShape.PerformClick()
+            w.MainWizard.btnNext.PerformClick()
+            If attach Then
+                GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w.AttachCheckBox, {EventArgs.Empty})
+                For Each row As DataGridViewRow In w.FieldGrid.Rows
+                    row.Cells(2).Value = "12"
+                Next
+            End If
+        Finally
+            RemoveHandler Application.Idle, AddressOf OnIdle
+        End Try
+        Return w
+    End Function
+
+    Private Sub Finish(ByVal w As GenerateWizard)
+        AddHandler Application.Idle, AddressOf OnIdle
+        Try
+            w.MainWizard.btnFinish.PerformClick()
+        Finally
+            RemoveHandler Application.Idle, AddressOf OnIdle
+        End Try
+    End Sub
+
+    Private Function ReadBack(ByVal name As String) As IFeatureClass
+        Dim ws = DirectCast(New ShapefileWorkspaceFactory().OpenFromFile(folder, 0), IFeatureWorkspace)
+        Return ws.OpenFeatureClass(name)
+    End Function
+
+    <Fact>
+    Public Sub FinishTurnsPointFilesOfEitherSeparatorIntoPointsWithTheirFields()
+        For Each sep In {66437, 119758}
+            Dim w = Fill(TextFile(sep, {"X", "Y", "NAME"}, {"1.5", "2.5", "a"}, {"3.5", "-4", "b"}), 16461, True, "pt" & sep)
+            Finish(w)
+            Dim fc = ReadBack("pt" & sep)
+            Dim features = fc.Search(Nothing, False)
+            Dim f1 = features.NextFeature(), f2 = features.NextFeature()
+            Dim p1 = DirectCast(f1.Shape, IPoint), p2 = DirectCast(f2.Shape, IPoint)
+            Assert.Equal({1.5, 2.5, 3.5, -4}, {p1.X, p1.Y, p2.X, p2.Y})
+            Assert.Equal({"a", "b"}, {CStr(f1.Value(fc.FindField("NAME"))), CStr(f2.Value(fc.FindField("NAME")))})
+            Assert.Equal(-4.0, CDbl(f2.Value(fc.FindField("Y"))))
+            Assert.Null(features.NextFeature())
+            Assert.Equal("pt" & sep, map.Layer(0).Name)
+            Assert.Contains(StringTable.LookupString(181610), shown)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FinishTurnsALineFileIntoOneLineARun()
+        Dim w = Fill(TextFile(66437, {"X", "Y", "ID"}, {"0", "0", "1"}, {"1", "1", "1"}, {"2", "0", "1"}, {"5", "5", "2"}, {"6", "6", "2"}), 9340, False)
+        Finish(w)
+        Dim features = ReadBack("out").Search(Nothing, False)
+        Dim lines = {features.NextFeature(), features.NextFeature()}.Select(Function(f) DirectCast(f.Shape, IPointCollection)).ToArray()
+        Assert.Equal({3, 2}, lines.Select(Function(l) l.PointCount))
+        Assert.Equal({2.0, 6.0}, lines.Select(Function(l) l.Point(l.PointCount - 1).X))
+        Assert.Null(features.NextFeature())
+    End Sub
+
+    <Fact>
+    Public Sub FinishWithASourceWithoutDataGivesTheWizardsFailureMessage()
+        Dim w = Fill(TextFile(66437, {"X", "Y"}), 16461, False)
+        Finish(w)
+        Assert.Contains(StringTable.LookupString(248487), shown)
+        Assert.False(File.Exists(Path.Combine(folder, "out.shp")))
+        Assert.Equal(0, map.LayerCount)
+    End Sub
+
+    <Fact>
+    Public Sub TheDelimiterOfAOneLineFileIsGuessedFromThatLine()
+        Dim w = Fill(TextFile(66437, {"A", "B", "C"}), 16461, True)
+        Assert.Equal({"A", "B", "C"}, w.FieldGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)))
+        w.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NumberedDuplicateFieldNamesKeepTheReplacement()
+        Dim header = String.Join(StringTable.LookupString(66437), {"AB" & StringTable.LookupString(67168), "AB" & StringTable.LookupString(67168)})
+        Dim names = New GenerateWizard().BuildFieldMap(header, "", StringTable.LookupString(144104)).Keys
+        Assert.Equal({"AB" & StringTable.LookupString(67104), "AB" & StringTable.LookupString(67104) & "1"}, names)
+    End Sub
+
+End Class
