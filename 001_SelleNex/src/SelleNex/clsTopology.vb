@@ -74,7 +74,8 @@ Public Class clsTopology
                     formLoaded = True
                 End If
                 If formLoaded Then
-                    bytesPerStep = CInt(szSegFile)
+                    ' Progress is counted in percent of the file read, so its step is taken from 100.
+                    bytesPerStep = 100
                     runTIN.ComputeDecimalScale(bytesPerStep, iStep, iProgDelta)
                     frmProg.initStep(StringTable.Word(246404), "", 0, iStep, iProgDelta)
                     frmProg.Show()
