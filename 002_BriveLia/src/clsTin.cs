@@ -455,20 +455,9 @@ namespace SelleNex
                     Application.DoEvents();
                 }
 
-                // The walk starts from the vertex at list position 1; its fan is rotated until a
-                // half-edge with no twin is found, the hull side of the mesh.
-                vhConcave = _vList[1];  // -- start in the 2nd
-                heRef = vhConcave.he;
-
-                // -- get to the starting hedge
-                while (heRef.twinHE != null)
-                {
-                    // twinHE.nextHE.nextHE rotates to the neighbouring spoke in the opposite
-                    // direction to wNodes; it must reach a null twin or the loop never ends.
-                    heRef = heRef.twinHE.nextHE.nextHE;
-                }
-
-                heRef = heRef.nextHE; // -- step once only to add the first node
+                // The walk starts from a half-edge that ends on the outline of the data triangles
+                // (the hull's own triangles lie between the two frames).
+                heRef = outlineEdge(); // -- step once only to add the first node
                 // This vertex marks where the boundary sweep started; meeting it again as a v2
                 // ends both sweeps.
                 vConcaveCross = heRef.v2;

@@ -1,4 +1,4 @@
-// The plug-in's common routines that the triangulation code calls: its log.
+// The plug-in's common routines that the triangulation code calls: its log, the version text and the progress scale.
 using System;
 using System.IO;
 
@@ -27,6 +27,21 @@ namespace BriveLia
             {
                 return false;
             }
+        }
+
+        /// <summary>The version text that ends each error entry of the log.</summary>
+        public static string ET_GetVerString()
+        {
+            return " (version " + typeof(tCommon).Assembly.GetName().Version + ")";
+        }
+
+        /// <summary>Copies iMax into iNewMax and sets iStep to the power of ten one digit below the leading
+        /// digit of iMax (12345 gives 1000); below 100, and for 0, the step is 1.</summary>
+        public static void dz(ref int iMax, ref int iNewMax, ref int iStep)
+        {
+            iNewMax = iMax;
+            double dTen = Math.Floor(Math.Log10(iMax));
+            iStep = dTen > 1 ? (int)Math.Pow(10, dTen - 1) : 1;
         }
     }
 }

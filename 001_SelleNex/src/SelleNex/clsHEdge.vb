@@ -7,6 +7,18 @@ Public Class clsHEdge
 
 #Region " Class Members "
 
+    ''' <summary>
+    ''' Kinds of edge: Triangle is an ordinary edge; the kinds above it are boundaries that the
+    ''' water walks mark. LandHull is the name the final clean-up reads for LandRegionHull.
+    ''' </summary>
+    Public Enum edgeTypes
+        Triangle = 0
+        EdgeHull = 2
+        IslandHull = 3
+        LandRegionHull = 5
+        LandHull = LandRegionHull
+    End Enum
+
     Protected _destVertex As Integer
     Protected _nextHE As clsHEdge
     Protected _twinHE As clsHEdge
@@ -33,7 +45,7 @@ Public Class clsHEdge
 
 #Region " Class Properties "
 
-    Public Property DestinationVertex() As Integer
+    Public Property v2() As Integer
         Get
             Return _destVertex
         End Get
@@ -101,10 +113,10 @@ Public Class clsHEdge
         Dim y2 As Double
         Dim EL As Double
 
-        x1 = vertList(DestinationVertex - 1).x
-        y1 = vertList(DestinationVertex - 1).y
-        x2 = vertList(twinHE.DestinationVertex - 1).x
-        y2 = vertList(twinHE.DestinationVertex - 1).y
+        x1 = vertList(v2 - 1).x
+        y1 = vertList(v2 - 1).y
+        x2 = vertList(twinHE.v2 - 1).x
+        y2 = vertList(twinHE.v2 - 1).y
         ' Endpoints (0,0) and (3,4) give 5.
         EL = Math.Sqrt((x1 - x2) * (x1 - x2) + (y1 - y2) * (y1 - y2))
         Return EL
@@ -121,10 +133,10 @@ Public Class clsHEdge
         Dim y2 As Double
         Dim EL As Double
 
-        x1 = vertList(DestinationVertex - 1).x
-        y1 = vertList(DestinationVertex - 1).y
-        x2 = vertList(twinHE.DestinationVertex - 1).x
-        y2 = vertList(twinHE.DestinationVertex - 1).y
+        x1 = vertList(v2 - 1).x
+        y1 = vertList(v2 - 1).y
+        x2 = vertList(twinHE.v2 - 1).x
+        y2 = vertList(twinHE.v2 - 1).y
         EL = (x1 - x2) * (x1 - x2) + (y1 - y2) * (y1 - y2)
         Return EL
     End Function
