@@ -236,7 +236,7 @@ Public Module runTIN
             clsTheTin = New SelleNex.clsTin
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             ' dDist goes only to the hull writer. The TIN itself is built with dFuzzy.
-            If tiEr = -1 Then tiEr = clsTheTin.writeConcaveHull(dDist, outBinName, myProgress)
+            If tiEr = -1 Then tiEr = clsTheTin.wConcaveHull(dDist, outBinName, myProgress)
             If bP = True Then
                 myProgress.Close()
                 myProgress.Dispose()
@@ -699,7 +699,7 @@ Public Module runTIN
             ' exports pass True as the second argument instead.
             bPolys = False : bPeaksSinks = False
             If rv1 = True Then
-                tiEr = clsTheTin.writeNodes(outFileName, bPolys, bPeaksSinks, myProgress)
+                tiEr = clsTheTin.wNodes(outFileName, bPolys, bPeaksSinks, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -740,7 +740,7 @@ Public Module runTIN
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             bPolys = False : bPeaksSinks = False
             If tiEr < 0 Then
-                tiEr = clsTheTin.writeNodes(outFileName, bPolys, bPeaksSinks, myProgress)
+                tiEr = clsTheTin.wNodes(outFileName, bPolys, bPeaksSinks, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -784,7 +784,7 @@ Public Module runTIN
             ' argument and bNoFlat as the third.
             bPeaksSinks = True
             If rv1 = True Then
-                tiEr = clsTheTin.writeNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
+                tiEr = clsTheTin.wNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -825,7 +825,7 @@ Public Module runTIN
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             bPeaksSinks = True
             If tiEr < 0 Then
-                tiEr = clsTheTin.writeNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
+                tiEr = clsTheTin.wNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -867,7 +867,7 @@ Public Module runTIN
             rv1 = clsTheTin.ReadESRITin(sInTinFullName, myProgress)
             If rv1 = True Then
                 ' sOption is passed to writeLines exactly as the caller gave it.
-                tiEr = clsTheTin.writeLines(outFileName, sOption, myProgress)
+                tiEr = clsTheTin.wEdges(outFileName, sOption, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -909,7 +909,7 @@ Public Module runTIN
                 ' The output option is fixed to STR_ARCSOUTFLAG here, while tiEdgesFromESRITin
                 ' takes it from the caller.
                 sOption = STR_ARCSOUTFLAG
-                tiEr = clsTheTin.writeLines(outFileName, sOption, myProgress)
+                tiEr = clsTheTin.wEdges(outFileName, sOption, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
