@@ -200,7 +200,7 @@ namespace SelleNex
                         nTmp = "Messages/Hydrography";
                         string nLog = "Centerlines (in water) Have Been Cancelled !";
                         bool useDBF = false;
-                        logFunc(ref nTmp, ref nLog, ref useDBF);
+                        logFunc(ref nLog, ref nTmp, ref useDBF);
                         // A positive return means cancelled or failed. A completed run returns the
                         // line count negated, so zero or less means success.
                         nSegs = 1000001;
@@ -567,7 +567,7 @@ namespace SelleNex
                         nTmp = "Messages/Hydrography";
                         string nLog = "Centerlines (in water) Have Been Cancelled !";
                         bool useDBF = false;
-                        logFunc(ref nTmp, ref nLog, ref useDBF);
+                        logFunc(ref nLog, ref nTmp, ref useDBF);
                         nSegs = 1000001;
                         return nSegs;
                     }
@@ -725,7 +725,7 @@ namespace SelleNex
                         nTmp = "Messages/Hydrography";
                         string nLog = "Centerlines (in water) Have Been Cancelled !";
                         bool useDBF = false;
-                        logFunc(ref nTmp, ref nLog, ref useDBF);
+                        logFunc(ref nLog, ref nTmp, ref useDBF);
                         nSegs = 1000001;
                         return nSegs;
                     }
@@ -837,7 +837,7 @@ namespace SelleNex
                         nTmp = "Messages/Hydrography";
                         string nLog = "Centerlines (in water) Have Been Cancelled !";
                         bool useDBF = false;
-                        logFunc(ref nTmp, ref nLog, ref useDBF);
+                        logFunc(ref nLog, ref nTmp, ref useDBF);
                         nSegs = 1000001;
                         return nSegs;
                     }

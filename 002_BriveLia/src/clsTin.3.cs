@@ -717,9 +717,7 @@ namespace SelleNex
 				//Step 6 - Reset datasets
 				for (int j = 0; j <= (_tList.Count - 1); j++)
 				{
-					// This uses the literal 4 rather than _initNum, so the set of triangles reset
-					// here can differ from the set processed above.
-					if ((_tList[j].he.v2 > 4) & (_tList[j].he.nextHE.v2 > 4) & (_tList[j].he.nextHE.nextHE.v2 > 4))
+					if ((_tList[j].he.v2 > _initNum) & (_tList[j].he.nextHE.v2 > _initNum) & (_tList[j].he.nextHE.nextHE.v2 > _initNum))
 					{
 						// Every non-zero working state (-2, -1, 2) collapses to 1. Any remaining
 						// edge type greater than 0 is made a symmetric barrier (2) on both
@@ -761,9 +759,7 @@ namespace SelleNex
 			catch (Exception objException)
 			{
 				tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-				// The message names a different operation, but errLoc still identifies this step
-				// in the log.
-				string Message = "ReadFromCSVFile failed with message: " + objException.Message + tCommon.ET_GetVerString();
+				string Message = "aggregatePolygons failed with message: " + objException.Message + tCommon.ET_GetVerString();
 				string errLoc = "aggregatePolygons";
 				bool logToUser = false;
 				bool success = logENTRY(ref Message, ref errLoc, ref logToUser);

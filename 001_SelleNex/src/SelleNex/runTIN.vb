@@ -353,7 +353,7 @@ Public Module runTIN
                 ' tiCreateCenterlines and tiCleanPolygonGaps. Here any negative code lets
                 ' aggregation run, while those two require exactly -1.
                 tiEr = clsTheTin.CreateTin2(binFileName, dFuzzy, STR_ARC, STR_EDGE, myProgress)
-                If tiEr < 0 Then tiEr = clsTheTin.aggregatePolygons(outBinName, dAggTol, myProgress)
+                If tiEr < 0 Then tiEr = clsTheTin.wAggregatePolygons(outBinName, dAggTol, myProgress)
                 If bP = True Then
                     myProgress.Close()
                     myProgress.Dispose()
@@ -398,7 +398,7 @@ Public Module runTIN
                     ' Both branches build the TIN the same way. They differ only in the writer,
                     ' and dMin and dMax are passed through unchanged.
                     tiEr = clsTheTin.CreateTin2(binFileName, dFuzzy, STR_ARC, STR_EDGE, myProgress)
-                    If tiEr = -1 Then tiEr = clsTheTin.createVoronoiPolygons(outBinName, dMin, dMax, myProgress)
+                    If tiEr = -1 Then tiEr = clsTheTin.wCenterLinesIn(outBinName, dMin, dMax, myProgress)
                 ElseIf sType = STR_HOLEZTS Then
                     tiEr = clsTheTin.CreateTin2(binFileName, dFuzzy, STR_ARC, STR_EDGE, myProgress)
                     If tiEr = -1 Then tiEr = clsTheTin.createVoronoiPolygonZTins(outBinName, dMin, dMax, myProgress)
