@@ -22,7 +22,7 @@ namespace SelleNex
             return writeRegions(outFileName, "writeClusterzPolygons", ref frmProg,
                 t => isDataTriangle(t) && t.he.edgeLength(ref _vList) <= dDist && t.he.nextHE.edgeLength(ref _vList) <= dDist
                     && t.he.nextHE.nextHE.edgeLength(ref _vList) <= dDist,
-                h => true, (c, rings) => true, bHoles);
+                h => true, (c, border) => true, bHoles);
         }
 
         /// <summary>The polygons that the constraint edges enclose, with their holes.</summary>
