@@ -83,6 +83,7 @@ namespace SelleNex
 
                 // insert the vertices, keeping each arc as vertex ids
                 var arcIds = new List<List<int>>();
+                var idOf = new Dictionary<clsVertex, int>();
                 foreach (var arc in arcs)
                 {
                     var ids = new List<int>();
@@ -91,7 +92,8 @@ namespace SelleNex
                         clsVertex v = modifyTriangleNetwork(p.x, p.y, p.z);
                         if (v == null)
                             continue;
-                        int id = (v == _vList[_vList.Count - 1]) ? _vList.Count : _vList.IndexOf(v) + 1;
+                        if (!idOf.TryGetValue(v, out int id))
+                            idOf.Add(v, id = _vList.Count);
                         if (ids.Count == 0 || ids[ids.Count - 1] != id)
                             ids.Add(id);
                     }
@@ -138,6 +140,9 @@ namespace SelleNex
             if (ia == ib)
                 return true;
             clsVertex a = _vList[ia - 1], b = _vList[ib - 1];
+            clsHEdge hab = findHEdge(ia, ib);
+            if (hab != null)
+                return markSegment(a, b, hab);
             double abx = b.x - a.x, aby = b.y - a.y, ab2 = abx * abx + aby * aby;
             for (int k = _initNum; k < _vList.Count; k++)
             {
@@ -178,9 +183,13 @@ namespace SelleNex
                     queue.Enqueue(e);
             }
 
-            clsHEdge hab = findHEdge(ia, ib);
-            if (hab == null)
-                return false;
+            hab = findHEdge(ia, ib);
+            return hab != null && markSegment(a, b, hab);
+        }
+
+        // Marks the edge from a to b (hab runs from a to b) EdgeHull on the side to its right.
+        private bool markSegment(clsVertex a, clsVertex b, clsHEdge hab)
+        {
             if (orient(a, b, _vList[hab.nextHE.v2 - 1].x, _vList[hab.nextHE.v2 - 1].y) < 0 || hab.twinHE == null)
                 hab.edgeType = (int)clsHEdge.edgeTypes.EdgeHull;
             else

@@ -219,5 +219,21 @@ namespace CsTests
             Assert.All(cells, c => Assert.Equal(49, Area(c), 6));
             Assert.All(cells, c => Assert.All(c, v => Assert.InRange(v, 8, 22)));
         }
+
+        [Fact]
+        public void CreateTin2GivesTheErrorAndCancelCodes()
+        {
+            var tin = new clsTin();
+            Assert.Equal(1000099, tin.CreateTin2(Path.Combine(_dir, "missing.bin"), 0.001, "arc", "edge", ref _noForm));
+            string cut = Path.Combine(_dir, "cut.bin");
+            File.WriteAllBytes(cut, File.ReadAllBytes(Arcs(new double[] { 1, 1, 1, 5, 5, 5 })).Take(30).ToArray());
+            Assert.Equal(1000099, tin.CreateTin2(cut, 0.001, "arc", "edge", ref _noForm));
+            using (var form = new frmRun())
+            {
+                var f = form;
+                form.cancelPressed = true;
+                Assert.Equal(1000001, tin.CreateTin2(Arcs(new double[] { 1, 1, 1, 5, 5, 5 }), 0.001, "arc", "edge", ref f));
+            }
+        }
     }
 }
