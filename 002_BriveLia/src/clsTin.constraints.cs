@@ -15,9 +15,9 @@ namespace SelleNex
         /// reads: Int32 id, Int32 count, then per point Double x, Double y and Int16 type). Every
         /// vertex is inserted and every arc segment becomes an edge of the TIN, marked EdgeHull on
         /// the half-edge whose triangle lies to the right of the arc (the inside of a clockwise
-        /// ring, as the host stores polygon rings). The mode strings name what the file holds and
-        /// how arcs are used; all callers pass arcs used as edges. Returns -1 on success, 1000001
-        /// on cancel, 1000099 on error.
+        /// ring, as the host stores polygon rings). The mode strings (what the file holds, how its
+        /// arcs are used) are not read: all three builds insert the arcs as edges. Returns -1 on
+        /// success, 1000001 on cancel, 1000099 on error.
         /// </summary>
         public int CreateTin2(string binFileName, double dFuzzy, string sType, string sBreak, ref frmRun frmProg)
         {

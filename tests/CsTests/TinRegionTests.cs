@@ -92,16 +92,18 @@ namespace CsTests
         private string Out => Path.Combine(_dir, "out.bin");
 
         [Fact]
-        public void TwoSquaresSharingASideAggregateToOneRectangle()
+        public void SquaresSharingASideAggregateAndAGapNarrowerThanTheToleranceCloses()
         {
-            var tin = new clsTin();
-            // clockwise rings: the inside lies right of each arc
-            Assert.Equal(-1, tin.CreateTin2(Arcs(new double[] { 1, 1, 1, 3, 3, 3, 3, 1, 1, 1 },
-                                                 new double[] { 3, 1, 3, 3, 5, 3, 5, 1, 3, 1 }), 0.001, "arc", "edge", ref _noForm));
-            Assert.Equal(-1, tin.wAggregatePolygons(Out, 0.5, ref _noForm));
-            var rec = Records(Out).Single();
-            Assert.Single(rec);
-            Assert.Equal(8, Area(rec[0]), 6);
+            // clockwise rings: the inside lies right of each arc; the third square is 0.5 away
+            string arcs = Arcs(new double[] { 1, 1, 1, 3, 3, 3, 3, 1, 1, 1 }, new double[] { 3, 1, 3, 3, 5, 3, 5, 1, 3, 1 },
+                               new double[] { 5.5, 1, 5.5, 3, 7.5, 3, 7.5, 1, 5.5, 1 });
+            foreach (var (aggTol, areas) in new[] { (0.1, new double[] { 8, 4 }), (3.0, new double[] { 13 }) })
+            {
+                var tin = new clsTin();
+                Assert.Equal(-1, tin.CreateTin2(arcs, 0.001, "arc", "edge", ref _noForm));
+                Assert.Equal(-areas.Length, tin.wAggregatePolygons(Out, aggTol, ref _noForm));
+                Assert.Equal(areas, Records(Out).Select(r => Math.Round(Area(r.Single()), 6)).OrderByDescending(x => x));
+            }
         }
 
         [Fact]
