@@ -192,8 +192,7 @@ namespace SelleNex
                 if (isui)
                 {
                     // On a cancel, the method logs the event and returns 1000001 straight away. It
-                    // does this before nOut is closed and before inDA and the edge types are
-                    // reset.
+                    // does this before inDA and the edge types are reset.
                     if (frmProg.cancelPressed)
                     {
                         tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
@@ -876,8 +875,6 @@ namespace SelleNex
                         _tList[i].inDA = 0;
                 }
 
-                // The writer is closed only on this path. Cancel and error returns skip this
-                // close.
                 nOut.Close();
                 if (isui)
                     frmProg.Hide();
@@ -895,6 +892,10 @@ namespace SelleNex
                 // Any exception is logged with its message and the version string, and 1000099 is
                 // returned in place of a count.
                 nSegs = 1000099;
+            }
+            finally
+            {
+                nOut.Close();
             }
 
             return nSegs;

@@ -14,8 +14,7 @@ namespace SelleNex
 		/// </summary>
 		public int wAggregatePolygons(string outFileName, double aggTol, ref frmRun frmProg)
 		{
-			// FileMode.Create truncates an existing file. The writer is closed only on the normal
-			// path, so a cancel return or an exception leaves the file handle open.
+			// FileMode.Create truncates an existing file.
 			BinaryWriter binWriter = new BinaryWriter(File.Open(outFileName, FileMode.Create));
 			bool runFromApp = false;
 
@@ -764,6 +763,10 @@ namespace SelleNex
 				bool logToUser = false;
 				bool success = logENTRY(ref Message, ref errLoc, ref logToUser);
 				lastErrorReturn = 1000099;
+			}
+			finally
+			{
+				binWriter.Close();
 			}
 			return lastErrorReturn;
 		}
