@@ -192,15 +192,14 @@ namespace SelleNex
                 if (isui)
                 {
                     // On a cancel, the method logs the event and returns 1000001 straight away. It
-                    // does this before nOut is closed and before inDA and the edge types are
-                    // reset.
+                    // does this before inDA and the edge types are reset.
                     if (frmProg.cancelPressed)
                     {
                         tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
                         nTmp = "Messages/Hydrography";
                         string nLog = "Centerlines (in water) Have Been Cancelled !";
                         bool useDBF = false;
-                        logFunc(ref nTmp, ref nLog, ref useDBF);
+                        logFunc(ref nLog, ref nTmp, ref useDBF);
                         // A positive return means cancelled or failed. A completed run returns the
                         // line count negated, so zero or less means success.
                         nSegs = 1000001;
@@ -567,7 +566,7 @@ namespace SelleNex
                         nTmp = "Messages/Hydrography";
                         string nLog = "Centerlines (in water) Have Been Cancelled !";
                         bool useDBF = false;
-                        logFunc(ref nTmp, ref nLog, ref useDBF);
+                        logFunc(ref nLog, ref nTmp, ref useDBF);
                         nSegs = 1000001;
                         return nSegs;
                     }
@@ -725,7 +724,7 @@ namespace SelleNex
                         nTmp = "Messages/Hydrography";
                         string nLog = "Centerlines (in water) Have Been Cancelled !";
                         bool useDBF = false;
-                        logFunc(ref nTmp, ref nLog, ref useDBF);
+                        logFunc(ref nLog, ref nTmp, ref useDBF);
                         nSegs = 1000001;
                         return nSegs;
                     }
@@ -837,7 +836,7 @@ namespace SelleNex
                         nTmp = "Messages/Hydrography";
                         string nLog = "Centerlines (in water) Have Been Cancelled !";
                         bool useDBF = false;
-                        logFunc(ref nTmp, ref nLog, ref useDBF);
+                        logFunc(ref nLog, ref nTmp, ref useDBF);
                         nSegs = 1000001;
                         return nSegs;
                     }
@@ -876,8 +875,6 @@ namespace SelleNex
                         _tList[i].inDA = 0;
                 }
 
-                // The writer is closed only on this path. Cancel and error returns skip this
-                // close.
                 nOut.Close();
                 if (isui)
                     frmProg.Hide();
@@ -895,6 +892,10 @@ namespace SelleNex
                 // Any exception is logged with its message and the version string, and 1000099 is
                 // returned in place of a count.
                 nSegs = 1000099;
+            }
+            finally
+            {
+                nOut.Close();
             }
 
             return nSegs;
