@@ -296,7 +296,7 @@ Namespace App.GraphicElements
             Dim pMxApp As IApplication = SharedState.MxApplication
 
             Try
-                pUID.Value = "{FBF8C3FB-0480-11D2-8D21-080009EE4E51}"
+                pUID.Value = "{F8842F20-BB23-11D0-802B-0000F8037368}"
                 ' The result is cast to IEditor, so this class id must name the editor extension.
                 ' If the lookup fails, the next lines throw and the handler returns False.
                 pEditor = DirectCast(pMxApp.FindExtensionByCLSID(pUID), IEditor)

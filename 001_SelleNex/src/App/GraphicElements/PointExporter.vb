@@ -350,7 +350,9 @@ Module PointExporter
                             pPt = PointColl.Point(m)
                             ' In this branch Z is resolved again for each vertex rather than once
                             ' per feature. No densifying is done here.
-                            If bZZ Then
+                            If bZzero Then
+                                zVal = 0
+                            ElseIf bZZ Then
                                 If GeometryTests.ETM_HasZ(pPt, True) = True Then
                                     zVal = pPt.Z
                                 Else
