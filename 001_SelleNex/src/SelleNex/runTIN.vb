@@ -206,6 +206,12 @@ Public Module runTIN
 
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             If tiEr < 0 Then tiEr = clsTheTin.writeTin(sOutTinName, myProgress)
+            If bP = True Then
+                myProgress.Close()
+                myProgress.Dispose()
+            End If
+            clsTheTin.CleanUp()
+            GC.Collect()
 
             tiPolygonZTin2ESRITin = tiEr
         Catch ex As Exception
