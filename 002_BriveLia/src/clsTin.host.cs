@@ -164,7 +164,8 @@ namespace SelleNex
         /// Adds the breaklines of binFileName (a segment file, as CreateTin3 reads) to the TIN: their
         /// vertices, with the height of the surface where they fall, and each of their segments as an
         /// edge marked EdgeHull. sType and breakType name the input (STR_POINT) and this use (STR_EDGE).
-        /// Returns -1, 1000001 when cancelled, 1000099 on an error or when a segment crosses a marked edge.
+        /// Returns -1, 1000001 when cancelled, 1000099 on an error. A segment that crosses an edge marked
+        /// before it stays as far as it can, as in CreateTin3.
         /// </summary>
         public int ModifyTin2(string binFileName, double dFuzzy, string sType, string breakType, ref frmRun frmProg)
         {
@@ -172,7 +173,7 @@ namespace SelleNex
             if (ret != -1) return ret;
             foreach (List<int> ids in lines)
                 for (int i = 0; i < ids.Count - 1; i++)
-                    if (!recoverSegment(ids[i], ids[i + 1], 0)) return 1000099;
+                    recoverSegment(ids[i], ids[i + 1], 0);
             return -1;
         }
 
