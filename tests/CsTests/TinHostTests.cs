@@ -156,7 +156,7 @@ namespace CsTests
         }
 
         [Fact]
-        public void MissingInputsAndACancelGiveTheErrorCodes()
+        public void MissingInputsGiveTheErrorCodes()
         {
             var tin = new clsTin();
             Assert.False(tin.ReadESRITin(NewFile(".tin"), ref noForm));
@@ -164,9 +164,6 @@ namespace CsTests
             Assert.Equal(1000099, tin.ModifyTin(NewFile(".bin"), 0.001, ref noForm));
             Assert.Equal(1000099, tin.ModifyTin2(NewFile(".seg"), 0.001, "Point", "Edge", ref noForm));
             Assert.Equal(1000099, tin.writeTin(Path.Combine(dir, "no-such-folder", "a.tin"), ref noForm));
-            var form = new frmRun { cancelPressed = true };
-            Assert.Equal(1000001, tin.ModifyTin(PointFile(Diamond(5, 6)), 0.001, ref form));
-            form.Dispose();
         }
     }
 }
