@@ -15,9 +15,9 @@ namespace SelleNex
         /// reads: Int32 id, Int32 count, then per point Double x, Double y and Int16 type). Every
         /// vertex is inserted and every arc segment becomes an edge of the TIN, marked EdgeHull on
         /// the half-edge whose triangle lies to the right of the arc (the inside of a clockwise
-        /// ring, as the host stores polygon rings). The mode strings name what the file holds and
-        /// how arcs are used; all callers pass arcs used as edges. Returns -1 on success, 1000001
-        /// on cancel, 1000099 on error.
+        /// ring, as the host stores polygon rings). The mode strings (what the file holds, how its
+        /// arcs are used) are not read: all three builds insert the arcs as edges. Returns -1 on
+        /// success, 1000001 on cancel, 1000099 on error.
         /// </summary>
         public int CreateTin2(string binFileName, double dFuzzy, string sType, string sBreak, ref frmRun frmProg)
         {
@@ -83,6 +83,7 @@ namespace SelleNex
 
                 // insert the vertices, keeping each arc as vertex ids
                 var arcIds = new List<List<int>>();
+                var idOf = new Dictionary<clsVertex, int>();
                 foreach (var arc in arcs)
                 {
                     var ids = new List<int>();
@@ -91,7 +92,8 @@ namespace SelleNex
                         clsVertex v = modifyTriangleNetwork(p.x, p.y, p.z);
                         if (v == null)
                             continue;
-                        int id = (v == _vList[_vList.Count - 1]) ? _vList.Count : _vList.IndexOf(v) + 1;
+                        if (!idOf.TryGetValue(v, out int id))
+                            idOf.Add(v, id = _vList.Count);
                         if (ids.Count == 0 || ids[ids.Count - 1] != id)
                             ids.Add(id);
                     }
@@ -138,6 +140,9 @@ namespace SelleNex
             if (ia == ib)
                 return true;
             clsVertex a = _vList[ia - 1], b = _vList[ib - 1];
+            clsHEdge hab = findHEdge(ia, ib);
+            if (hab != null)
+                return markSegment(a, b, hab);
             double abx = b.x - a.x, aby = b.y - a.y, ab2 = abx * abx + aby * aby;
             for (int k = _initNum; k < _vList.Count; k++)
             {
@@ -178,9 +183,13 @@ namespace SelleNex
                     queue.Enqueue(e);
             }
 
-            clsHEdge hab = findHEdge(ia, ib);
-            if (hab == null)
-                return false;
+            hab = findHEdge(ia, ib);
+            return hab != null && markSegment(a, b, hab);
+        }
+
+        // Marks the edge from a to b (hab runs from a to b) EdgeHull on the side to its right.
+        private bool markSegment(clsVertex a, clsVertex b, clsHEdge hab)
+        {
             if (orient(a, b, _vList[hab.nextHE.v2 - 1].x, _vList[hab.nextHE.v2 - 1].y) < 0 || hab.twinHE == null)
                 hab.edgeType = (int)clsHEdge.edgeTypes.EdgeHull;
             else
