@@ -206,6 +206,12 @@ Public Module runTIN
 
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             If tiEr < 0 Then tiEr = clsTheTin.writeTin(sOutTinName, myProgress)
+            If bP = True Then
+                myProgress.Close()
+                myProgress.Dispose()
+            End If
+            clsTheTin.CleanUp()
+            GC.Collect()
 
             tiPolygonZTin2ESRITin = tiEr
         Catch ex As Exception
@@ -236,7 +242,7 @@ Public Module runTIN
             clsTheTin = New SelleNex.clsTin
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             ' dDist goes only to the hull writer. The TIN itself is built with dFuzzy.
-            If tiEr = -1 Then tiEr = clsTheTin.writeConcaveHull(dDist, outBinName, myProgress)
+            If tiEr = -1 Then tiEr = clsTheTin.wConcaveHull(dDist, outBinName, myProgress)
             If bP = True Then
                 myProgress.Close()
                 myProgress.Dispose()
@@ -353,7 +359,7 @@ Public Module runTIN
                 ' tiCreateCenterlines and tiCleanPolygonGaps. Here any negative code lets
                 ' aggregation run, while those two require exactly -1.
                 tiEr = clsTheTin.CreateTin2(binFileName, dFuzzy, STR_ARC, STR_EDGE, myProgress)
-                If tiEr < 0 Then tiEr = clsTheTin.aggregatePolygons(outBinName, dAggTol, myProgress)
+                If tiEr < 0 Then tiEr = clsTheTin.wAggregatePolygons(outBinName, dAggTol, myProgress)
                 If bP = True Then
                     myProgress.Close()
                     myProgress.Dispose()
@@ -398,7 +404,7 @@ Public Module runTIN
                     ' Both branches build the TIN the same way. They differ only in the writer,
                     ' and dMin and dMax are passed through unchanged.
                     tiEr = clsTheTin.CreateTin2(binFileName, dFuzzy, STR_ARC, STR_EDGE, myProgress)
-                    If tiEr = -1 Then tiEr = clsTheTin.createVoronoiPolygons(outBinName, dMin, dMax, myProgress)
+                    If tiEr = -1 Then tiEr = clsTheTin.wCenterLinesIn(outBinName, dMin, dMax, myProgress)
                 ElseIf sType = STR_HOLEZTS Then
                     tiEr = clsTheTin.CreateTin2(binFileName, dFuzzy, STR_ARC, STR_EDGE, myProgress)
                     If tiEr = -1 Then tiEr = clsTheTin.createVoronoiPolygonZTins(outBinName, dMin, dMax, myProgress)
@@ -699,7 +705,7 @@ Public Module runTIN
             ' exports pass True as the second argument instead.
             bPolys = False : bPeaksSinks = False
             If rv1 = True Then
-                tiEr = clsTheTin.writeNodes(outFileName, bPolys, bPeaksSinks, myProgress)
+                tiEr = clsTheTin.wNodes(outFileName, bPolys, bPeaksSinks, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -740,7 +746,7 @@ Public Module runTIN
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             bPolys = False : bPeaksSinks = False
             If tiEr < 0 Then
-                tiEr = clsTheTin.writeNodes(outFileName, bPolys, bPeaksSinks, myProgress)
+                tiEr = clsTheTin.wNodes(outFileName, bPolys, bPeaksSinks, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -784,7 +790,7 @@ Public Module runTIN
             ' argument and bNoFlat as the third.
             bPeaksSinks = True
             If rv1 = True Then
-                tiEr = clsTheTin.writeNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
+                tiEr = clsTheTin.wNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -825,7 +831,7 @@ Public Module runTIN
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             bPeaksSinks = True
             If tiEr < 0 Then
-                tiEr = clsTheTin.writeNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
+                tiEr = clsTheTin.wNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -867,7 +873,7 @@ Public Module runTIN
             rv1 = clsTheTin.ReadESRITin(sInTinFullName, myProgress)
             If rv1 = True Then
                 ' sOption is passed to writeLines exactly as the caller gave it.
-                tiEr = clsTheTin.writeLines(outFileName, sOption, myProgress)
+                tiEr = clsTheTin.wEdges(outFileName, sOption, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -909,7 +915,7 @@ Public Module runTIN
                 ' The output option is fixed to STR_ARCSOUTFLAG here, while tiEdgesFromESRITin
                 ' takes it from the caller.
                 sOption = STR_ARCSOUTFLAG
-                tiEr = clsTheTin.writeLines(outFileName, sOption, myProgress)
+                tiEr = clsTheTin.wEdges(outFileName, sOption, myProgress)
             Else
                 Return RET_ERR_SPECIFYERR
             End If
@@ -927,27 +933,6 @@ Public Module runTIN
             tiEdgesFromPolygonZTin = RET_ERR_SPECIFYERR
         End Try
     End Function
-    ''' <summary>
-    ''' ComputeDecimalScale copies iMaxLen into iNewMaxLen and sets iNewLength to the power of ten
-    ''' one digit below the leading digit of iMaxLen. For 12345, Floor(Log10) is 4, so iNewLength is
-    ''' 10^3 = 1000. For 100 it is 10.
-    ''' </summary>
-    <System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
-    Friend Sub ComputeDecimalScale(ByRef iMaxLen As Integer, ByRef iNewMaxLen As Integer, ByRef iNewLength As Integer)
-        Dim dTen As Double
-        iNewMaxLen = iMaxLen
-        dTen = Math.Floor(Math.Log10(iMaxLen))
-        ' Values below 100 give a dTen of 1 or less and fall through to 1. Zero gives Log10 of
-        ' negative infinity and a negative iMaxLen gives NaN. Both fail this test, so iNewLength
-        ' becomes 1 and no exception is raised.
-        If dTen > 1 Then
-            ' dTen is at most 9 for an Integer, so 10^(dTen-1) is at most 10^8 and CInt cannot
-            ' overflow.
-            iNewLength = CInt(10 ^ (dTen - 1))
-        Else
-            iNewLength = 1
-        End If
-    End Sub
 
 End Module
 
