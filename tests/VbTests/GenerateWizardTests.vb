@@ -18,23 +18,15 @@ Public Class GenerateWizardTests
     Private ReadOnly map As New MapClass()
     ''' <summary>What each modal form showed while Finish ran: the status label, or a message's texts.</summary>
     Private ReadOnly shown As New List(Of String)
-    ''' <summary>The file path the next file dialog is given.</summary>
-    Private fileAnswers As New Queue(Of String)
 
     Public Sub New()
         SharedState.MxApplication = New ApplicationClass(map, New EditorClass())
     End Sub
 
-    ''' <summary>Answers file dialogs from fileAnswers, notes and closes every other modal form.</summary>
+    ''' <summary>Notes and closes the modal form on top.</summary>
     Private Sub OnIdle(ByVal sender As Object, ByVal e As EventArgs)
-        Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Modal AndAlso x.Visible AndAlso Not x.InvokeRequired)
+        Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible AndAlso Not x.InvokeRequired)
         If f Is Nothing Then Return
-        Dim nameBox = AllControls(f).OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
-        If nameBox IsNot Nothing AndAlso fileAnswers.Count > 0 Then
-            nameBox.Text = fileAnswers.Dequeue()
-            DirectCast(f.AcceptButton, Button).PerformClick()
-            Return
-        End If
         If TypeOf f Is ExportStatusForm Then
             shown.Add(DirectCast(f, ExportStatusForm).labInfo.Text)
         Else
@@ -42,10 +34,6 @@ Public Class GenerateWizardTests
         End If
         f.Close()
     End Sub
-
-    Private Shared Function AllControls(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))
-    End Function
 
     ''' <summary>Writes the lines joined by separator SID sep.</summary>
     Private Function TextFile(ByVal sep As Integer, ParamArray rows()() As String) As String
@@ -55,29 +43,26 @@ Public Class GenerateWizardTests
     End Function
 
     ''' <summary>
-    ''' Opens the wizard from the control's menu, picks the source and the new class through their
-    ''' dialogs and the type; with attach, fills the field grid and types the lengths.
+    ''' Opens the wizard from the control's menu, sets the source and the new class as their file
+    ''' dialogs give them (Mono's file dialogs write a shared file that repeated runs corrupt), picks
+    ''' the type and goes to the fields; with attach, fills the field grid and types the lengths.
     ''' </summary>
     Private Function Fill(ByVal source As String, ByVal typeSid As Integer, ByVal attach As Boolean, Optional ByVal result As String = "out") As GenerateWizard
         Dim item = SharedState.CommandForm.mnuWizards.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Convert Textfile to Feature Class")
         item.PerformClick()
         Dim w = Application.OpenForms.OfType(Of GenerateWizard)().Last()
-        fileAnswers = New Queue(Of String)({source, Path.Combine(folder, result & ".shp")})
-        AddHandler Application.Idle, AddressOf OnIdle
-        Try
-            w.cmdSource.PerformClick()
-            w.TypeComboBox.Text = StringTable.LookupString(typeSid)
-            w.cmdResultShape.PerformClick()
-            w.MainWizard.btnNext.PerformClick()
-            If attach Then
-                GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w.AttachCheckBox, {EventArgs.Empty})
-                For Each row As DataGridViewRow In w.FieldGrid.Rows
-                    row.Cells(2).Value = "12"
-                Next
-            End If
-        Finally
-            RemoveHandler Application.Idle, AddressOf OnIdle
-        End Try
+        w.txtSource.Text = source
+        Dim target As New SharedState.ClassCreationInfo With {.fullName = Path.Combine(folder, result & ".shp"), .locationPath = folder, .baseName = result, .className = result, .classValid = True}
+        GetType(GenerateWizard).GetField("pNewFCLoc", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(w, target)
+        w.txtResult.Text = target.fullName
+        w.TypeComboBox.Text = StringTable.LookupString(typeSid)
+        w.MainWizard.btnNext.PerformClick()
+        If attach Then
+            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(w.AttachCheckBox, {EventArgs.Empty})
+            For Each row As DataGridViewRow In w.FieldGrid.Rows
+                row.Cells(2).Value = "12"
+            Next
+        End If
         Return w
     End Function
 
