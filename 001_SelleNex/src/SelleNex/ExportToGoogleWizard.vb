@@ -710,7 +710,7 @@ Public Class ExportToGoogleWizard
                         ' A Nothing or empty dictionary here makes the header lookups in the
                         ' feature pass throw, which ends the export through the Catch below.
                         .styleDictionary = fc_styleDictionary(pLayer, .layerType, .layerTransparency)
-                        ArcMapHelper.createKMLfolderItems(tmpCS, writer, pExcludeDic)
+                        ArcMapHelper.WriteKMLSchema(tmpCS, writer, pExcludeDic)
                     End If
 
                     ' Here layers and Me.layers are the same Collection, passed in from
@@ -730,7 +730,7 @@ Public Class ExportToGoogleWizard
                 sNameField = tmyrow.Item(StringTable.VMsg(279655)).ToString
                 pLayer = LayerLookup.openLayer(sNameField)
                 Dim tmpCS As ArcMapHelper.LayerExportOptions = CType(layers.Item(sNameField), ArcMapHelper.LayerExportOptions)
-                ArcMapHelper.createTableKMLfolderItems(tmpCS, writer)
+                ArcMapHelper.WriteKMLStyle(tmpCS, writer)
             Next
 
 
@@ -1454,7 +1454,7 @@ ExitSub:
                         LayerGrid.Rows(i).Cells(10).Value = 0.8
                     End If
                 Else
-                    LayerGrid.Rows(i).Cells(2).Value = 0.8
+                    LayerGrid.Rows(i).Cells(10).Value = 0.8
                 End If
 
             Next i
@@ -1940,7 +1940,7 @@ ExitSub:
                     End If
                 End If
 
-                ArcMapHelper.pGrpWriteLayerGeometry(pUpdateFeature, curStruct, writer, sngLayerScale, zFromValue, _
+                ArcMapHelper.WriteKMLFeatures(pUpdateFeature, curStruct, writer, sngLayerScale, zFromValue, _
                                                     strAbsoluteAltitude, strAltitudeMode, strExtrude, pLabelValue, outSpatRef)
 
                 numFeatures += 1

@@ -937,11 +937,11 @@ Public Class LORBEVANExportToGoogleEarth
                 bagLayer.projectionType = "cmbGeoTrans_none_Name"
             Else
                 ' Equal factory codes mean the data is already WGS84. Otherwise a transformation
-                ' is stored only when IsSameLCS reports a difference; if it reports the same,
+                ' is stored only when ProjectionsEqual reports a difference; if it reports the same,
                 ' projectionType is custom and transParam stays Nothing.
-                If Not ArcMapHelper.IsSameLCS(pSpaRef, pSpatRef) Then
+                If Not ArcMapHelper.ProjectionsEqual(pSpaRef, pSpatRef) Then
                     ' geodetic transformation needed
-                    bagLayer.transParam = ArcMapHelper.GeoTransForcedVB6(pSpaRef, pSpatRef, direction)
+                    bagLayer.transParam = ArcMapHelper.ProjectionParameters(pSpaRef, pSpatRef, direction)
                     bagLayer.projectionType = "cmbGeoTrans_predefined_Name"
                     bagLayer.transDirection = direction
                 Else
@@ -1018,8 +1018,8 @@ Public Class LORBEVANExportToGoogleEarth
             Dim pFillColor As ESRI.ArcGIS.Display.IColor
             pFillColor = getColor(strFillColor)
 
-            Dim strLineColor2 As String = ArcMapHelper.HexColorFromRGB(pColor, intTransparency)
-            Dim strFillColor2 As String = ArcMapHelper.HexColorFromRGB(pFillColor, intTransparency)
+            Dim strLineColor2 As String = ArcMapHelper.HexColor(pColor, intTransparency)
+            Dim strFillColor2 As String = ArcMapHelper.HexColor(pFillColor, intTransparency)
 
             Dim strLineWidth As String
             ' The value has three comma-separated parts: line colour, fill colour and width. For
@@ -1142,7 +1142,7 @@ Public Class LORBEVANExportToGoogleEarth
             kmlDoc.WriteStartElement("kml")
             ' Writing xmlns as an attribute makes this URI the default namespace of every element
             ' written without a prefix.
-            kmlDoc.WriteAttributeString("xmlns", "http://www.google.com/kml/ext/2.2")
+            kmlDoc.WriteAttributeString("xmlns", "http://www.opengis.net/kml/2.2")
 
             ' start document element
             kmlDoc.WriteStartElement("Document")

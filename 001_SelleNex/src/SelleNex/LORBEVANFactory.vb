@@ -82,8 +82,7 @@ Public Class LORBEVANFactory
         ' must therefore be unique across the list, or the later Case is never reached.
         Select Case Name
             Case "ExportToGoogleEarth"
-                ' Created by its class name: a build without that class throws TypeLoadException here.
-                gpFun = Activator.CreateInstance(Type.GetType("SelleNex.LORBEVANExportToGoogleEarth", True))
+                gpFun = New LORBEVANExportToGoogleEarth()
             Case "FieldMarkDuplicates"
                 gpFun = New LORBEVANFieldMarkDuplicates()
             ' An unknown, empty or Nothing name falls through to here. Callers receive Nothing

@@ -15,5 +15,9 @@ Module PathNormalizer
         Return sPath
     End Function
 
+    Public Function UnEscapeSemiColon(ByVal sPath As String) As String
+        Return Normalize(sPath)
+    End Function
+
 End Module
 End Namespace
