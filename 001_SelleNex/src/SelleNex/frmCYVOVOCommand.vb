@@ -16,6 +16,15 @@ Public Class frmCYVOVOCommand
         FormBorderStyle = FormBorderStyle.FixedToolWindow
         ClientSize = New Size(160, 32)
         Controls.Add(btnDropDown)
+        mnuWizards.Items.Add(StringTable.VMsg(281671), Nothing, AddressOf mnuExportToGoogle_Click)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the export wizard, unless it closed itself in New (a map without visible feature layers).
+    ''' </summary>
+    Private Sub mnuExportToGoogle_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim wizard As New ExportToGoogleWizard
+        If Not wizard.IsDisposed Then wizard.Show(Me)
     End Sub
 
     Private Sub btnDropDown_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDropDown.Click
