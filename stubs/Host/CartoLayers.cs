@@ -3,7 +3,7 @@
 // its shape type until the host sets another; the unique-value and class-break renderers are the
 // host's and are handed in), its definition query, its selection (selecting by a spatial filter
 // picks the features whose extent meets the filter's), and sorting a table or a selection by a
-// field. A where clause is not evaluated by the stand-in: only an empty one is taken.
+// field.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -183,13 +183,12 @@ namespace ESRI.ArcGIS.Geodatabase
         public void Search(IQueryFilter filter, bool recycling, out ICursor cursor) => cursor = new RowListCursor(Filter(Rows, filter));
 
         /// <summary>
-        /// The rows a filter takes: all for none or an empty where clause; a spatial filter takes
-        /// the rows whose shape's extent meets the filter geometry's extent.
+        /// The rows a filter takes (its where clause as the feature class takes it); a spatial
+        /// filter takes the rows whose shape's extent meets the filter geometry's extent.
         /// </summary>
         internal static IEnumerable<Feature> Filter(IEnumerable<Feature> rows, IQueryFilter filter)
         {
-            if (filter is QueryFilterClass q && !string.IsNullOrWhiteSpace(q.WhereClause))
-                throw new NotSupportedException("The stand-in does not evaluate where clauses: " + q.WhereClause);
+            rows = rows.Where(r => QueryFilterClass.Passes(filter, r));
             if (!(filter is ISpatialFilter s) || s.Geometry == null) return rows.ToList();
             var e = s.Geometry.Envelope;
             return rows.Where(r => r.Shape != null && !r.Shape.IsEmpty && Meets(r.Shape.Envelope, e)).ToList();
@@ -207,6 +206,7 @@ namespace ESRI.ArcGIS.Geodatabase
         internal RowListCursor(IEnumerable<Feature> rows) { _rows = rows.ToList(); }
         public IFeature NextFeature() => _next < _rows.Count ? _rows[_next++] : null;
         public void UpdateFeature(IFeature feature) => throw new NotSupportedException("A sorted or selected cursor does not update");
+        public object InsertFeature(IFeatureBuffer buffer) => throw new NotSupportedException("A sorted or selected cursor does not insert");
         public void Flush() { }
     }
 

@@ -77,7 +77,8 @@ Partial Class ExportToGoogleWizard
         Me.LabelCheckColumn = New System.Windows.Forms.DataGridViewCheckBoxColumn
         Me.SymbolTextColumn = New System.Windows.Forms.DataGridViewTextBoxColumn
         Me.ScaleTextColumn = New System.Windows.Forms.DataGridViewTextBoxColumn
-        CType(Me.LayerDataSet, System.ComponentModel.ISupportInitialize).BeginInit()
+        ' LayerDataSet takes its table at once (no BeginInit): under Mono a DataSet in initialization
+        ' adds its tables only at EndInit, after LayerGrid has bound to the table by name.
         CType(Me.LayersTable, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.MainWizard.SuspendLayout()
         Me.ResultPage.SuspendLayout()

@@ -16,7 +16,7 @@ Public Class frmCYVOVOCommand
         FormBorderStyle = FormBorderStyle.FixedToolWindow
         ClientSize = New Size(160, 32)
         Controls.Add(btnDropDown)
-        mnuWizards.Items.Add(StringTable.VMsg(281671), Nothing, AddressOf mnuExportToGoogle_Click)
+        mnuWizards.Items.Add(App.GraphicElements.StringTable.VMsg(281671), Nothing, AddressOf mnuExportToGoogle_Click)
     End Sub
 
     ''' <summary>

@@ -243,22 +243,22 @@ Partial Module ArcMapHelper
             End Select
         End Sub
 
-        Private Sub WriteSettings()
+        Private Sub WriteSettings(ByVal element As String)
             If Extrude Then Writer.WriteElementString("extrude", "1")
-            If Not WithHeight Then Writer.WriteElementString("tessellate", "1")
+            If Not WithHeight AndAlso element <> "Point" Then Writer.WriteElementString("tessellate", "1")
             Writer.WriteElementString("altitudeMode", AltitudeMode)
         End Sub
 
         Private Sub WritePart(ByVal element As String, ByVal point As IPoint, ByVal points As IPointCollection)
             Writer.WriteStartElement(element)
-            WriteSettings()
+            WriteSettings(element)
             Writer.WriteElementString("coordinates", If(point IsNot Nothing, Coordinate(point), Coordinates(points)))
             Writer.WriteEndElement()
         End Sub
 
         Private Sub WritePolygon(ByVal rings As List(Of IPointCollection))
             Writer.WriteStartElement("Polygon")
-            WriteSettings()
+            WriteSettings("Polygon")
             For i As Integer = 0 To rings.Count - 1
                 Writer.WriteStartElement(If(i = 0, "outerBoundaryIs", "innerBoundaryIs"))
                 Writer.WriteStartElement("LinearRing")
