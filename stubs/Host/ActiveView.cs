@@ -77,13 +77,14 @@ namespace ESRI.ArcGIS.Carto
             set => _spatialReference = value;
         }
 
-        /// <summary>The layers (all, or the feature layers when the identifier names a feature-layer interface).</summary>
+        /// <summary>The layers (the feature layers when the identifier names a feature-layer interface, else all).</summary>
         public IEnumLayer Layers(UID uid, bool recursive)
         {
             var id = uid?.Value?.ToString();
             if (id == null) return new EnumLayer(_layers);
             if (FeatureLayerIds.Contains(id.ToUpperInvariant())) return new EnumLayer(_layers.OfType<IFeatureLayer>());
-            throw new ArgumentException("The stand-in's map enumerates no layers of type " + id);
+            // An identifier the stand-in cannot read (the plug-in passes its own hidden strings) filters nothing.
+            return new EnumLayer(_layers);
         }
 
         /// <summary>The visible extent: the one set, or else all layers' extent.</summary>
