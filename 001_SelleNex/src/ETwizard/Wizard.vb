@@ -20,11 +20,11 @@ Public Class Wizard
     Public pnlHelp As New Panel With {.Location = New Point(290, 0), .Size = New Size(165, 250), .BackColor = SystemColors.Info}
     Public labTitle As New Label With {.Location = New Point(5, 5), .Size = New Size(155, 20), .Font = New Font(Control.DefaultFont, FontStyle.Bold)}
     Public labDescription As New Label With {.Location = New Point(5, 28), .Size = New Size(155, 215)}
-    Public WithEvents btnHelp As New Button With {.Text = "?", .Size = New Size(30, 25), .Location = New Point(5, 258), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Left}
-    Public WithEvents btnBack As New Button With {.Text = "< Back", .Size = New Size(80, 25), .Location = New Point(115, 258), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
-    Public WithEvents btnNext As New Button With {.Text = "Next >", .Size = New Size(80, 25), .Location = New Point(200, 258), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
-    Public WithEvents btnFinish As New Button With {.Text = "Finish", .Size = New Size(80, 25), .Location = New Point(285, 258), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
-    Public WithEvents btnCancel As New Button With {.Text = "Cancel", .Size = New Size(80, 25), .Location = New Point(370, 258), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
+    Public WithEvents btnHelp As New Button With {.Text = "?", .Size = New Size(30, 25)}
+    Public WithEvents btnBack As New Button With {.Text = "< Back", .Size = New Size(80, 25)}
+    Public WithEvents btnNext As New Button With {.Text = "Next >", .Size = New Size(80, 25)}
+    Public WithEvents btnFinish As New Button With {.Text = "Finish", .Size = New Size(80, 25)}
+    Public WithEvents btnCancel As New Button With {.Text = "Cancel", .Size = New Size(80, 25)}
 
     Private ReadOnly m_Pages As WizardPageCollection
     Private m_CurrentPage As WizardPage
@@ -37,6 +37,21 @@ Public Class Wizard
         pnlHelp.Controls.Add(labDescription)
         Controls.AddRange(New Control() {pnlHelp, btnHelp, btnBack, btnNext, btnFinish, btnCancel})
         UpdateButtons()
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the buttons along the bottom edge, Help on the left and the others on the right,
+    ''' whatever size the control is given or scaled to.
+    ''' </summary>
+    Protected Overrides Sub OnLayout(ByVal e As LayoutEventArgs)
+        MyBase.OnLayout(e)
+        Dim y As Integer = ClientSize.Height - btnNext.Height - 5
+        btnHelp.Location = New Point(5, y)
+        Dim x As Integer = ClientSize.Width
+        For Each btn As Button In {btnCancel, btnFinish, btnNext, btnBack}
+            x -= btn.Width + 5
+            btn.Location = New Point(x, y)
+        Next
     End Sub
 
     Public ReadOnly Property Pages() As WizardPageCollection
