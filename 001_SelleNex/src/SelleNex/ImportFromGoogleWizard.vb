@@ -151,7 +151,7 @@ Public Class ImportFromGoogleWizard
     End Sub
 
     Private Sub cmdInput_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInput.Click
-        Me.FileOpenDialog.Filter = "All KML files (*.kml, *.ge&)| *.kml;*.ge&"
+        Me.FileOpenDialog.Filter = "All KML files (*.kml, *.kmz)| *.kml;*.kmz"
         If FileOpenDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
             txtIn.Text = FileOpenDialog.FileName
             StepTwoLabel.Visible = True
@@ -225,7 +225,7 @@ Public Class ImportFromGoogleWizard
                 Return False
             ElseIf catagoryStr = "KMZ" Then
                 Dim baseDirString As String = LicenseStore.GetWorkFolder()
-                Dim zipFileInfo As System.IO.FileInfo = AppContext.FileServices.FileSystem.GetFileInfo(infile)
+                Dim zipFileInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(infile)
                 ' The folder is named after the file without its last four characters. Example:
                 ' "sites.kmz" extracts to "<work folder>\sites".
                 Dim zipDirString As String = baseDirString & "\" & Strings.Left(zipFileInfo.Name, Len(zipFileInfo.Name) - 4)
@@ -233,16 +233,16 @@ Public Class ImportFromGoogleWizard
                 ' If the folder exists, the first free "sites1", "sites2", ... is created, so
                 ' earlier extractions are left in place.
                 Dim FolderCounter As Integer = 1
-                If AppContext.FileServices.FileSystem.DirectoryExists(zipDirString) Then
+                If My.Computer.FileSystem.DirectoryExists(zipDirString) Then
                     Dim newZipDirString As String = zipDirString & FolderCounter.ToString
-                    Do While AppContext.FileServices.FileSystem.DirectoryExists(newZipDirString)
+                    Do While My.Computer.FileSystem.DirectoryExists(newZipDirString)
                         FolderCounter = FolderCounter + 1
                         newZipDirString = zipDirString & FolderCounter.ToString
                     Loop
-                    AppContext.FileServices.FileSystem.CreateDirectory(newZipDirString)
+                    My.Computer.FileSystem.CreateDirectory(newZipDirString)
                     zipDirString = newZipDirString
                 Else
-                    AppContext.FileServices.FileSystem.CreateDirectory(zipDirString)
+                    My.Computer.FileSystem.CreateDirectory(zipDirString)
                 End If
 
                 ' The trailing separator keeps the prefix test exact, so "sites1\" cannot match a
@@ -253,7 +253,7 @@ Public Class ImportFromGoogleWizard
                 Dim zipList As IEnumBSTR = ziptool.GetFileNames
                 Dim fileName As String = zipList.[Next]()
                 Do While Not fileName Is Nothing And fileName <> String.Empty
-                    If Strings.Right(fileName, 4) = ".kml" Then
+                    If LCase(Strings.Right(fileName, 4)) = ".kml" Then
 
                         ' An entry whose combined path resolves outside the extraction folder,
                         ' such as "..\x.kml", is neither extracted nor loaded.
@@ -789,10 +789,10 @@ Public Class ImportFromGoogleWizard
     End Function
 
     ''' <summary>
-    ''' Each line of the coordinates text is one point. Within a line, the first two comma fields
-    ''' are x and y, parsed with invariant culture. Example: "1.5,2.5,10" and "3,4" on two lines
-    ''' give (1.5, 2.5, 10) and (3, 4, 0). A line whose x or y fails to parse is skipped. Input with
-    ''' no valid line returns an empty collection, not Nothing.
+    ''' Each whitespace-separated tuple of the coordinates text is one point. Within a tuple, the
+    ''' first two comma fields are x and y, parsed with invariant culture. Example: "1.5,2.5,10 3,4"
+    ''' gives (1.5, 2.5, 10) and (3, 4, 0). A tuple whose x or y fails to parse is skipped. Input
+    ''' with no valid tuple returns an empty collection, not Nothing.
     ''' </summary>
     Private Function parseCoords(ByRef coordString As String) As IPointCollection
 
@@ -811,10 +811,8 @@ Public Class ImportFromGoogleWizard
             Dim delimeterArray() As String
             Dim coordinateTriplet As String
             Dim zAware As IZAware
-            Dim stringX As String = Regex.Replace(coordString, "[\n]+", ";")
-
-            ' Any remaining whitespace becomes a comma, so it counts as a field separator.
-            stringX = Regex.Replace(stringX, "\s+", ",")
+            ' Tuples are separated by any whitespace (newlines, indents, spaces).
+            Dim stringX As String = Regex.Replace(coordString, "\s+", ";")
             coordinateArray = Split(Trim(stringX), ";")
             If coordinateArray.Length > 0 Then
                 coordinateArrayCount = (coordinateArray.Length) - 1
@@ -1190,6 +1188,7 @@ Public Class ImportFromGoogleWizard
 
             With pFldEdit
                 .Editable = True
+                .Length = valueLength
                 .Precision = valueLength
                 .IsNullable = True
                 .Name = nodeName

@@ -15,7 +15,7 @@ Partial Module PointGeometryTools
     ''' Built once per module from the application directory plus a string-table suffix; &amp; joins
     ''' them as they are, with no path separator added.
     ''' </summary>
-    Private sScriptPath As String = AppContext.Application.Info.DirectoryPath & StringTable.GetString(66050)
+    Private sScriptPath As String = My.Application.Info.DirectoryPath & StringTable.GetString(66050)
 
     ''' <summary>
     ''' Returns Nothing when there are fewer than two points, when the TIN load fails, when no edges
