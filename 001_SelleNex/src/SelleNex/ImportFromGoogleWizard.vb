@@ -247,7 +247,7 @@ Public Class ImportFromGoogleWizard
 
                 ' The trailing separator keeps the prefix test exact, so "sites1\" cannot match a
                 ' path under "sites10".
-                Dim extractRoot As String = System.IO.Path.GetFullPath(zipDirString).TrimEnd("\"c, "/"c) & "\"
+                Dim extractRoot As String = System.IO.Path.GetFullPath(zipDirString).TrimEnd("\"c, "/"c) & System.IO.Path.DirectorySeparatorChar
                 Dim ziptool As IZipArchive = New ZipArchive
                 ziptool.OpenArchive(infile)
                 Dim zipList As IEnumBSTR = ziptool.GetFileNames
@@ -962,12 +962,12 @@ Public Class ImportFromGoogleWizard
 
             If category = StringTable.GetString(172193) Or category = StringTable.GetString(172226) Then
                 If category = StringTable.GetString(172193) Then
-                    Dim factoryType As Type = Type.GetTypeFromProgID("esriDataSourcesFile.ShapefileWorkspaceFactory")
+                    Dim factoryType As Type = GetType(ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory)
                     Dim factory As Object = Activator.CreateInstance(factoryType)
                     pWorkspaceFactory = CType(factory, IWorkspaceFactory)
 
                 ElseIf category = StringTable.GetString(172226) Then
-                    Dim coverageFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesFile.ArcInfoWorkspaceFactory")
+                    Dim coverageFactoryType As Type = GetType(ESRI.ArcGIS.DataSourcesFile.ArcInfoWorkspaceFactory)
                     Dim coverageFactory As Object = Activator.CreateInstance(coverageFactoryType)
                     pWorkspaceFactory = CType(coverageFactory, IWorkspaceFactory)
                 End If
@@ -992,7 +992,7 @@ Public Class ImportFromGoogleWizard
 
             ElseIf category = StringTable.GetString(172180) Then
 
-                Dim gdbFactoryType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
+                Dim gdbFactoryType As Type = GetType(ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory)
                 Dim gdbFactory As Object = Activator.CreateInstance(gdbFactoryType)
                 pWorkspaceFactory = CType(gdbFactory, IWorkspaceFactory)
                 theFCname = dataClass

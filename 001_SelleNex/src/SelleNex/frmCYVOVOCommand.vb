@@ -13,6 +13,7 @@ Public Class frmCYVOVOCommand
 
     Public Sub New()
         Text = gc_commandCat
+        mnuWizards.Items.Add("Import Google KML data", Nothing, Sub() Call New ImportFromGoogleWizard().Show())
         FormBorderStyle = FormBorderStyle.FixedToolWindow
         ClientSize = New Size(160, 32)
         Controls.Add(btnDropDown)
