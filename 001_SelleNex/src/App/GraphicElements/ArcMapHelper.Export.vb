@@ -9,8 +9,9 @@ Namespace App.GraphicElements
 Partial Module ArcMapHelper
 
     ''' <summary>
-    ''' True when data in the one reference needs no geographic transformation to the other: both
-    ''' rest on the same geographic coordinate system. Unknown references rest on none.
+    ''' True when data in the one reference needs no geographic transformation to the other. The
+    ''' host here knows geographic systems only, so that is the same system; an unknown reference
+    ''' matches none.
     ''' </summary>
     Public Function ProjectionsEqual(ByVal source As ISpatialReference2, ByVal target As ISpatialReference2) As Boolean
         If TypeOf source Is IUnknownCoordinateSystem OrElse TypeOf target Is IUnknownCoordinateSystem Then Return False
