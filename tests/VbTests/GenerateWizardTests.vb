@@ -13,6 +13,7 @@ Imports ESRI.ArcGIS.Geometry
 ''' names are hidden strings, so the text files are written with the same lookups.
 ''' </summary>
 Public Class GenerateWizardTests
+    Implements IDisposable
 
     Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "gen" & Guid.NewGuid().ToString("N"))).FullName
     Private ReadOnly map As New MapClass()
@@ -21,6 +22,10 @@ Public Class GenerateWizardTests
 
     Public Sub New()
         SharedState.MxApplication = New ApplicationClass(map, New EditorClass())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(folder, True)
     End Sub
 
     ''' <summary>Notes and closes the modal form on top.</summary>
