@@ -17,6 +17,7 @@ Public Class frmCYVOVOCommand
         FormBorderStyle = FormBorderStyle.FixedToolWindow
         ClientSize = New Size(160, 32)
         Controls.Add(btnDropDown)
+        mnuWizards.Items.Add("Convert Textfile to Feature Class", Nothing, Sub() Call New GenerateWizard().Show())
         mnuWizards.Items.Add(App.GraphicElements.StringTable.VMsg(281671), Nothing, AddressOf mnuExportToGoogle_Click)
     End Sub
 
