@@ -40,12 +40,13 @@ Public Class Wizard
     End Sub
 
     ''' <summary>
-    ''' Keeps the buttons along the bottom edge, Help on the left and the others on the right,
-    ''' whatever size the control is given or scaled to.
+    ''' Keeps the buttons along the bottom edge, Help on the left and the others on the right, and
+    ''' the help panel above them, whatever size the control is given or scaled to.
     ''' </summary>
     Protected Overrides Sub OnLayout(ByVal e As LayoutEventArgs)
         MyBase.OnLayout(e)
         Dim y As Integer = ClientSize.Height - btnNext.Height - 5
+        pnlHelp.Height = y - 5 - pnlHelp.Top
         btnHelp.Location = New Point(5, y)
         Dim x As Integer = ClientSize.Width
         For Each btn As Button In {btnCancel, btnFinish, btnNext, btnBack}
@@ -88,10 +89,22 @@ Public Class Wizard
         End Get
     End Property
 
+    ''' <summary>
+    ''' Shows the page in front of the help panel (the buttons stay in front of it), wide enough for
+    ''' its controls: a page whose controls reach past the panel (a grid with a help box of its
+    ''' own) covers it.
+    ''' </summary>
     Private Sub ShowPage(ByVal page As WizardPage)
         m_CurrentPage = page
         For Each p As WizardPage In m_Pages
             p.Visible = p Is page
+        Next
+        page.BringToFront()
+        For Each c As Control In page.Controls
+            page.Width = Math.Max(page.Width, c.Right)
+        Next
+        For Each btn As Button In {btnHelp, btnBack, btnNext, btnFinish, btnCancel}
+            btn.BringToFront()
         Next
         labDescription.Text = page.HelpText
         UpdateButtons()

@@ -13,10 +13,10 @@ Public Class frmCYVOVOCommand
 
     Public Sub New()
         Text = gc_commandCat
-        mnuWizards.Items.Add("Import Google KML data", Nothing, Sub() Call New ImportFromGoogleWizard().Show())
         FormBorderStyle = FormBorderStyle.FixedToolWindow
         ClientSize = New Size(160, 32)
         Controls.Add(btnDropDown)
+        mnuWizards.Items.Add("Import Google KML data", Nothing, Sub() Call New ImportFromGoogleWizard().Show())
         mnuWizards.Items.Add("Convert Textfile to Feature Class", Nothing, Sub() Call New GenerateWizard().Show())
         mnuWizards.Items.Add(App.GraphicElements.StringTable.VMsg(281671), Nothing, AddressOf mnuExportToGoogle_Click)
     End Sub
