@@ -1,6 +1,6 @@
 // Stand-in for the host's spatial references (ESRI.ArcGIS.Geometry): a reference is the WGS84
 // geographic coordinate system (factory code 4326) or an unknown coordinate system; the
-// factory creates WGS84. Two references are equal when they are the same system. Types are
+// factory creates WGS84, or reads a .prj file. Two references are equal when they are the same system. Types are
 // partial so that each part of the stand-in adds the members its callers use.
 namespace ESRI.ArcGIS.Geometry
 {
@@ -54,6 +54,7 @@ namespace ESRI.ArcGIS.Geometry
     public partial interface ISpatialReferenceFactory
     {
         IGeographicCoordinateSystem CreateGeographicCoordinateSystem(int gcsType);
+        ISpatialReference CreateESRISpatialReferenceFromPRJFile(string prjFile);
     }
 
     public partial class SpatialReferenceEnvironmentClass : ISpatialReferenceFactory
@@ -64,6 +65,9 @@ namespace ESRI.ArcGIS.Geometry
                 throw new System.NotSupportedException("The stand-in knows only WGS84 (4326), not " + gcsType);
             return new GeographicCoordinateSystemClass();
         }
+
+        /// <summary>The reference a .prj file names, read as a shapefile's .prj is.</summary>
+        public ISpatialReference CreateESRISpatialReferenceFromPRJFile(string prjFile) => FromPrj(System.IO.File.ReadAllText(prjFile));
 
         /// <summary>The same system: both unknown, or the same factory code.</summary>
         internal static bool AreEqual(ISpatialReference a, ISpatialReference b) =>
