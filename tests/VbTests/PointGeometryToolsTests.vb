@@ -102,19 +102,7 @@ Public Class PointGeometryToolsTests
     Public Sub FewerThanTwoPointsGiveNothingAndTheFunctionsMessage()
         Dim folder = PointFile({New Double() {5, 5, 0}})
         Dim titles As New List(Of String)
-        Dim onIdle As EventHandler =
-            Sub(s, e)
-                For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible).ToList()
-                    titles.Add(f.Text)
-                    f.Close()
-                Next
-            End Sub
-        AddHandler Application.Idle, onIdle
-        Try
-            Assert.Null(PointGeometryTools.ETC_ConnectLinearPoints(Open(folder, "pts"), IO.Path.Combine(folder, "lines.shp"), 10))
-        Finally
-            RemoveHandler Application.Idle, onIdle
-        End Try
+        Assert.Null(ClosingDialogs(Function() PointGeometryTools.ETC_ConnectLinearPoints(Open(folder, "pts"), IO.Path.Combine(folder, "lines.shp"), 10), titles))
         Assert.Equal({"s64521"}, titles)
         Assert.False(IO.File.Exists(IO.Path.Combine(folder, "lines.shp")))
     End Sub

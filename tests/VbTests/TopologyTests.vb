@@ -70,22 +70,6 @@ Public Class TopologyTests
         Return polys
     End Function
 
-    ''' <summary>Runs act and closes each message box it opens; gives act's result.</summary>
-    Private Shared Function ClosingDialogs(ByVal act As Func(Of Integer)) As Integer
-        Dim onIdle As EventHandler =
-            Sub(s, e)
-                For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible).ToList()
-                    f.Close()
-                Next
-            End Sub
-        AddHandler Application.Idle, onIdle
-        Try
-            Return act()
-        Finally
-            RemoveHandler Application.Idle, onIdle
-        End Try
-    End Function
-
     <Fact>
     Public Sub TwoSquaresSharingASideGiveTwoPolygons()
         Dim outFile = IO.Path.GetTempFileName()
