@@ -115,6 +115,17 @@ Public Class GenerateWizardTests
     End Sub
 
     <Fact>
+    Public Sub AWholeNumberColumnTakesTheTypedWidth()
+        Dim w = Fill(TextFile(66437, {"X", "Y", "N"}, {"1.5", "2.5", "5"}, {"3.5", "4.5", "12000"}), 16461, True)
+        w.FieldGrid(2, 2).Value = "8"
+        Finish(w)
+        Dim fc = ReadBack("out")
+        Dim features = fc.Search(Nothing, False)
+        features.NextFeature()
+        Assert.Equal(12000, CInt(features.NextFeature().Value(fc.FindField("N"))))
+    End Sub
+
+    <Fact>
     Public Sub FinishWithASourceWithoutDataGivesTheWizardsFailureMessage()
         Dim w = Fill(TextFile(66437, {"X", "Y"}), 16461, False)
         Finish(w)

@@ -135,6 +135,16 @@ Public Class ImportWizardTests
     End Sub
 
     <Fact>
+    Public Sub AFileGeodatabaseGivesEachClassOfTheSameNameTheFirstFreeName()
+        Dim ws = NewWorkspace("out.gdb")
+        RunWizard(WriteKml("two.kml", "<s120262><name>A</name><Point><coordinates>8,47</coordinates></Point></s120262>" &
+            "<s120262><name>R</name><LineString><coordinates>7,46 7.1,46.1</coordinates></LineString></s120262>"), ws, True)
+        Assert.Single(Shapefile.ReadAllFeatures(Path.Combine(ws, "sites.shp")))
+        Assert.Single(Shapefile.ReadAllFeatures(Path.Combine(ws, "sites1.shp")))
+        Assert.Equal(2, map.LayerCount)
+    End Sub
+
+    <Fact>
     Public Sub WithoutAnInputFileFinishStaysOffAndTheLoaderRefusesAnEmptyPath()
         Dim wizard = RunWizard(Nothing, NewWorkspace("ws"), False)
         Assert.Equal(String.Empty, wizard.txtIn.Text)

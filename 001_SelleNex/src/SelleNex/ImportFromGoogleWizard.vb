@@ -995,20 +995,18 @@ Public Class ImportFromGoogleWizard
                 Dim gdbFactoryType As Type = GetType(ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory)
                 Dim gdbFactory As Object = Activator.CreateInstance(gdbFactoryType)
                 pWorkspaceFactory = CType(gdbFactory, IWorkspaceFactory)
+                pFeatureWorkspace = CType(pWorkspaceFactory.OpenFromFile(sdePath, 0), IFeatureWorkspace)
                 theFCname = dataClass
-                testfile = sdePath & "\" & dataClass & ".gdb"
-                nameExists = FileHelper.FolderExists(testfile)
+                nameExists = CType(pFeatureWorkspace, IWorkspace2).NameExists(esriDatasetType.esriDTFeatureClass, dataClass)
 
                 If nameExists Then
                     Dim fileNamber As Integer = 0
                     Do While nameExists
                         fileNamber += 1
                         theFCname = dataClass & fileNamber
-                        testfile = sdePath & "\" & theFCname & ".gdb"
-                        nameExists = FileHelper.FolderExists(testfile)
+                        nameExists = CType(pFeatureWorkspace, IWorkspace2).NameExists(esriDatasetType.esriDTFeatureClass, theFCname)
                     Loop
                 End If
-                pFeatureWorkspace = CType(pWorkspaceFactory.OpenFromFile(sdePath, 0), IFeatureWorkspace)
             End If
 
             Dim outfields As IFields = New Fields()

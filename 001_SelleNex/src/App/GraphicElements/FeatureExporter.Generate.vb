@@ -73,8 +73,8 @@ Partial Module FeatureExporter
                     pFieldEdit.Name = pKey
                     pFieldEdit.Type = TextFieldType(pFormat(0))
                     pFieldEdit.Length = If(IsNumeric(pFormat(1)), CInt(pFormat(1)), 0)
+                    If pFieldEdit.Type <> esriFieldType.esriFieldTypeString Then pFieldEdit.Precision = pFieldEdit.Length
                     If pFieldEdit.Type = esriFieldType.esriFieldTypeDouble OrElse pFieldEdit.Type = esriFieldType.esriFieldTypeSingle Then
-                        pFieldEdit.Precision = pFieldEdit.Length
                         pFieldEdit.Scale = If(pFormat.Length > 2 AndAlso IsNumeric(pFormat(2)), CInt(pFormat(2)), 0)
                     End If
                     pFields.AddField(pFieldEdit)
