@@ -18,6 +18,11 @@ Public Class DataClassTests
         Assert.Equal(New String() {"a", "b", "c", "d", "e"}, order.ToArray())
         Assert.ThrowsAny(Of Exception)(Sub() heap.RemoveMin())
         Assert.ThrowsAny(Of Exception)(Function() heap.MinKey)
+
+        ' A heap made with no slots grows on its first insert.
+        Dim empty As New MinHeap(Of String)(0)
+        empty.Insert(1.0, "x")
+        Assert.Equal("x", empty.Min)
     End Sub
 
     <Fact>
@@ -43,6 +48,10 @@ Public Class DataClassTests
         Assert.Equal(90.0, margin.LowerLeftX)
         Assert.Equal(190.0, margin.LowerLeftY)
         Assert.Equal(210.0, margin.UpperRightX)
+
+        ' No envelope or no cell size: no grid, and the caller is told.
+        Assert.ThrowsAny(Of Exception)(Function() New clsGridParams(Nothing, 10))
+        Assert.ThrowsAny(Of Exception)(Function() New clsGridParams(env, 0))
     End Sub
 
     <Fact>

@@ -72,6 +72,10 @@ Public Class GeoprocessingTests
         For i = 0 To messages.Count - 1
             Assert.Equal(esriGPMessageType.esriGPMessageTypeEmpty, messages.GetMessage(i).Type)
         Next
+        ' The derived output's schema gets the mark field; the choice keeps its value.
+        Assert.Equal(StringTable.GetString(212226), CType(params.Element(2), IGPParameter).Value.GetAsText())
+        Dim output = New GPUtilitiesClass().DecodeDETable(CType(params.Element(3), IGPParameter).Value)
+        Assert.NotEqual(-1, output.Fields.FindField("NAME" & StringTable.GetString(212231)))
     End Sub
 
     <Fact>

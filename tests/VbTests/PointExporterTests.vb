@@ -99,6 +99,15 @@ Public Class PointExporterTests
     End Sub
 
     <Fact>
+    Public Sub AHeightThatIsNoNumberStopsTheExportAndLeavesTheFileClosed()
+        Dim path As String = IO.Path.Combine(folder, "text.shp")
+        Shapefile.WriteAllFeatures({CType(New Nts.Feature(New Point(1, 2), New Nts.AttributesTable From {{"T", "high"}}), Nts.IFeature)}, path)
+        Dim text As String = Nothing
+        Assert.Equal(-99, Export(FeatureClass.Open(path), "T", 0, 100, text))
+        Assert.Equal("1 2 1 2", text)
+    End Sub
+
+    <Fact>
     Public Sub ThePointFileBuildsATin()
         Dim points = Shp("points", New Point(New CoordinateZ(0, 0, 1)), New Point(New CoordinateZ(4, 0, 2)),
                          New Point(New CoordinateZ(4, 4, 3)), New Point(New CoordinateZ(0, 4, 4)), New Point(New CoordinateZ(2, 2, 5)))

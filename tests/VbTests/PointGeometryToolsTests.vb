@@ -57,6 +57,14 @@ Public Class PointGeometryToolsTests
     End Sub
 
     <Fact>
+    Public Sub PointsInOneRowGiveOneLine()
+        ' All on y = 0, so the extent has no height: the gap is not clamped to that 0.
+        Dim folder = PointFile(Enumerable.Range(0, 5).Select(Function(i) New Double() {i * 10, 0, 0}))
+        Assert.NotNull(PointGeometryTools.ETC_ConnectLinearPoints(Open(folder, "pts"), IO.Path.Combine(folder, "lines.shp"), 15))
+        Assert.Equal({"0 0,10 0,20 0,30 0,40 0|40"}, Rows(Open(folder, "lines"), 64617).Select(Function(l) String.Join(",", l.Split("|"c)(0).Split(","c).OrderBy(Function(p) CDbl(p.Split(" "c)(0)))) & "|" & l.Split("|"c)(1)))
+    End Sub
+
+    <Fact>
     Public Sub EachPointIsJoinedToItsClosestPointWithinTheCutOff()
         ' (0,0) and (2,0) are each other's closest; (7,0) is closest to (2,0); (50,0) lies beyond the cut-off.
         Dim folder = PointFile({New Double() {0, 0, 0}, New Double() {2, 0, 0}, New Double() {7, 0, 0}, New Double() {50, 0, 0}})

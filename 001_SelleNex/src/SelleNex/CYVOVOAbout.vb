@@ -159,6 +159,7 @@ Public NotInheritable Class CYVOVOAbout
                 .Top = iTop
             End If
             .ShowDialog()
+            .Dispose()
         End With
 
     End Sub

@@ -129,6 +129,7 @@ Public NotInheritable Class CYVOVOAlternative
             If Not frmCheck Is Nothing And Not frmCheck.Disposing Then
                 ' ShowDialog is modal, so OnClick returns only after the dialog closes.
                 frmCheck.ShowDialog()
+                frmCheck.Dispose()
             End If
         Catch ex As System.Exception
             ' Any failure, including a null editor from gf_AccessEditor, ends here with a message

@@ -98,6 +98,7 @@ Namespace SelleNex
 				' The dialog is modal, so the command does not return until the log dialog is
 				' closed.
 				bts.ShowDialog()
+				bts.Dispose()
 			End If
 		End Sub
 

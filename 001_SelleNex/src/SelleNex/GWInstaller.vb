@@ -58,8 +58,10 @@ Namespace SelleNex
 		' different middle segment.
 		Dim Arguments As String = StringTable.aju(238482) & version & StringTable.aju(238511) & codebase & StringTable.aju(70746)
 
-		' Process.Start does not wait, so Install can return while the tool is still running.
-		Dim aa As Process = Process.Start(MapApp, Arguments)
+		' Install returns once the tool has run.
+		Using aa As Process = Process.Start(MapApp, Arguments)
+			aa.WaitForExit()
+		End Using
 	End Sub
 
 	Public Overrides Sub Uninstall(ByVal savedState As System.Collections.IDictionary)
@@ -79,7 +81,10 @@ Namespace SelleNex
 		' Uses the same assembly path as Install so the tool removes the entry that Install added.
 		Dim Arguments As String = StringTable.aju(238482) & version & StringTable.aju(238522) & codebase & StringTable.aju(70746)
 
-		Dim aa As Process = Process.Start(MapApp, Arguments)
+		' The tool must finish before the installer removes this assembly.
+		Using aa As Process = Process.Start(MapApp, Arguments)
+			aa.WaitForExit()
+		End Using
 	End Sub
 
 End Class

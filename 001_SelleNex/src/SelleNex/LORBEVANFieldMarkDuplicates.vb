@@ -245,8 +245,10 @@ Public Class LORBEVANFieldMarkDuplicates
                     End If
 
                 ElseIf j = 1 Then
-                    ' Runs only when index 0 produced a clone and an output field name is set.
+                    ' Runs only when index 0 produced a clone and a field is chosen; the new
+                    ' field's name starts with the chosen field's name.
                     ' Both sides of And are always evaluated, and both are safe when empty.
+                    sFieldNameTmp = m_pInputParam.GetAsText
                     If Not pTempValue Is Nothing And sFieldNameTmp <> String.Empty Then
                         pTable = m_gpUtilities3.DecodeDETable(CType(pTempValue, IGPValue))
                         sName = m_pInputParam.GetAsText
@@ -264,9 +266,8 @@ Public Class LORBEVANFieldMarkDuplicates
 
                         End If
 
-                        ' The clone with the extra field is packed into parameter 2, not into the
-                        ' derived output parameter.
-                        aParam = CType(paramvalues.Element(2), IGPParameter)
+                        ' The clone with the extra field is packed into the derived output parameter.
+                        aParam = CType(paramvalues.Element(3), IGPParameter)
 
                         pTable.Fields = pFields
 

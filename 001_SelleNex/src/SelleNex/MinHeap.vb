@@ -56,11 +56,11 @@ Public Class MinHeap(Of T)
     ' @param key - ranking of this element
     ' @param value - the object to add to the datastructure
     Public Sub Insert(ByVal key As Double, ByVal value As T)
-        ' Doubling keeps growth cheap over many inserts; 64 slots become 128. Both arrays grow
-        ' together to stay parallel.
+        ' Doubling keeps growth cheap over many inserts; 64 slots become 128, and none become
+        ' one. Both arrays grow together to stay parallel.
         If Size >= Capacity Then
             ' We need to allocate more memory and increase capacity
-            Capacity *= 2
+            Capacity = Math.Max(Capacity * 2, 1)
             Dim c = New T(Capacity - 1) {}
             Array.Copy(_c, c, _c.Length)
             _c = c

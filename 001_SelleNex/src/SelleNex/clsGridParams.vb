@@ -20,9 +20,8 @@ Public Class clsGridParams
     ''' With bAdd, the grid gets a margin of one cell on every side.
     ''' </summary>
     Public Sub New(ByVal pEnv As IEnvelope, ByVal dCellSize As Double, Optional ByVal bAdd As Boolean = False)
-        ' Any exception is swallowed. A Nothing envelope leaves every field except the cell size
-        ' at 0. A zero cell size makes the division infinite, CInt then throws, and width, height
-        ' and the upper-right corner stay 0.
+        ' Any exception reaches the caller: a Nothing envelope, or a zero cell size, which makes
+        ' the division infinite, so that CInt throws.
         Try
             Dim dWidth As Double
             Dim dHeight As Double
@@ -49,6 +48,7 @@ Public Class clsGridParams
             _upperRightX = _lowerLeftX + _width * _cellsize
             _upperRightY = _lowerLeftY + _height * _cellsize
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

@@ -736,7 +736,7 @@ Public Class clsTopology
         btBone = New List(Of clsTopPnt)
         loopBack = False
         activeInnerBoundaries = 0
-        progressNotifier = False
+        progressNotifier = Not (frmProg Is Nothing)
         Try
             Dim idx As Integer
             Dim cEdge, outerEdge As clsTopEdge

@@ -83,8 +83,7 @@ Public Module runTIN
                 myProgress.Close()
                 myProgress.Dispose()
             End If
-            ' CleanUp runs only on the normal path after the progress window is closed. An
-            ' exception jumps straight to the Catch and does not reach it.
+            ' CleanUp runs after the progress window is closed; on an exception the Catch does both.
             rv = clsTheTin.CleanUp()
             ' Forces a full collection, so objects released by CleanUp are reclaimed before
             ' control returns to the host.
@@ -93,6 +92,11 @@ Public Module runTIN
         Catch ex As Exception
             Dim sErr As String = ex.Message
             Dim cap As String = STR_CREATEESRITINERR
+            If Not myProgress Is Nothing Then
+                myProgress.Close()
+                myProgress.Dispose()
+            End If
+            If Not clsTheTin Is Nothing Then rv = clsTheTin.CleanUp()
             DialogHelper.ErrHandler(sErr, cap, False)
             tiCreateESRITin = RET_ERR_SPECIFYERR
         End Try
@@ -164,7 +168,7 @@ Public Module runTIN
                 tiEr = clsTheTin.WriteTIN2ZT(triFileName, myProgress)
             Else
                 ' A failed read shows no dialog. The caller only sees RET_ERR_SPECIFYERR.
-                Return RET_ERR_SPECIFYERR
+                tiEr = RET_ERR_SPECIFYERR
             End If
             If bP = True Then
                 myProgress.Close()
@@ -326,7 +330,7 @@ Public Module runTIN
             tiCreateThiessen = tiEr
         Catch ex As Exception
             Dim sErr As String = ex.Message
-            Dim cap As String = STR_CONCAVETITLE
+            Dim cap As String = STR_THIETITLE
             DialogHelper.ErrHandler(sErr, cap, False)
             tiCreateThiessen = RET_ERR_SPECIFYERR
         End Try
@@ -542,7 +546,7 @@ Public Module runTIN
                 tiCleanPolygonGaps = tiEr
             Catch ex As Exception
                 Dim sErr As String = ex.Message
-                Dim cap As String = STR_AGGREGATEPOLY
+                Dim cap As String = STR_CLEAN_POLYGON_GAPS
                 DialogHelper.ErrHandler(sErr, cap, False)
                 tiCleanPolygonGaps = RET_ERR_SPECIFYERR
             End Try
@@ -707,7 +711,7 @@ Public Module runTIN
             If rv1 = True Then
                 tiEr = clsTheTin.wNodes(outFileName, bPolys, bPeaksSinks, myProgress)
             Else
-                Return RET_ERR_SPECIFYERR
+                tiEr = RET_ERR_SPECIFYERR
             End If
             If bP = True Then
                 myProgress.Close()
@@ -748,7 +752,7 @@ Public Module runTIN
             If tiEr < 0 Then
                 tiEr = clsTheTin.wNodes(outFileName, bPolys, bPeaksSinks, myProgress)
             Else
-                Return RET_ERR_SPECIFYERR
+                tiEr = RET_ERR_SPECIFYERR
             End If
             If bP = True Then
                 myProgress.Close()
@@ -792,7 +796,7 @@ Public Module runTIN
             If rv1 = True Then
                 tiEr = clsTheTin.wNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
             Else
-                Return RET_ERR_SPECIFYERR
+                tiEr = RET_ERR_SPECIFYERR
             End If
             If bP = True Then
                 myProgress.Close()
@@ -833,7 +837,7 @@ Public Module runTIN
             If tiEr < 0 Then
                 tiEr = clsTheTin.wNodes(outFileName, bPeaksSinks, bNoFlat, myProgress)
             Else
-                Return RET_ERR_SPECIFYERR
+                tiEr = RET_ERR_SPECIFYERR
             End If
             If bP = True Then
                 myProgress.Close()
@@ -875,7 +879,7 @@ Public Module runTIN
                 ' sOption is passed to writeLines exactly as the caller gave it.
                 tiEr = clsTheTin.wEdges(outFileName, sOption, myProgress)
             Else
-                Return RET_ERR_SPECIFYERR
+                tiEr = RET_ERR_SPECIFYERR
             End If
             If bP = True Then
                 myProgress.Close()
@@ -917,7 +921,7 @@ Public Module runTIN
                 sOption = STR_ARCSOUTFLAG
                 tiEr = clsTheTin.wEdges(outFileName, sOption, myProgress)
             Else
-                Return RET_ERR_SPECIFYERR
+                tiEr = RET_ERR_SPECIFYERR
             End If
             If bP = True Then
                 myProgress.Close()

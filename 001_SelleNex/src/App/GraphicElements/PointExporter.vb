@@ -451,7 +451,8 @@ Module PointExporter
             ETM_WritePointCoords = -99
         Finally
             ' Finally also runs on the early Exit Function paths, so the cursor and progress
-            ' dialog are released in every case.
+            ' dialog are released, and the file closed, in every case.
+            If binWriter IsNot Nothing Then binWriter.Close()
             ArcMapHelper.FreeComObject(pFeatCur)
             bCont = ProgressDialogs.DestroyProgressDialog(pProgDlg, pStepPro, dTrackCancel)
         End Try

@@ -70,14 +70,14 @@ Partial Module PointGeometryTools
             dHeight = oEnvActivePart1.Height
             ' Takes the smaller side of the layer extent. For a 500 x 200 extent and a dMaxGap of
             ' 300, the gap becomes 200. If every point shares one X or one Y, that side is 0 and
-            ' the gap is clamped to 0.
+            ' the gap is not clamped.
             If dHeight > dWidth Then
                 dEnvActivePartWidth1 = dWidth
             Else
                 dEnvActivePartWidth1 = dHeight
             End If
             ' the gap should not be larger than the smallest dimension of the layer extent
-            If dMaxGap > dEnvActivePartWidth1 Then
+            If dEnvActivePartWidth1 > 0 AndAlso dMaxGap > dEnvActivePartWidth1 Then
                 dMaxGap = dEnvActivePartWidth1
             End If
 
@@ -289,8 +289,11 @@ Partial Module PointGeometryTools
                 If bAddDuplicates = True Then
                     ' Insert the reverse polyline
                     oLine.ReverseOrientation()
-                    ' A new insert cursor and buffer replace the first ones. Only these second
-                    ' objects are released in Finally.
+                    ' The first insert cursor is flushed and released with its buffer; a new
+                    ' cursor and buffer replace them and are released in Finally.
+                    oInsertCursor.Flush()
+                    ArcMapHelper.ReleaseVariant(oInsertCursor)
+                    ArcMapHelper.ReleaseVariant(oOutBuffer)
                     oInsertCursor = oOutFC.Insert(True)
                     oOutBuffer = oOutFC.CreateFeatureBuffer
 
