@@ -60,10 +60,8 @@ namespace SelleNex
                 {
                     if (bUseProgress)
                     {
-                        // Progress is polled only when the written-node count is a multiple of
-                        // divVL; because nodes counts writes, not vertices visited, the check may
-                        // fire repeatedly or rarely depending on how many nodes qualify.
-                        if (nodes % divVL == 0)
+                        // Progress is polled every divVL vertices visited.
+                        if (nIndex % divVL == 0)
                         {
                             // -- did the user request that we stop working?
                             if (frmProg.cancelPressed)
@@ -79,7 +77,7 @@ namespace SelleNex
                                 return ret;
                             }
 
-                            frmProg.updateProgress("", "", nodes);
+                            frmProg.updateProgress("", "", nIndex);
                         }
                     }
 
@@ -215,13 +213,13 @@ namespace SelleNex
                     {
                         if (bType)
                         {
-                            if (bNoneLower)
+                            if (bNoneHigher)
                             {
                                 // eType 1 is a high point (nothing higher), 2 a low point; with
                                 // bType false eType stays 0 for every record.
                                 eType = 1;
                             }
-                            else if (bNoneHigher)
+                            else if (bNoneLower)
                             {
                                 eType = 2;
                             }
@@ -251,6 +249,10 @@ namespace SelleNex
                 endApp = false;
                 env_ET_WriteLogEntry(ref argmsg, ref @string, ref endApp);
                 ret = 1000099;
+            }
+            finally
+            {
+                bOut.Close();
             }
 
             return ret;
@@ -398,6 +400,10 @@ namespace SelleNex
                 tCommon.logDel env_ET_WriteLogEntry = tCommon.ET_WriteLogEntry;
                 env_ET_WriteLogEntry(ref argmsg, ref @string, ref endApp);
                 ret = 1000099;
+            }
+            finally
+            {
+                bOut.Close();
             }
 
             return ret;

@@ -112,9 +112,9 @@ namespace CsTests
             Assert.All(all, n => Assert.Equal(0, n.type));
             Assert.Equal(Grid(5, 5).Select(p => (p.x, p.y)).OrderBy(p => p), all.Select(n => (n.x, n.y)).OrderBy(p => p));
 
+            // The peak is type 1 (no neighbour higher), the pit type 2 (no neighbour lower).
             var extremes = Nodes(Build(file), true, true);
-            Assert.Equal(new[] { (1.0, 1.0, 5f), (3.0, 3.0, -5f) }, extremes.Select(n => (n.x, n.y, n.z)).OrderBy(p => p.x));
-            Assert.NotEqual(extremes[0].type, extremes[1].type);
+            Assert.Equal(new[] { (1, 1.0, 1.0, 5f), (2, 3.0, 3.0, -5f) }, extremes.OrderBy(n => n.x));
         }
 
         [Fact]
