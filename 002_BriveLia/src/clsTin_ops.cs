@@ -185,7 +185,6 @@ namespace SelleNex {
                         // through it into the next triangle.
                         case 1:
                             h = h.twinHE.nextHE;
-                            finished = false;
                             break;
                         default:
                             h = h.nextHE;
@@ -586,6 +585,8 @@ namespace SelleNex {
                                 theEdge = theEdge.nextHE;
                                 newPoint = getIntersectingEdge(seedPoints, surfPoint, ref theEdge, ref v0);
                             }
+                            // leaving by neither edge, the path ends in this triangle
+                            tempBool = newPoint == null;
                         }
                     } else {
                         // the path passes through a vertex; visit all of its triangles
@@ -629,6 +630,8 @@ namespace SelleNex {
                             }
 
                             if (theEdge == h0) {
+                                // no triangle around the vertex leads on: the path ends at it
+                                tempBool = !found2;
                                 break;
                             }
                         } while (!(found2 == true));

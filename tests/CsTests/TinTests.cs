@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Threading.Tasks;
 using SelleNex;
 using Xunit;
 
@@ -115,6 +117,56 @@ namespace CsTests
             // The peak is type 1 (no neighbour higher), the pit type 2 (no neighbour lower).
             var extremes = Nodes(Build(file), true, true);
             Assert.Equal(new[] { (1, 1.0, 1.0, 5f), (2, 3.0, 3.0, -5f) }, extremes.OrderBy(n => n.x));
+        }
+
+        // The TIN's own walks, which no public member reaches yet.
+        private static object Walk(clsTin tin, string name, object[] args) =>
+            typeof(clsTin).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(tin, args);
+
+        private static List<clsTriangle> TriangleList(clsTin tin) =>
+            (List<clsTriangle>)typeof(clsTin).GetField("_tList", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(tin);
+
+        [Fact]
+        public void ARepeatedClusterWalkFinishesOnceTheClusterNoLongerGrows()
+        {
+            // Two neighbouring triangles with depth 0 in a TIN of depth 1: the walk from the first
+            // pulls in the second, a second walk over the same two finds nothing new.
+            var tin = Build(PointFile(Grid(4, 4)));
+            var tris = TriangleList(tin);
+            var first = tris.First(t => t.inDA == 1 && t.he.twinHE.triangle.inDA == 1);
+            foreach (var t in tris) t.inDA = 1;
+            first.inDA = 0;
+            first.he.twinHE.triangle.inDA = 0;
+            var h0 = first.he.nextHE;
+            foreach (bool grows in new[] { true, false })
+            {
+                var args = new object[] { h0, true };
+                var border = (List<clsHEdge>)Walk(tin, "getTriCluster", args);
+                Assert.Equal(4, border.Count);
+                Assert.Equal(!grows, (bool)args[1]);
+                foreach (var h in border) h.edgeType = 0;
+            }
+        }
+
+        [Fact]
+        public void AFlowPathWithNoStopEndsWhereItsLineEnds()
+        {
+            // With no element to stop at, the path from (0.5, 1.25) crosses edges up to the vertex
+            // (2, 2) and stops at the last vertex or edge before its line ends: that vertex, or
+            // the edge x = 3.
+            var tin = Build(PointFile(Grid(5, 5, (i, j) => i + j)));
+            var cases = new[] { (end: (x: 2.2, y: 2.1), last: (x: 2.0, y: 2.0)), (end: (x: 3.2, y: 2.6), last: (x: 3.0, y: 2.5)) };
+            foreach (var c in cases)
+            {
+                double x = 0.5, y = 1.25;
+                var at = new object[] { x, y, 0f };
+                object start = Walk(tin, "FindResultSurfaceVertex", at);
+                var args = new object[] { new clsPoint(x, y, 0f), new clsPoint(c.end.x, c.end.y, 0f), start, null };
+                var walk = Task.Run(() => (List<clsPoint>)Walk(tin, "getSurfaceFlowPath", args));
+                Assert.True(walk.Wait(5000));
+                var last = walk.Result.Last();
+                Assert.Equal(c.last, (Math.Round(last.x, 9), Math.Round(last.y, 9)));
+            }
         }
 
         [Fact]
