@@ -418,12 +418,13 @@ namespace SelleNex
                         else
                         {
                             // With only one new crossing, its midpoint alone would place the
-                            // junction on the edge itself. All crossing edges are averaged
+                            // junction on the edge itself, and with none (every crossing a short
+                            // line) there is nothing to average. All crossing edges are averaged
                             // instead. For edges with midpoints (0,0), (4,0) and (2,6), the
                             // junction is (2,2).
-                            if (nProc == 1)
+                            if (nProc <= 1)
                             {
-                                // only one new crossing - center on all the crossing edges 
+                                // at most one new crossing - center on all the crossing edges 
                                 xSum = 0;
                                 ySum = 0;
                                 nProc = 0;
@@ -438,9 +439,8 @@ namespace SelleNex
                                 }
                             }
 
-                            // nProc is never zero here when edges holds at least one item, because
-                            // every edge either adds to the sums or the one-crossing branch
-                            // refills them.
+                            // nProc is never zero here, because edges holds at least one item
+                            // and the branch above refills the sums from all of them.
                             T0 = new clsPoint(xSum / nProc, ySum / nProc, 0f);
                         }
 

@@ -386,7 +386,7 @@ namespace SelleNex
 								t.inDA = 0;
 								t.he.twinHE.edgeType = 2;
 								t.he.nextHE.twinHE.edgeType = 2;
-								t.he.nextHE.nextHE.twinHE.edgeType = 0;
+								t.he.nextHE.nextHE.edgeType = 0;
 							}
 							else if ((t.he.twinHE.triangle.inDA == 0) & (t.he.nextHE.twinHE.triangle.inDA == 1) & (t.he.nextHE.nextHE.twinHE.triangle.inDA == 1))  //2 paths out = simple corner
 							{
