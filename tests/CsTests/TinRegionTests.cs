@@ -223,6 +223,22 @@ namespace CsTests
         }
 
         [Fact]
+        public void CancelledAggregationAndCentreLinesLeaveTheirOutputFileFree()
+        {
+            var tin = new clsTin();
+            Assert.Equal(-1, tin.CreateTin2(Arcs(new double[] { 1, 1, 1, 3, 3, 3, 3, 1, 1, 1 }), 0.001, "arc", "edge", ref _noForm));
+            using (var form = new frmRun())
+            {
+                var f = form;
+                form.cancelPressed = true;
+                Assert.Equal(1000001, tin.wAggregatePolygons(Out, 0.1, ref f));
+                File.Open(Out, FileMode.Open, FileAccess.ReadWrite).Close();
+                Assert.Equal(1000001, tin.wCenterLinesIn(Out, 0, 0, ref f));
+                File.Open(Out, FileMode.Open, FileAccess.ReadWrite).Close();
+            }
+        }
+
+        [Fact]
         public void CreateTin2GivesTheErrorAndCancelCodes()
         {
             var tin = new clsTin();
