@@ -148,4 +148,23 @@ Public Class GenerateWizardTests
         Assert.Equal({"AB" & StringTable.LookupString(67104), "AB" & StringTable.LookupString(67104) & "1"}, names)
     End Sub
 
+    <Fact>
+    Public Sub AClickAfterTheGridIsRefilledWithFewerRowsShowsTheTypeList()
+        Dim w = Fill(TextFile(66437, {"X", "Y", "NAME"}, {"1.5", "2.5", "a"}), 16461, True)
+        Dim cellClick = GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim controlClick = GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic)
+        ' The type list over the last row; picking its type hides it.
+        cellClick.Invoke(w.FieldGrid, {New DataGridViewCellEventArgs(1, 2)})
+        controlClick.Invoke(w.OptionListBox, {EventArgs.Empty})
+        Assert.False(w.OptionListBox.Visible)
+        w.txtSource.Text = TextFile(119758, {"X", "Y"}, {"1.5", "2.5"})
+        For Each i In {1, 2}
+            controlClick.Invoke(w.AttachCheckBox, {EventArgs.Empty})
+        Next
+        Assert.Equal(2, w.FieldGrid.Rows.Count)
+        cellClick.Invoke(w.FieldGrid, {New DataGridViewCellEventArgs(1, 0)})
+        Assert.True(w.OptionListBox.Visible)
+        w.Close()
+    End Sub
+
 End Class

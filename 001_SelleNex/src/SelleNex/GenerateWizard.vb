@@ -174,7 +174,8 @@ Public Class GenerateWizard
             Dim pntDlg As DialogResult = pGenerateOptionFile.ShowDialog()
             Me.Close()
             Me.Finalize()
-        Catch
+        Catch ex As Exception
+            MsgBox(StringTable.LookupString(258247) + ex.Message)
         Finally
             ' Finally also runs when the deletion check exits early.
             Call ArcMapHelper.KillKompelMemory(CObj(pMxdoc))
@@ -263,6 +264,8 @@ Public Class GenerateWizard
             pFG_Column = e.ColumnIndex
             pFG_Row = e.RowIndex
             '-------------------------------------------------------------------
+            pFG_Column_Wert0 = String.Empty
+            pFG_Column_Wert3 = String.Empty
             If FieldGrid(0, pFG_Row).Value IsNot Nothing Then
                 pFG_Column_Wert0 = FieldGrid(0, pFG_Row).Value.ToString
             End If
@@ -433,6 +436,7 @@ Public Class GenerateWizard
         pView.txtPreview.Text = Lib_File6_Preview(txtSource.Text)
 
         Dim pntDlg As DialogResult = pView.ShowDialog()
+        pView.Dispose()
     End Sub
 
     ''' <summary>
@@ -488,6 +492,8 @@ Public Class GenerateWizard
             Lib_File6_Preview = File_Data_2
         Catch
             Lib_File6_Preview = String.Empty
+        Finally
+            If sFile IsNot Nothing Then sFile.Close()
         End Try
 
     End Function
@@ -547,9 +553,9 @@ Public Class GenerateWizard
     Private Function Wizard_LD_Countline(ByVal pPath As String) As String
         Dim L2 As Integer
         Dim sMinfo As FileInfo = New FileInfo(pPath)
+        Dim stringReader As StreamReader = Nothing
         Try
             '------------------------------------------------------------
-            Dim stringReader As StreamReader
             Dim line As String
             Dim oString() As String
 
@@ -647,6 +653,8 @@ Public Class GenerateWizard
             End If
         Catch
             Wizard_LD_Countline = StringTable.LookupString(144104)
+        Finally
+            If stringReader IsNot Nothing Then stringReader.Close()
         End Try
 
     End Function
@@ -657,10 +665,10 @@ Public Class GenerateWizard
     ''' </summary>
     Private Function Wizard_LD_FindAttribute_G(ByVal pPath As String, ByRef pWert As String) As String
         Dim pLD_FileInfo As FileInfo = New FileInfo(pPath)
+        Dim sFile As StreamReader = Nothing
 
         Try
             Dim File_Data_1 As String
-            Dim sFile As StreamReader
 
             If pLD_FileInfo.Exists = True Then
                 sFile = pLD_FileInfo.OpenText ' Check for an existing file
@@ -697,6 +705,8 @@ Public Class GenerateWizard
             Wizard_LD_FindAttribute_G = String.Empty
         Catch
             Wizard_LD_FindAttribute_G = String.Empty
+        Finally
+            If sFile IsNot Nothing Then sFile.Close()
         End Try
     End Function
 
