@@ -169,4 +169,22 @@ Public Class ImportWizardTests
         Assert.Single(dialogs, Function(d) d.Contains(StringTable.GetString(291588)))
     End Sub
 
+    <Fact>
+    Public Sub APlacemarkOfAnUnknownSchemaIsImportedWithTheOthers()
+        Dim ws = NewWorkspace("ws")
+        RunWizard(WriteKml("schema.kml", "<s120262><name>A</name><Point><coordinates>8,47</coordinates></Point>" &
+            "<ExtendedData><SchemaData s120344=""#nowhere""><SimpleData name=""pop"">1</SimpleData></SchemaData></ExtendedData></s120262>" &
+            "<s120262><name>B</name><Point><coordinates>9,47</coordinates></Point></s120262>"), ws, True)
+        Assert.Equal({"A", "B"}, Shapefile.ReadAllFeatures(Path.Combine(ws, "sites.shp")).Select(Function(f) CStr(f.Attributes(StringTable.GetString(292259)))).ToArray())
+        Assert.Contains(dialogs, Function(d) d.Contains("Process done..."))
+    End Sub
+
+    <Fact>
+    Public Sub AnErrorThatEndsALevelIsReportedAndTheImportIsNotDone()
+        RunWizard(WriteKml("twice.kml", "<Schema name=""S""/><Schema name=""S""/>" &
+            "<s120262><name>A</name><Point><coordinates>8,47</coordinates></Point></s120262>"), NewWorkspace("ws"), True)
+        Assert.DoesNotContain(dialogs, Function(d) d.Contains("Process done..."))
+        Assert.Contains(dialogs, Function(d) d.Contains("Error due to importing"))
+    End Sub
+
 End Class

@@ -197,8 +197,8 @@ Public Class ImportFromGoogleWizard
     End Sub
 
     ''' <summary>
-    ''' Returns False only for a rejected extension or an exception thrown here. Per-placemark
-    ''' failures are reported in message boxes and still return True.
+    ''' Returns False for a rejected extension, an exception thrown here or a level that ended on
+    ''' an error. Per-placemark failures are reported in message boxes and still return True.
     ''' </summary>
     Friend Function LoadKmlSource(ByVal infile As String, ByVal ptmasterFeaturewfile As String, ByVal category As String, ByVal loadResult As Boolean, ByVal m_Map As IMap) As Boolean
 
@@ -271,11 +271,13 @@ Public Class ImportFromGoogleWizard
                     End If
                     fileName = zipList.[Next]()
                 Loop
+                ziptool.CloseArchive()
             Else
                 patharray.Add(infile)
             End If
 
             Dim globalTimer0 As Double = DateAndTime.Timer
+            Dim importOK As Boolean = True
             For Each Xmlfilepath In patharray
 
                 If Xmlfilepath = String.Empty Then
@@ -305,6 +307,7 @@ Public Class ImportFromGoogleWizard
                 ' that child are not visited.
                 Dim rootNode As XmlNode = documentElement.FirstChild
                 Dim returnValue As Boolean = DoProccessChildNodes(rootNode, ptmasterFeaturewfile, category)
+                If Not returnValue Then importOK = False
 
             Next
 
@@ -330,7 +333,7 @@ Public Class ImportFromGoogleWizard
             Debug.Print(StringTable.GetString(282358) & (globalTimer1 - globalTimer0).ToString)
 
 
-            Return True
+            Return importOK
         Catch ex As Exception
             DialogHelper.ShowMessage("Error..." & ex.Message, Me.Name, True)
             Return False
@@ -343,7 +346,7 @@ Public Class ImportFromGoogleWizard
     ''' Walks the direct children of rootNode in document order. The "name" and "Schema" children
     ''' must come before the placemarks that use them, because tableName and kmlSchemaData are read
     ''' as each placemark is reached. Returns False if anything here throws, which abandons the
-    ''' remaining children at this level.
+    ''' remaining children at this level after a message, or if a nested level returned False.
     ''' </summary>
     Private Function DoProccessChildNodes(ByRef rootNode As XmlNode, ByVal infilePath As String, ByVal category As String) As Boolean
         Dim nsmgr As New XmlNamespaceManager(xmlNode_Current_Namespace)
@@ -366,6 +369,8 @@ Public Class ImportFromGoogleWizard
         Dim errorsShapeNonDefinedTypes As Integer = 0
         Dim errorsShapeImMemmory As Integer = 0
         Dim currentClass As Integer = 0
+        Dim pProgressDlg As IProgressDialog2 = Nothing
+        Dim childFailed As Boolean = False
 
         Try
             ' Only direct Placemark children are counted for the progress range; schema-named
@@ -378,7 +383,6 @@ Public Class ImportFromGoogleWizard
 
             Dim pProgressDlgFact As IProgressDialogFactory = New ProgressDialogFactoryClass
             Dim pStepProgressor As IStepProgressor
-            Dim pProgressDlg As IProgressDialog2
             pProgressDlg = CType(pProgressDlgFact.Create(currTrackCancel, 0), IProgressDialog2)
             Dim caption As String = "Data importing"
             With pProgressDlg
@@ -448,6 +452,7 @@ Public Class ImportFromGoogleWizard
                     If Not nzFlag And progressCounter > 100 Then
                     Else
                         Dim childResult As Boolean = DoProccessChildNodes(currNode, infilePath, category)
+                        If Not childResult Then childFailed = True
                     End If
 
                 ElseIf currNode.Name = StringTable.GetString(120262) Or kmlSchemaIds.Contains(currNode.Name) Then
@@ -559,7 +564,8 @@ Public Class ImportFromGoogleWizard
                             If extendedSchemaData IsNot Nothing Then
                                 ' The attribute value is used as the key exactly as written, so it
                                 ' matches kmlSchemaData only when it equals the stored key, prefix
-                                ' included.
+                                ' included. A placemark whose key matches no stored schema is
+                                ' imported without schema fields.
                                 schemaName = extendedSchemaData.Attributes(StringTable.GetString(120344)).Value
                                 schemaKind = StringTable.GetString(291516)
                                 If kmlSchemaData.ContainsKey(schemaName) Then
@@ -567,6 +573,8 @@ Public Class ImportFromGoogleWizard
                                     If modeValueCollection.Count > 0 Then
                                         extendedDataDic = getSimpleData(modeValueCollection)
                                     End If
+                                Else
+                                    schemaName = String.Empty
                                 End If
                             Else
                                 ' Untyped Data elements: every field gets the type
@@ -701,8 +709,11 @@ Public Class ImportFromGoogleWizard
             pProgressDlg.HideDialog()
 
             ArcMapHelper.ReleaseObject(pProgressDlg)
-            returnValue = True
+            returnValue = Not childFailed
         Catch ex As Exception
+            DialogHelper.ShowMessage("Error..." & ex.Message, Me.Name, True)
+            If pProgressDlg IsNot Nothing Then pProgressDlg.HideDialog()
+            ArcMapHelper.ReleaseObject(pProgressDlg)
             returnValue = False
         End Try
         Return returnValue
@@ -1170,9 +1181,8 @@ Public Class ImportFromGoogleWizard
     End Function
 
     ''' <summary>
-    ''' Adds one column unless a field with that name already exists. Every error is swallowed, so a
-    ''' rejected column is simply absent. Later values for it are skipped because FindField returns
-    ''' -1.
+    ''' Adds one column unless a field with that name already exists. A rejected column is reported
+    ''' and absent. Later values for it are skipped because FindField returns -1.
     ''' </summary>
     Private Sub addFieldToGoogleDB(ByVal MyFeatureClass As IFeatureClass, ByVal nodeName As String, ByVal dataType As String, ByVal valueLength As Integer, ByVal valuePrecision As Integer, ByVal strDefault As String, Optional ByVal defaultDoubleValue As Integer = 0)
         Dim pFld As IField
@@ -1211,7 +1221,8 @@ Public Class ImportFromGoogleWizard
 
             MyFeatureClass.AddField(pFld)
 
-        Catch
+        Catch ex As Exception
+            DialogHelper.ShowMessage(StringTable.GetString(62918) & ex.Message & ArcMapHelper.GetNewLine(), StringTable.GetString(292339), False)
         End Try
 
     End Sub
