@@ -606,6 +606,7 @@ Public Class ExportToGoogleWizard
         startTime = Microsoft.VisualBasic.DateAndTime.Timer
 
         Dim tmpNoExtension As String = String.Empty
+        Dim writer As System.Xml.XmlTextWriter = Nothing
 
         Try
             Dim tmpStr As String
@@ -665,7 +666,7 @@ Public Class ExportToGoogleWizard
 
             ' Opens and overwrites tmpStr. Every element opened here or in the helpers must be
             ' closed in the same nesting.
-            Dim writer As New System.Xml.XmlTextWriter(tmpStr, System.Text.Encoding.UTF8)
+            writer = New System.Xml.XmlTextWriter(tmpStr, System.Text.Encoding.UTF8)
             writer.Formatting = System.Xml.Formatting.Indented
             writer.WriteStartDocument()
 
@@ -912,6 +913,8 @@ Public Class ExportToGoogleWizard
         Finally
             'Reset status bar back to original state
             m_progressDlg.HideDialog()
+            If writer IsNot Nothing Then writer.Close()
+            If tmpNoExtension <> String.Empty AndAlso My.Computer.FileSystem.DirectoryExists(tmpNoExtension) Then My.Computer.FileSystem.DeleteDirectory(tmpNoExtension, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
 
         End Try
 
@@ -1219,7 +1222,7 @@ cleanup:
                 strLabel = labelName & StringTable.VMsg(66581) & foundSym
 
             ElseIf fCSym = StringTable.VMsg(119946) Then
-                If pFeature.Value(labelIndex) Is Nothing Then
+                If pFeature.Value(labelIndex) Is Nothing OrElse IsDBNull(pFeature.Value(labelIndex)) Then
                     getLabelString = String.Empty
                     GoTo ExitSub
                 End If
@@ -1250,7 +1253,7 @@ cleanup:
                         Dim tmpMax As Double = CType(Split(tmpdic2, StringTable.VMsg(63047), -1)(5), Double) 'max
 
                         If bUseNorm = True Then
-                            If pFeature.Value(normField) Is Nothing Then
+                            If pFeature.Value(normField) Is Nothing OrElse IsDBNull(pFeature.Value(normField)) Then
                                 getLabelString = String.Empty
                                 GoTo ExitSub
                             End If
@@ -1262,7 +1265,8 @@ cleanup:
                                 GoTo ExitSub
                             End If
                             Dim tmpVal As Double = swiftFieldValue / normVal
-                            If ikey = 0 Then
+                            ' The header key comes first, so the first class has index 1.
+                            If ikey = 1 Then
                                 If tmpVal <= tmpMax Then
                                     foundSym = fKey
                                     strLabel = labelName & StringTable.VMsg(66581) & foundSym
@@ -1925,10 +1929,12 @@ ExitSub:
                     pLabelValue = curStruct.layerName
                 Else
                     pLabelValue = getLabelString(pUpdateFeature, curStruct.layerName, curStruct.styleDictionary)
-                    Dim currSymVal As String = Split(pLabelValue, StringTable.VMsg(66581), -1)(1)
+                    Dim currSymVal As String = lastSymVal
+                    If pLabelValue <> String.Empty Then currSymVal = Split(pLabelValue, StringTable.VMsg(66581), -1)(1)
 
                     ' A new sub-folder opens whenever the symbol key changes. An empty lastSymVal
-                    ' means none is open yet, so the first change closes nothing.
+                    ' means none is open yet, so the first change closes nothing. A feature
+                    ' without a symbol key stays in the folder that is open.
                     If Not currSymVal = lastSymVal Then
                         If Not lastSymVal = String.Empty Then
                             writer.WriteEndElement()
@@ -1965,8 +1971,8 @@ ExitSub:
             Loop
 
             pStepProg.Hide()
-            ' Closes the last symbol sub-folder, then the layer folder.
-            If Not symChange = StringTable.VMsg(119957) Then
+            ' Closes the last symbol sub-folder, if one was opened, then the layer folder.
+            If Not lastSymVal = String.Empty Then
                 writer.WriteEndElement()
             End If
             writer.WriteEndElement()

@@ -462,9 +462,9 @@ Public Class LORBEVANExportToGoogleEarth
                             ElseIf pFC.ShapeType = esriGeometryType.esriGeometryPolyline Then
                                 Dim cHChg As IGPParameterEdit
                                 cHChg = paramvalues.Element(11)
-                                cHChg.Enabled = False
-                                cHChg = paramvalues.Element(12)
                                 cHChg.Enabled = True
+                                cHChg = paramvalues.Element(12)
+                                cHChg.Enabled = False
                                 cHChg = paramvalues.Element(13)
                                 cHChg.Enabled = True
                                 cHChg = paramvalues.Element(14)
@@ -548,10 +548,6 @@ Public Class LORBEVANExportToGoogleEarth
                             pParam = paramvalues.Element(10)
                             pParam.Enabled = True
 
-                            If m_bHasZ = False Then
-                                pMessages.ReplaceError(CInt(p), 2, "Layer does not contain Z values.  Low transparency option only works with feature classes that contain Z values.")
-                            End If
-
                         ElseIf stext = "obsc_Low_Transparency" Then
                             Dim pParam As IGPParameterEdit
                             pParam = paramvalues.Element(6)
@@ -564,6 +560,10 @@ Public Class LORBEVANExportToGoogleEarth
                             pParam.Enabled = True
                             pParam = paramvalues.Element(10)
                             pParam.Enabled = True
+
+                            If m_bHasZ = False Then
+                                pMessages.ReplaceError(CInt(p), 2, "Layer does not contain Z values.  Low transparency option only works with feature classes that contain Z values.")
+                            End If
                         ElseIf stext = "obsc_Medium_Transparency" Then
                             Dim pParam As IGPParameterEdit
                             pParam = paramvalues.Element(6)
@@ -1067,6 +1067,9 @@ Public Class LORBEVANExportToGoogleEarth
     End Sub
 
     Private Function WriteKMLDocument(ByRef pFC As IFeatureClass, ByVal resultsPath As String, ByRef layerBag As ArcMapHelper.LayerExportOptions, ByVal inIntDecimalPlaces As Integer) As Boolean
+        Dim progressDialog2 As ESRI.ArcGIS.Framework.IProgressDialog2 = Nothing
+        Dim kmlDoc As XmlTextWriter = Nothing
+        Dim shapeFeatCursor As IFeatureCursor = Nothing
         Try
             Dim resultsFileLocation As String = String.Empty
 
@@ -1117,7 +1120,6 @@ Public Class LORBEVANExportToGoogleEarth
             cancelTracker.CheckTime = 10
             Dim progressDialogFact As ESRI.ArcGIS.Framework.IProgressDialogFactory
             progressDialogFact = New ESRI.ArcGIS.Framework.ProgressDialogFactory
-            Dim progressDialog2 As ESRI.ArcGIS.Framework.IProgressDialog2
             progressDialog2 = progressDialogFact.Create(cancelTracker, 0)
 
             Dim title As String
@@ -1132,7 +1134,7 @@ Public Class LORBEVANExportToGoogleEarth
             Dim bContinue As Boolean = True
             ' The constructor creates or replaces the file at kmlPath. Encoding.UTF8 makes the
             ' writer put a byte order mark before the XML declaration.
-            Dim kmlDoc As XmlTextWriter = New XmlTextWriter(kmlPath, System.Text.Encoding.UTF8)
+            kmlDoc = New XmlTextWriter(kmlPath, System.Text.Encoding.UTF8)
 
             ' create new xml 
             kmlDoc.Formatting = System.Xml.Formatting.Indented
@@ -1195,7 +1197,6 @@ Public Class LORBEVANExportToGoogleEarth
             Dim featureCount As Integer = 0
 
             ' iterate through layers features and write them to the document
-            Dim shapeFeatCursor As IFeatureCursor = Nothing
             shapeFeatCursor = pFC.Search(Nothing, False)
             kmlDoc.WriteStartElement("Folder")
             kmlDoc.WriteElementString("name", layerBag.layerName)
@@ -1260,12 +1261,15 @@ Public Class LORBEVANExportToGoogleEarth
                 ' delete temp kml file path folder
                 My.Computer.FileSystem.DeleteDirectory(resultsFileLocation, FileIO.DeleteDirectoryOption.DeleteAllContents)
             End If
-            ' The dialog is hidden only on the success path.
             progressDialog2.HideDialog()
             Return True
         Catch
             ' Any exception returns False, which Execute reports as error 0302.
+            If kmlDoc IsNot Nothing Then kmlDoc.Close()
+            If progressDialog2 IsNot Nothing Then progressDialog2.HideDialog()
             Return False
+        Finally
+            ArcMapHelper.ReleaseObject(shapeFeatCursor)
         End Try
     End Function
 
