@@ -176,11 +176,7 @@ namespace SelleNex
 				{
 					if (frmProg.cancelPressed)
 					{
-						tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-						string Message = "'Aggregate Polygons' process cancelled by user.";
-						string errLoc = "aggregatePolygons";
-						bool logToUser = false;
-						logENTRY(ref Message, ref errLoc, ref logToUser);
+						tCommon.ET_WriteLogEntry("'Aggregate Polygons' process cancelled by user.", "aggregatePolygons", false);
 						// 1000001 is the cancel code. The same block repeats before each later
 						// step.
 						lastErrorReturn = 1000001;
@@ -326,11 +322,7 @@ namespace SelleNex
 				{
 					if (frmProg.cancelPressed)
 					{
-						tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-						string Message = "'Aggregate Polygons' process cancelled by user.";
-						string errLoc = "aggregatePolygons";
-						bool logToUser = false;
-						logENTRY(ref Message, ref errLoc, ref logToUser);
+						tCommon.ET_WriteLogEntry("'Aggregate Polygons' process cancelled by user.", "aggregatePolygons", false);
 						lastErrorReturn = 1000001;
 						return lastErrorReturn;
 					}
@@ -420,11 +412,7 @@ namespace SelleNex
 				{
 					if (frmProg.cancelPressed)
 					{
-						tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-						string Message = "'Aggregate Polygons' process cancelled by user.";
-						string errLoc = "aggregatePolygons";
-						bool logToUser = false;
-						logENTRY(ref Message, ref errLoc, ref logToUser);
+						tCommon.ET_WriteLogEntry("'Aggregate Polygons' process cancelled by user.", "aggregatePolygons", false);
 						lastErrorReturn = 1000001;
 						return lastErrorReturn;
 					}
@@ -621,7 +609,7 @@ namespace SelleNex
 						clsVertex v = null;
 						eC = 0;
 						// With several runs, the first run found to contain no other run's end
-						// vertex (as judged by bd) is chosen, and it is written first. If none
+						// vertex (as judged by insideRing) is chosen, and it is written first. If none
 						// qualifies, the last key visited is used.
 						if (bELXd.Count > 1)
 						{
@@ -636,7 +624,7 @@ namespace SelleNex
 									if (other.Key != lastKey)
 									{
 										bEs = other.Value;
-										if (bd(ref v, ref bEs))
+										if (insideRing(ref v, ref bEs))
 										{
 											startEdgeId = other.Key;
 											found = true;
@@ -703,11 +691,7 @@ namespace SelleNex
 				{
 					if (frmProg.cancelPressed)
 					{
-						tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-						string Message = "'Aggregate Polygons' process cancelled by user.";
-						string errLoc = "aggregatePolygons";
-						bool logToUser = false;
-						logENTRY(ref Message, ref errLoc, ref logToUser);
+						tCommon.ET_WriteLogEntry("'Aggregate Polygons' process cancelled by user.", "aggregatePolygons", false);
 						lastErrorReturn = 1000001;
 						return lastErrorReturn;
 					}
@@ -757,11 +741,7 @@ namespace SelleNex
 			}
 			catch (Exception objException)
 			{
-				tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-				string Message = "aggregatePolygons failed with message: " + objException.Message + tCommon.ET_GetVerString();
-				string errLoc = "aggregatePolygons";
-				bool logToUser = false;
-				bool success = logENTRY(ref Message, ref errLoc, ref logToUser);
+				tCommon.ET_WriteLogEntry("aggregatePolygons failed with message: " + objException.Message + tCommon.ET_GetVerString(), "aggregatePolygons", false);
 				lastErrorReturn = 1000099;
 			}
 			finally

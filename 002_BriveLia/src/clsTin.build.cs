@@ -37,9 +37,7 @@ namespace SelleNex
         /// </summary>
         public int CreateTin(string binFileName, double dFuzzy, ref frmRun frmProg)
         {
-            tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-            string argmsg, section = "CreateTin";
-            bool appendLF = false;
+            string section = "CreateTin";
             try
             {
                 CleanUp();
@@ -59,7 +57,7 @@ namespace SelleNex
                 }
 
                 int count = pts.Count, max = 0, step = 1;
-                tCommon.dz(ref count, ref max, ref step);
+                tCommon.ComputeDecimalScale(ref count, ref max, ref step);
                 if (frmProg != null)
                 {
                     frmProg.initStep("Building the TIN", "", 0, max, step);
@@ -74,8 +72,7 @@ namespace SelleNex
                     {
                         if (frmProg.cancelPressed)
                         {
-                            argmsg = "CreateTin - user stopped processing";
-                            logFunc(ref argmsg, ref section, ref appendLF);
+                            tCommon.ET_WriteLogEntry("CreateTin - user stopped processing", section, false);
                             return 1000001;
                         }
                         frmProg.updateProgress("", "", i);
@@ -91,8 +88,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                argmsg = "Error in CreateTin: " + ex.Message + tCommon.ET_GetVerString();
-                logFunc(ref argmsg, ref section, ref appendLF);
+                tCommon.ET_WriteLogEntry("Error in CreateTin: " + ex.Message + tCommon.ET_GetVerString(), section, false);
                 return 1000099;
             }
         }
@@ -105,13 +101,11 @@ namespace SelleNex
         /// </summary>
         public int WriteTIN2ZT(string outFileName, ref frmRun frmProg)
         {
-            tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-            string argmsg, section = "WriteTIN2ZT";
-            bool appendLF = false;
+            string section = "WriteTIN2ZT";
             try
             {
                 int count = _tList.Count, max = 0, step = 1, n = 0;
-                tCommon.dz(ref count, ref max, ref step);
+                tCommon.ComputeDecimalScale(ref count, ref max, ref step);
                 if (frmProg != null) frmProg.initStep("Writing the triangles", "", 0, max, step);
                 using (var bOut = new BinaryWriter(File.Open(outFileName, FileMode.Create)))
                 {
@@ -121,8 +115,7 @@ namespace SelleNex
                         {
                             if (frmProg.cancelPressed)
                             {
-                                argmsg = "WriteTIN2ZT - user stopped processing";
-                                logFunc(ref argmsg, ref section, ref appendLF);
+                                tCommon.ET_WriteLogEntry("WriteTIN2ZT - user stopped processing", section, false);
                                 return 1000001;
                             }
                             frmProg.updateProgress("", "", i);
@@ -147,8 +140,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                argmsg = "Error in WriteTIN2ZT: " + ex.Message + tCommon.ET_GetVerString();
-                logFunc(ref argmsg, ref section, ref appendLF);
+                tCommon.ET_WriteLogEntry("Error in WriteTIN2ZT: " + ex.Message + tCommon.ET_GetVerString(), section, false);
                 return 1000099;
             }
         }
@@ -343,7 +335,6 @@ namespace SelleNex
         }
 
         // Length of the edge, for the hull test.
-        private double ca(ref clsHEdge he) => he.edgeLength(ref _vList);
 
         /// <summary>The height at (x, y) on the plane of triangle t.</summary>
         private float tinInterpolation(ref clsTriangle t, double x, double y)

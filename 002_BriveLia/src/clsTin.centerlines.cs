@@ -195,11 +195,7 @@ namespace SelleNex
                     // does this before inDA and the edge types are reset.
                     if (frmProg.cancelPressed)
                     {
-                        tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-                        nTmp = "Messages/Hydrography";
-                        string nLog = "Centerlines (in water) Have Been Cancelled !";
-                        bool useDBF = false;
-                        logFunc(ref nLog, ref nTmp, ref useDBF);
+                        tCommon.ET_WriteLogEntry("Centerlines (in water) Have Been Cancelled !", "Messages/Hydrography", false);
                         // A positive return means cancelled or failed. A completed run returns the
                         // line count negated, so zero or less means success.
                         nSegs = 1000001;
@@ -562,11 +558,7 @@ namespace SelleNex
                 {
                     if (frmProg.cancelPressed)
                     {
-                        tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-                        nTmp = "Messages/Hydrography";
-                        string nLog = "Centerlines (in water) Have Been Cancelled !";
-                        bool useDBF = false;
-                        logFunc(ref nLog, ref nTmp, ref useDBF);
+                        tCommon.ET_WriteLogEntry("Centerlines (in water) Have Been Cancelled !", "Messages/Hydrography", false);
                         nSegs = 1000001;
                         return nSegs;
                     }
@@ -720,11 +712,7 @@ namespace SelleNex
                 {
                     if (frmProg.cancelPressed)
                     {
-                        tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-                        nTmp = "Messages/Hydrography";
-                        string nLog = "Centerlines (in water) Have Been Cancelled !";
-                        bool useDBF = false;
-                        logFunc(ref nLog, ref nTmp, ref useDBF);
+                        tCommon.ET_WriteLogEntry("Centerlines (in water) Have Been Cancelled !", "Messages/Hydrography", false);
                         nSegs = 1000001;
                         return nSegs;
                     }
@@ -832,11 +820,7 @@ namespace SelleNex
                 {
                     if (frmProg.cancelPressed)
                     {
-                        tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-                        nTmp = "Messages/Hydrography";
-                        string nLog = "Centerlines (in water) Have Been Cancelled !";
-                        bool useDBF = false;
-                        logFunc(ref nLog, ref nTmp, ref useDBF);
+                        tCommon.ET_WriteLogEntry("Centerlines (in water) Have Been Cancelled !", "Messages/Hydrography", false);
                         nSegs = 1000001;
                         return nSegs;
                     }
@@ -883,11 +867,7 @@ namespace SelleNex
             }
             catch (Exception e)
             {
-                nTmp = "Error: " + e.Message + tCommon.ET_GetVerString();
-                string nLog = "Error in Centerline Detection";
-                bool useDBF = false;
-                tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-                logFunc(ref nTmp, ref nLog, ref useDBF);
+                tCommon.ET_WriteLogEntry("Error: " + e.Message + tCommon.ET_GetVerString(), "Error in Centerline Detection", false);
 
                 // Any exception is logged with its message and the version string, and 1000099 is
                 // returned in place of a count.

@@ -121,11 +121,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-                string Message = "CreateTin2 failed with message: " + ex.Message + tCommon.ET_GetVerString();
-                string errLoc = "CreateTin2";
-                bool logToUser = false;
-                logENTRY(ref Message, ref errLoc, ref logToUser);
+                tCommon.ET_WriteLogEntry("CreateTin2 failed with message: " + ex.Message + tCommon.ET_GetVerString(), "CreateTin2", false);
                 return 1000099;
             }
         }

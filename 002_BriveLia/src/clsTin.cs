@@ -18,9 +18,8 @@ namespace SelleNex
             bool bUseProgress;
             BinaryWriter bOut;
             bool bDone, bWrite, bNoneHigher, bNoneLower;
-            tCommon.logDel env_ET_WriteLogEntry = tCommon.ET_WriteLogEntry;
             clsVertex vTarget;
-            clsVertex vMask = null;
+            clsVertex vNeighbour = null;
             bOut = new BinaryWriter(File.Open(outFileName, FileMode.Create));
             int eType = 0;
             int nodes = 0;
@@ -28,13 +27,8 @@ namespace SelleNex
             bWrite = false;
             bUseProgress = false;
             int nIndex;
-            double dMag;
             clsHEdge heEnd, heRun;
-            Exception errTrap;
             int ret;
-            string @string;
-            string argmsg;
-            bool endApp;
 
             try
             {
@@ -45,16 +39,12 @@ namespace SelleNex
 
                 if (bUseProgress)
                 {
-                    tCommon.dz(ref _dnodes, ref dnodes, ref divVL);
+                    tCommon.ComputeDecimalScale(ref _dnodes, ref dnodes, ref divVL);
                     frmProg.initStep("Checking for nodes", "", 0, dnodes, divVL);
                     frmProg.Show();
                     Application.DoEvents();
                 }
 
-                // The first four vertices are never examined, so the magnitude is taken over Count
-                // - 4; with four or fewer vertices Log10 gets zero or a negative and gives
-                // -Infinity or NaN, which is not used further here.
-                dMag = Math.Floor(Math.Log10(checked(_vList.Count - 4)));
                 // -- traverse the points
                 for (nIndex = 0; nIndex <= checked(_vList.Count - 1); nIndex++)
                 {
@@ -66,10 +56,7 @@ namespace SelleNex
                             // -- did the user request that we stop working?
                             if (frmProg.cancelPressed)
                             {
-                                argmsg = "wNodes - user stopped processing";
-                                @string = "infoMsg";
-                                endApp = false;
-                                env_ET_WriteLogEntry(ref argmsg, ref @string, ref endApp);
+                                ET_WriteLogEntry("wNodes - user stopped processing", "infoMsg", false);
                                 // 1000001 means cancelled and 1000099 means error; success is zero
                                 // or negative, so callers tell outcomes apart by sign and these
                                 // two codes.
@@ -114,23 +101,23 @@ namespace SelleNex
                                 // twinHE.v2 is the far end of the spoke back from the neighbour,
                                 // i.e. this vertex's neighbour along heRun; vertex numbers are
                                 // 1-based, hence the -1.
-                                vMask = _vList[checked(heRun.twinHE.v2 - 1)];
+                                vNeighbour = _vList[checked(heRun.twinHE.v2 - 1)];
 
                                 // With bNoFlat an equal-height neighbour clears both flags, so a
                                 // plateau vertex is never reported as a high or low point.
                                 if (bNoFlat)  // -- a level neighbour rules the node out
                                 {
-                                    if (vMask.z != _zNAN)
+                                    if (vNeighbour.z != _zNAN)
                                     {
-                                        if (vTarget.z > vMask.z)
+                                        if (vTarget.z > vNeighbour.z)
                                         {
                                             bNoneLower = false;
                                         }
-                                        else if (vTarget.z < vMask.z)
+                                        else if (vTarget.z < vNeighbour.z)
                                         {
                                             bNoneHigher = false;
                                         }
-                                        else if (vTarget.z == vMask.z)
+                                        else if (vTarget.z == vNeighbour.z)
                                         {
                                             bNoneLower = false;
                                             bNoneHigher = false;
@@ -147,13 +134,13 @@ namespace SelleNex
                                 }
                                 else // -- level neighbours are ignored
                                 {
-                                    if (vMask.z != _zNAN)
+                                    if (vNeighbour.z != _zNAN)
                                     {
-                                        if (vTarget.z > vMask.z)
+                                        if (vTarget.z > vNeighbour.z)
                                         {
                                             bNoneLower = false;
                                         }
-                                        else if (vTarget.z < vMask.z)
+                                        else if (vTarget.z < vNeighbour.z)
                                         {
                                             bNoneHigher = false;
                                         }
@@ -241,13 +228,9 @@ namespace SelleNex
                 // For example 37 nodes written returns -37; an empty result returns 0.
                 ret = checked(0 - nodes); // -- return the negative node count to signal success
             }
-            catch (Exception errTrap1)
+            catch (Exception errTrap)
             {
-                errTrap = errTrap1;
-                argmsg = "Error in wNodes: " + errTrap.Message + ET_GetVerString();
-                @string = "infoMsg";
-                endApp = false;
-                env_ET_WriteLogEntry(ref argmsg, ref @string, ref endApp);
+                ET_WriteLogEntry("Error in wNodes: " + errTrap.Message + ET_GetVerString(), "infoMsg", false);
                 ret = 1000099;
             }
             finally
@@ -266,15 +249,10 @@ namespace SelleNex
             clsTriangle tRun;
             int edgeTotal = 0;
             bool bUseVTarget, bUseAll;
-            double eMag;
             int edgeType = 0;
             // -- sOption is the user selection for edge types to write to file
             int i;
-            Exception errTrap;
             int ret;
-            string argmsg;
-            string @string;
-            bool endApp;
 
             bUseProgress = false;
             bUseVTarget = false;
@@ -292,10 +270,6 @@ namespace SelleNex
                     frmProg.Show();
                     Application.DoEvents();
                 }
-
-                // As in wNodes, the magnitude is unused and fewer than five triangles give a
-                // non-finite value.
-                eMag = Math.Floor(Math.Log10(checked(_tList.Count - 4)));
 
                 // -- get the edge characteristics
                 if (Operators.CompareString(sOption, "Break (1)", false) == 0)
@@ -323,8 +297,7 @@ namespace SelleNex
                         // index 0 marks an edge not yet written; both half-edges are set to -1
                         // after writing, so a shared edge is written once from whichever in-use
                         // triangle is met first.
-                        bool immediateIf738 = (Operators.CompareString(sOption, "All", false) == 0 | heRun.edgeType == edgeType) & heRun.index == 0;
-                        if (immediateIf738)
+                        if ((Operators.CompareString(sOption, "All", false) == 0 | heRun.edgeType == edgeType) & heRun.index == 0)
                         {
                             // With "All" every record carries the selected edgeType rather than
                             // the edge's own type.
@@ -391,14 +364,9 @@ namespace SelleNex
 
                 ret = checked(0 - edgeTotal); // -- return the negative edge count to signal success
             }
-            catch (Exception errTrap1)
+            catch (Exception errTrap)
             {
-                errTrap = errTrap1;
-                argmsg = "Error in wEdges: " + errTrap.Message + ET_GetVerString();
-                @string = "infoMsg";
-                endApp = false;
-                tCommon.logDel env_ET_WriteLogEntry = tCommon.ET_WriteLogEntry;
-                env_ET_WriteLogEntry(ref argmsg, ref @string, ref endApp);
+                ET_WriteLogEntry("Error in wEdges: " + errTrap.Message + ET_GetVerString(), "infoMsg", false);
                 ret = 1000099;
             }
             finally
@@ -413,10 +381,10 @@ namespace SelleNex
         {
             bool bUseProgress;
             List<clsHEdge> heOutList = new List<clsHEdge>();
-            int getRidOfDupper;
+            int records;
             List<clsEdge> lOutList = new List<clsEdge>();
 
-            getRidOfDupper = 0;
+            records = 0;
             bUseProgress = false;
 
             int j;
@@ -425,27 +393,19 @@ namespace SelleNex
             double dEdgeLength;
             int vConcaveCross;
             int vRun;
-            int index;
             clsHEdge heRef;
-            clsVertex vhConcave;
-            clsHEdge heExecutor;
+            clsHEdge heWalk;
             clsEdge eTEMP;
             bool bInserted;
             bool bBlocked;
             bool bCircuitDone;
             clsHEdge heStartEval;
             clsHEdge heEnd;
-            int thisIsTheI;
             clsEdge eTEMP2;
             bool bInsertedThe3rd;
             clsEdge eTEMP3;
-            clsHEdge heSpool;
+            clsHEdge heExposed;
             int Item;
-            Exception errTrap;
-            tCommon.logDel env_ET_WriteLogEntry = tCommon.ET_WriteLogEntry;
-            string argmsg;
-            string @string;
-            bool endApp;
             int ret;
 
             try
@@ -476,7 +436,7 @@ namespace SelleNex
                 }
 
                 // -- length test for the first step
-                dEdgeLength = ca(ref heRef);
+                dEdgeLength = heRef.edgeLength(ref _vList);
                 // -- add the edge to the list and keep going
                 if (dEdgeLength > dDist)
                 {
@@ -488,18 +448,18 @@ namespace SelleNex
                 //// -- loop around the boundary creating the working list
                 bCompleteLoop = false;
 
-                heExecutor = heRef.twinHE;
+                heWalk = heRef.twinHE;
 
                 while (true)
                 {
                     // -- test for the next outside edge
-                    while (!(heExecutor.triangle.inDA == 0 & heExecutor.twinHE.triangle.inDA > 0))
+                    while (!(heWalk.triangle.inDA == 0 & heWalk.twinHE.triangle.inDA > 0))
                     {
-                        heExecutor = heExecutor.twinHE.nextHE.nextHE;
+                        heWalk = heWalk.twinHE.nextHE.nextHE;
                     }
 
                     // -- match end via vertexnumber
-                    vRun = heExecutor.v2;
+                    vRun = heWalk.v2;
                     if (vRun == vConcaveCross)
                     {
                         // -- sweep is complete
@@ -508,11 +468,11 @@ namespace SelleNex
                     }
 
                     // -- length of the segment for testing
-                    dEdgeLength = ca(ref heExecutor);
+                    dEdgeLength = heWalk.edgeLength(ref _vList);
                     // -- add the edge to the list, longest first, and keep going
                     if (dEdgeLength > dDist)
                     {
-                        eTEMP = new clsEdge(heExecutor.twinHE);
+                        eTEMP = new clsEdge(heWalk.twinHE);
                         eTEMP.edgeLength = dEdgeLength;
                         bInserted = false;
 
@@ -535,17 +495,14 @@ namespace SelleNex
                     }
 
                     // -- step on for the next hedge
-                    heExecutor = heExecutor.twinHE;
+                    heWalk = heWalk.twinHE;
                 }// End of 1st pass loop
 
                 if (bUseProgress)
                 {
                     if (frmProg.cancelPressed)
                     {
-                        argmsg = "wConcaveHull - user stopped processing";
-                        @string = "infoMsg";
-                        endApp = false;
-                        env_ET_WriteLogEntry(ref argmsg, ref @string, ref endApp);
+                        ET_WriteLogEntry("wConcaveHull - user stopped processing", "infoMsg", false);
                         ret = 1000001;
                         return ret;
                     }
@@ -557,9 +514,6 @@ namespace SelleNex
                 {
                     // -- get the largest edge
                     heRef = lOutList[0].hEdge;
-
-                    // -- get the 3rd vertex attached to the triangle on the up edge
-                    thisIsTheI = heRef.nextHE.v2;
 
                     // The apex is the third vertex of the triangle behind the candidate edge;
                     // walking its fan checks that all its triangles are still in use.
@@ -606,11 +560,11 @@ namespace SelleNex
                     heRef.triangle.inDA = 0;
 
                     // -- check the edge in the up direction
-                    heSpool = heRef.nextHE.twinHE;
-                    dEdgeLength = ca(ref heSpool);
+                    heExposed = heRef.nextHE.twinHE;
+                    dEdgeLength = heExposed.edgeLength(ref _vList);
                     if (dEdgeLength > dDist)
                     {
-                        eTEMP2 = new clsEdge(heSpool);
+                        eTEMP2 = new clsEdge(heExposed);
                         eTEMP2.edgeLength = dEdgeLength;
                         bInserted = false;
 
@@ -631,11 +585,11 @@ namespace SelleNex
                     } // conditional based on dDist
 
                     // -- check the edge in the down direction
-                    heSpool = heRef.nextHE.nextHE.twinHE;
-                    dEdgeLength = ca(ref heSpool);
+                    heExposed = heRef.nextHE.nextHE.twinHE;
+                    dEdgeLength = heExposed.edgeLength(ref _vList);
                     if (dEdgeLength > dDist)
                     {
-                        eTEMP3 = new clsEdge(heSpool);
+                        eTEMP3 = new clsEdge(heExposed);
                         eTEMP3.edgeLength = dEdgeLength;
                         bInsertedThe3rd = false;
                         for (j = 0; j <= checked(lOutList.Count - 1); j++)
@@ -658,10 +612,7 @@ namespace SelleNex
                 {
                     if (frmProg.cancelPressed)
                     {
-                        argmsg = "wConcaveHull - user stopped processing";
-                        @string = "infoMsg";
-                        endApp = false;
-                        env_ET_WriteLogEntry(ref argmsg, ref @string, ref endApp);
+                        ET_WriteLogEntry("wConcaveHull - user stopped processing", "infoMsg", false);
                         ret = 1000001;
                         return ret;
                     }
@@ -676,31 +627,30 @@ namespace SelleNex
                 }
                 heOutList.Add(heRef);
 
-                heExecutor = heRef.twinHE;
+                heWalk = heRef.twinHE;
                 bCompleteLoop = false;
                 while (true)
                 {
                     // -- step until we find an outside edge
-                    while (!(heExecutor.triangle.inDA == 0 & heExecutor.twinHE.triangle.inDA > 0))
+                    while (!(heWalk.triangle.inDA == 0 & heWalk.twinHE.triangle.inDA > 0))
                     {
-                        heExecutor = heExecutor.twinHE.nextHE.nextHE;
+                        heWalk = heWalk.twinHE.nextHE.nextHE;
                     }
 
-                    vRun = heExecutor.v2;
+                    vRun = heWalk.v2;
                     if (vRun == vConcaveCross)
                     {
                         bCompleteLoop = true;
                         break;
                     }
 
-                    heOutList.Add(heExecutor);
-                    heExecutor = heExecutor.twinHE;
+                    heOutList.Add(heWalk);
+                    heWalk = heWalk.twinHE;
                 }
 
                 // The file is opened only after both passes succeed, so a cancel or error leaves
                 // no partial hull file.
                 bOut = new BinaryWriter(File.Open(outFileName, FileMode.Create));
-                index = 1;
 
                 // -- tell the reader how many points follow, the last 2 points are zero
                 bOut.Write(checked(heOutList.Count + 2));
@@ -716,23 +666,19 @@ namespace SelleNex
                 bOut.Write(_dZero);
                 bOut.Write(_dZero);
                 bOut.Write(_dZero);
-                // getRidOfDupper only goes from 0 to 1, so a successful run returns -1 whatever
+                // records only goes from 0 to 1, so a successful run returns -1 whatever
                 // the outline length.
-                getRidOfDupper = checked(getRidOfDupper + 1);
+                records = checked(records + 1);
 
                 // -- close the output writer
                 bOut.Close();
                 if (bUseProgress) { frmProg.Hide(); }
 
-                ret = checked(0 - getRidOfDupper);
+                ret = checked(0 - records);
             }
-            catch (Exception errTrap1)
+            catch (Exception errTrap)
             {
-                errTrap = errTrap1;
-                argmsg = "Error in wConcaveHull: " + errTrap.Message + ET_GetVerString();
-                @string = "infoMsg";
-                endApp = false;
-                env_ET_WriteLogEntry(ref argmsg, ref @string, ref endApp);
+                ET_WriteLogEntry("Error in wConcaveHull: " + errTrap.Message + ET_GetVerString(), "infoMsg", false);
                 ret = 1000099;
             }
             return ret;

@@ -141,7 +141,7 @@ namespace SelleNex
         #region "  Helper of wAggregatePolygons  "
 
         /// <summary>True when v lies inside the ring through the end vertices of the run's half-edges.</summary>
-        private bool bd(ref clsVertex v, ref List<clsHEdge> run)
+        private bool insideRing(ref clsVertex v, ref List<clsHEdge> run)
         {
             bool inside = false;
             for (int i = 0, j = run.Count - 1; i < run.Count; j = i++)

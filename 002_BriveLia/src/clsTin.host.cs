@@ -18,13 +18,11 @@ namespace SelleNex
         /// </summary>
         public int writeTin(string sOutName, ref frmRun frmProg)
         {
-            tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-            string argmsg, section = "writeTin";
-            bool appendLF = false;
+            string section = "writeTin";
             try
             {
                 int count = _tList.Count, max = 0, step = 1;
-                tCommon.dz(ref count, ref max, ref step);
+                tCommon.ComputeDecimalScale(ref count, ref max, ref step);
                 if (frmProg != null)
                 {
                     frmProg.initStep("Writing the TIN", "", 0, max, step);
@@ -47,8 +45,7 @@ namespace SelleNex
                     {
                         if (frmProg.cancelPressed)
                         {
-                            argmsg = "writeTin - user stopped processing";
-                            logFunc(ref argmsg, ref section, ref appendLF);
+                            tCommon.ET_WriteLogEntry("writeTin - user stopped processing", section, false);
                             return 1000001;
                         }
                         frmProg.updateProgress("", "", i);
@@ -65,8 +62,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                argmsg = "Error in writeTin: " + ex.Message + tCommon.ET_GetVerString();
-                logFunc(ref argmsg, ref section, ref appendLF);
+                tCommon.ET_WriteLogEntry("Error in writeTin: " + ex.Message + tCommon.ET_GetVerString(), section, false);
                 return 1000099;
             }
         }
@@ -78,9 +74,7 @@ namespace SelleNex
         /// </summary>
         public bool ReadESRITin(string sInTin, ref frmRun frmProg)
         {
-            tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-            string argmsg, section = "ReadESRITin";
-            bool appendLF = false;
+            string section = "ReadESRITin";
             try
             {
                 CleanUp();
@@ -88,7 +82,7 @@ namespace SelleNex
                 tin.Init(sInTin);
                 var adv = (ITinAdvanced)tin;
                 int count = adv.TriangleCount, max = 0, step = 1;
-                tCommon.dz(ref count, ref max, ref step);
+                tCommon.ComputeDecimalScale(ref count, ref max, ref step);
                 if (frmProg != null)
                 {
                     frmProg.initStep("Reading the TIN", "", 0, max, step);
@@ -106,8 +100,7 @@ namespace SelleNex
                     {
                         if (frmProg.cancelPressed)
                         {
-                            argmsg = "ReadESRITin - user stopped processing";
-                            logFunc(ref argmsg, ref section, ref appendLF);
+                            tCommon.ET_WriteLogEntry("ReadESRITin - user stopped processing", section, false);
                             CleanUp();
                             return false;
                         }
@@ -143,8 +136,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                argmsg = "Error in ReadESRITin: " + ex.Message + tCommon.ET_GetVerString();
-                logFunc(ref argmsg, ref section, ref appendLF);
+                tCommon.ET_WriteLogEntry("Error in ReadESRITin: " + ex.Message + tCommon.ET_GetVerString(), section, false);
                 CleanUp();
                 return false;
             }
@@ -202,10 +194,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-                string argmsg = "Error in UpdateAVs: " + ex.Message + tCommon.ET_GetVerString(), section = "UpdateAVs";
-                bool appendLF = false;
-                logFunc(ref argmsg, ref section, ref appendLF);
+                tCommon.ET_WriteLogEntry("Error in UpdateAVs: " + ex.Message + tCommon.ET_GetVerString(), "UpdateAVs", false);
                 return 1000099;
             }
         }
@@ -235,9 +224,6 @@ namespace SelleNex
         private int readModifyInput(string binFileName, bool breaklines, string section, double dFuzzy,
             ref frmRun frmProg, out List<List<int>> parts)
         {
-            tCommon.logDel logFunc = tCommon.ET_WriteLogEntry;
-            string argmsg;
-            bool appendLF = false;
             parts = new List<List<int>>();
             try
             {
@@ -254,7 +240,7 @@ namespace SelleNex
                     }
                 }
                 int count = pts.Count, max = 0, step = 1;
-                tCommon.dz(ref count, ref max, ref step);
+                tCommon.ComputeDecimalScale(ref count, ref max, ref step);
                 if (frmProg != null)
                 {
                     frmProg.initStep("Adding to the TIN", "", 0, max, step);
@@ -267,8 +253,7 @@ namespace SelleNex
                     {
                         if (frmProg.cancelPressed)
                         {
-                            argmsg = section + " - user stopped processing";
-                            logFunc(ref argmsg, ref section, ref appendLF);
+                            tCommon.ET_WriteLogEntry(section + " - user stopped processing", section, false);
                             return 1000001;
                         }
                         frmProg.updateProgress("", "", i);
@@ -287,8 +272,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                argmsg = "Error in " + section + ": " + ex.Message + tCommon.ET_GetVerString();
-                logFunc(ref argmsg, ref section, ref appendLF);
+                tCommon.ET_WriteLogEntry("Error in " + section + ": " + ex.Message + tCommon.ET_GetVerString(), section, false);
                 return 1000099;
             }
         }
@@ -297,7 +281,7 @@ namespace SelleNex
         private float surfaceZ(double x, double y)
         {
             float z = 0f;
-            object o = FindResultSurfaceVertex(ref x, ref y, ref z);
+            object o = locateOnSurface(ref x, ref y, ref z);
             if (o is clsTriangle t && !isDataTriangle(t)) return 0f;
             if (o is clsHEdge h && (h.v2 <= _initNum || h.twinHE.v2 <= _initNum)) return 0f;
             return o == null ? 0f : z;

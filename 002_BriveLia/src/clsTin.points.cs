@@ -259,10 +259,7 @@ namespace SelleNex
                     buildPointTin(PointVertices().Where(id => !removed.Contains(id))
                         .Select(id => Tuple.Create(new clsPoint(_vList[id - 1].x, _vList[id - 1].y, _vList[id - 1].z), VertexOID(id))).ToList());
                 }
-                string msg = "Weeding for " + outFileName + ": " + removedTotal + " points removed";
-                string section = "removeDataPointsByWeight";
-                bool appendLF = false;
-                tCommon.ET_WriteLogEntry(ref msg, ref section, ref appendLF);
+                tCommon.ET_WriteLogEntry("Weeding for " + outFileName + ": " + removedTotal + " points removed", "removeDataPointsByWeight", false);
                 return true;
             }
             catch (Exception ex)
@@ -365,9 +362,7 @@ namespace SelleNex
 
         private static void logPointError(string section, Exception ex)
         {
-            string msg = "Unexpected error in " + section + ": " + ex.Message;
-            bool appendLF = false;
-            tCommon.ET_WriteLogEntry(ref msg, ref section, ref appendLF);
+            tCommon.ET_WriteLogEntry("Unexpected error in " + section + ": " + ex.Message, section, false);
         }
 
         #endregion

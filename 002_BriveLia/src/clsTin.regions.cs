@@ -79,11 +79,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-                string Message = "createVoronoiPolygonZTins failed with message: " + ex.Message + tCommon.ET_GetVerString();
-                string errLoc = "createVoronoiPolygonZTins";
-                bool logToUser = false;
-                logENTRY(ref Message, ref errLoc, ref logToUser);
+                tCommon.ET_WriteLogEntry("createVoronoiPolygonZTins failed with message: " + ex.Message + tCommon.ET_GetVerString(), "createVoronoiPolygonZTins", false);
                 return 1000099;
             }
         }
@@ -149,10 +145,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-                string Message = sLoc + " failed with message: " + ex.Message + tCommon.ET_GetVerString();
-                bool logToUser = false;
-                logENTRY(ref Message, ref sLoc, ref logToUser);
+                tCommon.ET_WriteLogEntry(sLoc + " failed with message: " + ex.Message + tCommon.ET_GetVerString(), sLoc, false);
                 return 1000099;
             }
         }
@@ -336,11 +329,7 @@ namespace SelleNex
             }
             catch (Exception ex)
             {
-                tCommon.logDel logENTRY = tCommon.ET_WriteLogEntry;
-                string Message = "writeThiessen failed with message: " + ex.Message + tCommon.ET_GetVerString();
-                string errLoc = "writeThiessen";
-                bool logToUser = false;
-                logENTRY(ref Message, ref errLoc, ref logToUser);
+                tCommon.ET_WriteLogEntry("writeThiessen failed with message: " + ex.Message + tCommon.ET_GetVerString(), "writeThiessen", false);
                 return 1000099;
             }
         }

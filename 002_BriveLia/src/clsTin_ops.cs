@@ -12,7 +12,7 @@ namespace SelleNex {
         /// grow while it is being processed and ends when it is empty. Any exception is swallowed
         /// silently.
         /// </summary>
-        private void textureTriangles(double edgeLimit) {
+        private void trimLongEdgeTriangles(double edgeLimit) {
             int i;
             List<clsHEdge> hEdgeStack = new List<clsHEdge>();
             List<clsEdge> eList = new List<clsEdge>();
@@ -28,7 +28,7 @@ namespace SelleNex {
 
                 // Search through the triangles around vertices 4 to 7
                 for (i = 4; i <= 7; i++) {
-                    v = (clsVertex)_vList[i];
+                    v = _vList[i];
                     h0 = v.he;
                     h = h0.nextHE; // Avoid boundary edge
                     finished = false;
@@ -50,7 +50,7 @@ namespace SelleNex {
                                     // of the first shorter one. Ties go after existing equal
                                     // edges, so for lengths 9, 5, 5, a new 5 lands at the end.
                                     for (j = 0; j <= (eList.Count - 1); j++) {
-                                        if (newEdge.edgeLength > ((clsEdge)eList[j]).edgeLength) {
+                                        if (newEdge.edgeLength > eList[j].edgeLength) {
                                             eList.Insert(j, newEdge);
                                             placed = true;
                                             break;
@@ -83,7 +83,7 @@ namespace SelleNex {
                 clsHEdge hEdge, h1, h2;
                 while (eList.Count > 0) {
                     // Pop the top one
-                    hEdge = ((clsEdge)eList[0]).hEdge;
+                    hEdge = eList[0].hEdge;
 
                     // Set the twin triangle to -1
                     hEdge.twinHE.triangle.inDA = -1;
@@ -103,7 +103,7 @@ namespace SelleNex {
                             bool placed = false;
                             int j;
                             for (j = 0; j <= (eList.Count - 1); j++) {
-                                if (newEdge.edgeLength > ((clsEdge)eList[j]).edgeLength) {
+                                if (newEdge.edgeLength > eList[j].edgeLength) {
                                     eList.Insert(j, newEdge);
                                     placed = true;
                                     break;
@@ -126,7 +126,7 @@ namespace SelleNex {
                             bool placed = false;
                             int j;
                             for (j = 0; j <= (eList.Count - 1); j++) {
-                                if (newEdge.edgeLength > ((clsEdge)eList[j]).edgeLength) {
+                                if (newEdge.edgeLength > eList[j].edgeLength) {
                                     eList.Insert(j, newEdge);
                                     placed = true;
                                     break;
@@ -211,7 +211,7 @@ namespace SelleNex {
         /// edge in order. The first point is the midpoint of h0. Z is always 0. Returns null on an
         /// exception.
         /// </summary>
-        private List<clsPoint> getManifoldCrossSection(ref clsHEdge h0) {
+        private List<clsPoint> getClusterCrossSection(ref clsHEdge h0) {
             bool finished = false;
             clsHEdge h = default(clsHEdge);
             List<clsPoint> cL = new List<clsPoint>();
@@ -327,11 +327,7 @@ namespace SelleNex {
 
                 return v;
             } catch (Exception ex) {
-                tCommon.logDel tempLogDelFx = tCommon.ET_WriteLogEntry;
-                string argextraLine = "Unexpected error in modifyTriangleNetwork: " + ex.Message + tCommon.ET_GetVerString();
-                string argsection = "modifyTriangleNetwork";
-                bool argappendLF = false;
-                bool tempLogDelRes = tempLogDelFx(ref argextraLine, ref argsection, ref argappendLF);
+                tCommon.ET_WriteLogEntry("Unexpected error in modifyTriangleNetwork: " + ex.Message + tCommon.ET_GetVerString(), "modifyTriangleNetwork", false);
                 result = null;
             }
 
@@ -343,7 +339,7 @@ namespace SelleNex {
         /// that vertex. Returns the enclosing triangle, edge or vertex, or null. _lastTriangle is
         /// updated on every hit.
         /// </summary>
-        private object FindResultSurfaceVertex(ref double x, ref double y, ref float z) {
+        private object locateOnSurface(ref double x, ref double y, ref float z) {
             clsVertex v;
 
             object result;
@@ -385,11 +381,7 @@ namespace SelleNex {
 
                 result = o;
             } catch (Exception ex) {
-                tCommon.logDel tempLogDelFx = tCommon.ET_WriteLogEntry;
-                string argextraLine = "Unexpected error in FindResultSurfaceVertex: " + ex.Message + tCommon.ET_GetVerString();
-                string argsection = "FindResultSurfaceVertex";
-                bool argappendLF = false;
-                bool tempLogDelRes = tempLogDelFx(ref argextraLine, ref argsection, ref argappendLF);
+                tCommon.ET_WriteLogEntry("Unexpected error in locateOnSurface: " + ex.Message + tCommon.ET_GetVerString(), "locateOnSurface", false);
                 result = null;
             }
 
@@ -400,7 +392,7 @@ namespace SelleNex {
         // starting at a vertex and another starting on a triangle or edge
 
         private List<clsPoint> getSurfaceFlowPath(ref clsPoint seedPoints, ref clsPoint surfPoint, ref object v, ref object baseV) {
-            bool tempBool;
+            bool bStop;
             clsHEdge theEdge;
             List<clsPoint> cL = new List<clsPoint>();
 
@@ -415,7 +407,7 @@ namespace SelleNex {
             clsVertex v1 = null;
             clsVertex v2 = null;
             clsVertex v3 = null;
-            tempBool = false;
+            bStop = false;
 
             try {
                 if (v is clsTriangle) {
@@ -565,19 +557,19 @@ namespace SelleNex {
 
                 cL.Add(newPoint);
 
-                while (!(tempBool == true)) {
+                while (!(bStop == true)) {
                     // getIntersectingEdge sets v0 when the path leaves exactly through a vertex;
                     // otherwise it leaves through theEdge.
                     if (v0 == null) {
                         // the path crosses an edge; look into the triangle opposite
                         if (baseV == theEdge.twinHE.triangle) {
-                            tempBool = true;
+                            bStop = true;
                         } else if (baseV == _vList[theEdge.twinHE.nextHE.v2 - 1]) {
-                            tempBool = true;
+                            bStop = true;
                         } else if (baseV == theEdge.nextHE | baseV == theEdge.nextHE.twinHE) {
-                            tempBool = true;
+                            bStop = true;
                         } else if (baseV == theEdge.nextHE.nextHE | baseV == theEdge.nextHE.nextHE.twinHE) {
-                            tempBool = true;
+                            bStop = true;
                         } else {
                             theEdge = theEdge.twinHE.nextHE;
                             newPoint = getIntersectingEdge(seedPoints, surfPoint, ref theEdge, ref v0);
@@ -586,7 +578,7 @@ namespace SelleNex {
                                 newPoint = getIntersectingEdge(seedPoints, surfPoint, ref theEdge, ref v0);
                             }
                             // leaving by neither edge, the path ends in this triangle
-                            tempBool = newPoint == null;
+                            bStop = newPoint == null;
                         }
                     } else {
                         // the path passes through a vertex; visit all of its triangles
@@ -599,25 +591,25 @@ namespace SelleNex {
                         bool found2 = false;
                         do {
                             if (baseV == theEdge.triangle) {
-                                tempBool = true;
+                                bStop = true;
                                 break;
                             }
                             if (baseV == theEdge | baseV == theEdge.twinHE) {
-                                tempBool = true;
+                                bStop = true;
                                 break;
                             }
                             if (baseV == theEdge.nextHE | baseV == theEdge.nextHE.twinHE) {
-                                tempBool = true;
+                                bStop = true;
                                 break;
                             }
                             if (baseV == theEdge.nextHE.nextHE | baseV == theEdge.nextHE.nextHE.twinHE) {
-                                tempBool = true;
+                                bStop = true;
                                 break;
                             }
                             v1 = _vList[theEdge.v2 - 1];
                             v2 = _vList[theEdge.nextHE.nextHE.v2 - 1];
                             if (baseV == v1 | baseV == v2) {
-                                tempBool = true;
+                                bStop = true;
                                 break;
                             }
 
@@ -631,7 +623,7 @@ namespace SelleNex {
 
                             if (theEdge == h0) {
                                 // no triangle around the vertex leads on: the path ends at it
-                                tempBool = !found2;
+                                bStop = !found2;
                                 break;
                             }
                         } while (!(found2 == true));
@@ -639,7 +631,7 @@ namespace SelleNex {
 
                     // Points are added only while tracing continues; the point that meets the stop
                     // element is not added, so the path stops short of baseV.
-                    if (!tempBool & newPoint != null) {
+                    if (!bStop & newPoint != null) {
                         cL.Add(newPoint);
                     }
                 }
@@ -718,15 +710,15 @@ namespace SelleNex {
                 t.he = h1;
 
                 {
-                    var withBlock = _tList[_tList.Count - 2];
-                    withBlock.he = h2;
-                    withBlock.inDA = triangleDepth;
+                    var tNew = _tList[_tList.Count - 2];
+                    tNew.he = h2;
+                    tNew.inDA = triangleDepth;
                 }
 
                 {
-                    var withBlock = _tList[_tList.Count - 1];
-                    withBlock.he = h3;
-                    withBlock.inDA = triangleDepth;
+                    var tNew = _tList[_tList.Count - 1];
+                    tNew.he = h3;
+                    tNew.inDA = triangleDepth;
                 }
 
                 h2.triangle = _tList[_tList.Count - 2];
@@ -740,11 +732,7 @@ namespace SelleNex {
                 // presumably as a starting hint for the next point search.
                 return _tList[_tList.Count - 1];
             } catch (Exception ex) {
-                tCommon.logDel tempLogDelFx = tCommon.ET_WriteLogEntry;
-                string argextraLine = "Unexpected error in splitTriangle: " + ex.Message + tCommon.ET_GetVerString();
-                string argsection = "splitTriangle";
-                bool argappendLF = false;
-                bool tempLogDelRes = tempLogDelFx(ref argextraLine, ref argsection, ref argappendLF);
+                tCommon.ET_WriteLogEntry("Unexpected error in splitTriangle: " + ex.Message + tCommon.ET_GetVerString(), "splitTriangle", false);
                 return null;
             }
         }
@@ -770,7 +758,7 @@ namespace SelleNex {
 
                 do {
                     clsHEdge h1;
-                    h1 = (clsHEdge)h.nextHE;
+                    h1 = h.nextHE;
 
                     // Is this an external edge?
                     if ((h1.twinHE) == null) {
@@ -867,11 +855,7 @@ namespace SelleNex {
 
                 return true;
             } catch (Exception ex) {
-                tCommon.logDel tempLogDelFx = tCommon.ET_WriteLogEntry;
-                string argextraLine = "Unexpected error in splitAtriangle: " + ex.Message + tCommon.ET_GetVerString();
-                string argsection = "splitAtriangle";
-                bool argappendLF = false;
-                bool tempLogDelRes = tempLogDelFx(ref argextraLine, ref argsection, ref argappendLF);
+                tCommon.ET_WriteLogEntry("Unexpected error in splitAtriangle: " + ex.Message + tCommon.ET_GetVerString(), "splitAtriangle", false);
                 return false;
             }
         }

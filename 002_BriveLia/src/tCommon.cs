@@ -6,15 +6,13 @@ namespace BriveLia
 {
     public static class tCommon
     {
-        public delegate bool logDel(ref string extraLine, ref string section, ref bool appendLF);
-
         /// <summary>The plug-in's log file; the log viewer shows it.</summary>
         public static readonly string LogFile = Path.Combine(
             Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "SelleNex", "SelleNex.log");
 
         /// <summary>Appends a dated entry under its section to the log (and an empty line when appendLF
         /// is set). False when the log cannot be written.</summary>
-        public static bool ET_WriteLogEntry(ref string extraLine, ref string section, ref bool appendLF)
+        public static bool ET_WriteLogEntry(string extraLine, string section, bool appendLF)
         {
             try
             {
@@ -37,7 +35,7 @@ namespace BriveLia
 
         /// <summary>Copies iMax into iNewMax and sets iStep to the power of ten one digit below the leading
         /// digit of iMax (12345 gives 1000); below 100, and for 0, the step is 1.</summary>
-        public static void dz(ref int iMax, ref int iNewMax, ref int iStep)
+        public static void ComputeDecimalScale(ref int iMax, ref int iNewMax, ref int iStep)
         {
             iNewMax = iMax;
             double dTen = Math.Floor(Math.Log10(iMax));

@@ -160,7 +160,7 @@ namespace CsTests
             {
                 double x = 0.5, y = 1.25;
                 var at = new object[] { x, y, 0f };
-                object start = Walk(tin, "FindResultSurfaceVertex", at);
+                object start = Walk(tin, "locateOnSurface", at);
                 var args = new object[] { new clsPoint(x, y, 0f), new clsPoint(c.end.x, c.end.y, 0f), start, null };
                 var walk = Task.Run(() => (List<clsPoint>)Walk(tin, "getSurfaceFlowPath", args));
                 Assert.True(walk.Wait(5000));
