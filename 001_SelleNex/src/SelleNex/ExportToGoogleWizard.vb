@@ -283,7 +283,7 @@ Public Class ExportToGoogleWizard
             DialogHelper.showMsgBox(c1, wizTitle, c2)
 
             If exportLayers(strOutputName, strOutputDesc, strOutputFile, strAltitudeMode, lngLabelScale, LayersTable, layers) Then
-                pKml.lb1.Text = StringTable.VMsg(181610)
+                pKml.labInfo.Text = StringTable.VMsg(181610)
                 c1 = StringTable.VMsg(54129)
                 c2 = True
                 DialogHelper.showMsgBox(c1, wizTitle, c2)
@@ -293,7 +293,7 @@ Public Class ExportToGoogleWizard
                 DialogHelper.showMsgBox(c1, c0, c2)
 
             Else
-                pKml.lb1.Text = StringTable.VMsg(248487)
+                pKml.labInfo.Text = StringTable.VMsg(248487)
                 c0 = StringTable.VMsg(54023)
                 c2 = True
                 DialogHelper.showMsgBox(c0, wizTitle, c2)

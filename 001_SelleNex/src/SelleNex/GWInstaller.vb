@@ -42,16 +42,16 @@ Namespace SelleNex
 		' SetCodeBase records this assembly's file location in its COM registration, so COM
 		' clients can load it from the install folder.
 		Dim bRegsiterResult As Boolean = reg.RegisterAssembly(Me.GetType.Assembly, System.Runtime.InteropServices.AssemblyRegistrationFlags.SetCodeBase)
-		Dim arcmapPath As String = ArcMapHelper.gf()
-		Dim arcmapname As String = ArcMapHelper.gg()
+		Dim hostVersion As String = ArcMapHelper.GetHostVersion()
+		Dim hostFolder As String = ArcMapHelper.GetHostFolder()
 		Dim MapApp As String
 		' Left returns the whole string when it is shorter than four characters, so a short value
 		' passes through unchanged.
-		Dim version As String = Left(ArcMapHelper.gf(), 4)
-		If arcmapname = StringTable.aju(74035) Then
+		Dim version As String = Left(ArcMapHelper.GetHostVersion(), 4)
+		If hostFolder = StringTable.aju(74035) Then
 			MapApp = StringTable.aju(238334)
 		Else
-			MapApp = arcmapname & StringTable.aju(238445)
+			MapApp = hostFolder & StringTable.aju(238445)
 		End If
 		Dim codebase As String = Me.GetType.Assembly.Location
 		' The tool receives the installed assembly path; Uninstall builds the same argument with a
@@ -68,14 +68,14 @@ Namespace SelleNex
 		MyBase.Uninstall(savedState)
 		Dim reg As New System.Runtime.InteropServices.RegistrationServices
 		Dim bUnRegResult As Boolean = reg.UnregisterAssembly(Me.GetType.Assembly)
-		Dim arcmapPath As String = ArcMapHelper.gf()
-		Dim arcmapname As String = ArcMapHelper.gg()
+		Dim hostVersion As String = ArcMapHelper.GetHostVersion()
+		Dim hostFolder As String = ArcMapHelper.GetHostFolder()
 		Dim MapApp As String
-		Dim version As String = Left(ArcMapHelper.gf(), 4)
-		If arcmapname = StringTable.aju(74035) Then
+		Dim version As String = Left(ArcMapHelper.GetHostVersion(), 4)
+		If hostFolder = StringTable.aju(74035) Then
 			MapApp = StringTable.aju(238334)
 		Else
-			MapApp = arcmapname & StringTable.aju(238445)
+			MapApp = hostFolder & StringTable.aju(238445)
 		End If
 		Dim codebase As String = Me.GetType.Assembly.Location
 		' Uses the same assembly path as Install so the tool removes the entry that Install added.

@@ -178,8 +178,8 @@ Public Class GenerateWizard
             MsgBox(StringTable.LookupString(258247) + ex.Message)
         Finally
             ' Finally also runs when the deletion check exits early.
-            Call ArcMapHelper.KillKompelMemory(CObj(pMxdoc))
-            Call ArcMapHelper.KillKompelMemory(CObj(pMap))
+            Call ArcMapHelper.ReleaseObject(pMxdoc)
+            Call ArcMapHelper.ReleaseObject(pMap)
         End Try
 
     End Sub
@@ -536,8 +536,8 @@ Public Class GenerateWizard
             Exit Sub
         Finally
 
-            Call ArcMapHelper.KillKompelMemory(CObj(pMxdoc))
-            Call ArcMapHelper.KillKompelMemory(CObj(pMap))
+            Call ArcMapHelper.ReleaseObject(pMxdoc)
+            Call ArcMapHelper.ReleaseObject(pMap)
 
         End Try
 

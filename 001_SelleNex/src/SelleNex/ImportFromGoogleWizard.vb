@@ -123,13 +123,13 @@ Public Class ImportFromGoogleWizard
             ' StringTable entries 172193, 172226 and 172180 to choose the workspace factory.
             ReadXmlOK = LoadKmlSource(infile, currentWizard.wsName, currentWizard.wsCategory, addToMap, m_Map)
             If ReadXmlOK Then
-                progForm.InfoLabel.Text = "Process done..."
+                progForm.labInfo.Text = "Process done..."
                 errorMessage = "The google KML datasets import process is done...."
                 DialogHelper.ShowMessage(errorMessage, wizardTitle, True)
                 errorMessage = StringTable.GetString(54038)
                 DialogHelper.ShowMessage(errorMessage, "", False)
             Else
-                progForm.InfoLabel.Text = "Error due to importing google KML..."
+                progForm.labInfo.Text = "Error due to importing google KML..."
                 errorMessage = "Error..."
                 DialogHelper.ShowMessage(errorMessage, wizardTitle, True)
                 errorMessage = StringTable.GetString(54038)

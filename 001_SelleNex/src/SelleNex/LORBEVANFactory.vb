@@ -26,21 +26,21 @@ Public Class LORBEVANFactory
     Implements IGPFunctionFactory
     ' Register function to register the GP Functions with ArcGIS Runtimes
     <ComRegisterFunction()> _
-    Private Shared Sub Reg(YourName As [String])
+    Private Shared Sub Reg(regKey As [String])
 
         ' Runs when the assembly is registered for COM. The string is the registry key path that
         ' registration passes in. Register adds this class to the geoprocessing function factory
         ' category, which is how the toolbox finds the tools listed below.
-        GPFunctionFactories.Register(YourName)
+        GPFunctionFactories.Register(regKey)
     End Sub
 
     ' Unregister function to unregister the GP Functions with ArcGIS Runtimes
     <ComUnregisterFunction()> _
-    Private Shared Sub Unreg(YourName As [String])
+    Private Shared Sub Unreg(regKey As [String])
 
         ' Runs when the assembly is unregistered for COM. It removes the category entry that Reg
         ' added, so it must receive the same key Reg was given or the factory stays listed.
-        GPFunctionFactories.Unregister(YourName)
+        GPFunctionFactories.Unregister(regKey)
     End Sub
 
     ''' <summary>
@@ -99,9 +99,7 @@ Public Class LORBEVANFactory
     ''' environment settings of its own.
     ''' </summary>
     Public Function GetFunctionEnvironments() As IEnumGPEnvironment Implements IGPFunctionFactory.GetFunctionEnvironments
-        Dim envs As IEnumGPEnvironment = Nothing
-
-        Return envs
+        Return Nothing
     End Function
     ''' <summary>
     ''' This maps a tool name to its IGPName through a numeric index. The index given for a name

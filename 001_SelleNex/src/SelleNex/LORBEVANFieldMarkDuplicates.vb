@@ -179,7 +179,6 @@ Public Class LORBEVANFieldMarkDuplicates
     Private Function IGPFunction_Validate(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal updateValues As Boolean, ByVal envMgr As ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager) As ESRI.ArcGIS.Geodatabase.IGPMessages Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Validate
 
         Dim j As Integer
-        Dim message2 As IGPMessage
         Dim pTable As IDETable
         Dim pTempValue As IGPValue
 
@@ -190,7 +189,7 @@ Public Class LORBEVANFieldMarkDuplicates
         Dim sTmp As String
 
         Dim aParam As IGPParameter
-        Dim aParam3 As IGPParameter
+        Dim aValueParam As IGPParameter
         Dim sFieldNameTmp As String
         Dim newParamValues As IClone
 
@@ -211,7 +210,7 @@ Public Class LORBEVANFieldMarkDuplicates
             ' Built only on the first Validate call and kept for later calls as the reference for
             ' InternalValidate.
             If m_paramvalues Is Nothing Then
-                m_paramvalues = CType(IGPFunction_ParameterInfo, IArray)
+                m_paramvalues = IGPFunction_ParameterInfo
             End If
 
             ' The returned messages hold one entry per parameter, which is why GetMessage(j) below
@@ -222,9 +221,8 @@ Public Class LORBEVANFieldMarkDuplicates
 
                 aParam = CType(m_paramvalues.Element(j), IGPParameter)
                 ' Assumes paramvalues has the same count and order as m_paramvalues.
-                aParam3 = CType(paramvalues.Element(j), IGPParameter)
-                m_pInputParam = m_gpUtilities3.UnpackGPValue(aParam3)
-                message2 = pGPMessages.GetMessage(j)
+                aValueParam = CType(paramvalues.Element(j), IGPParameter)
+                m_pInputParam = m_gpUtilities3.UnpackGPValue(aValueParam)
 
                 If j = 0 Then
                     If Not m_pInputParam.IsEmpty Then
@@ -250,7 +248,7 @@ Public Class LORBEVANFieldMarkDuplicates
                     ' Both sides of And are always evaluated, and both are safe when empty.
                     sFieldNameTmp = m_pInputParam.GetAsText
                     If Not pTempValue Is Nothing And sFieldNameTmp <> String.Empty Then
-                        pTable = m_gpUtilities3.DecodeDETable(CType(pTempValue, IGPValue))
+                        pTable = m_gpUtilities3.DecodeDETable(pTempValue)
                         sName = m_pInputParam.GetAsText
 
                         pFields = CType(pTable.Fields, IFieldsEdit)

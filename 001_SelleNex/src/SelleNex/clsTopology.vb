@@ -95,7 +95,7 @@ Public Class clsTopology
                                 sTitle = StringTable.Word(65812)
                                 sPrmpt = StringTable.Word(246443)
                                 bHalt = False
-                                DialogHelper.EditBox(sTitle, sPrmpt, bHalt)
+                                DialogHelper.ShowMessage(sTitle, sPrmpt, bHalt)
                                 Return 1000001
                             Else
                                 pp = (pctDone \ iProgDelta) * iProgDelta
@@ -171,7 +171,7 @@ Public Class clsTopology
             tSt = 246478
             sPrmpt = StringTable.Word(tSt)
             bHalt = False
-            DialogHelper.EditBox(eMsg, sPrmpt, bHalt)
+            DialogHelper.ShowMessage(eMsg, sPrmpt, bHalt)
             Return 1000099
         Finally
             If binRead IsNot Nothing Then
@@ -219,7 +219,7 @@ Public Class clsTopology
                             sTitle = StringTable.Word(65812)
                             sPrmpt = StringTable.Word(246443)
                             bHalt = False
-                            DialogHelper.EditBox(sTitle, sPrmpt, bHalt)
+                            DialogHelper.ShowMessage(sTitle, sPrmpt, bHalt)
                             Return 1000001
                         Else
                             frmProg.updateProgress("", "", loopCount)
@@ -250,7 +250,7 @@ Public Class clsTopology
             tSt = 246540
             sPrmpt = StringTable.Word(tSt)
             bHalt = False
-            DialogHelper.EditBox(eMsg, sPrmpt, bHalt)
+            DialogHelper.ShowMessage(eMsg, sPrmpt, bHalt)
             iStatus = 1000099
         End Try
         '
@@ -301,7 +301,7 @@ Public Class clsTopology
                             sTitle = StringTable.Word(65812)
                             sPrmpt = StringTable.Word(246443)
                             bHalt = False
-                            DialogHelper.EditBox(sTitle, sPrmpt, bHalt)
+                            DialogHelper.ShowMessage(sTitle, sPrmpt, bHalt)
                             Return 1000001
                         Else
                             frmProg.updateProgress("", "", lvl1Cnt)
@@ -417,7 +417,7 @@ Public Class clsTopology
                             sTitle = StringTable.Word(65812)
                             sPrmpt = StringTable.Word(246443)
                             bHalt = False
-                            DialogHelper.EditBox(sTitle, sPrmpt, bHalt)
+                            DialogHelper.ShowMessage(sTitle, sPrmpt, bHalt)
                             Return 1000001
                         Else
                             frmProg.updateProgress("", "", lvl1Cnt)
@@ -536,7 +536,7 @@ Public Class clsTopology
                             sTitle = StringTable.Word(65812)
                             sPrmpt = StringTable.Word(246443)
                             bHalt = False
-                            DialogHelper.EditBox(sTitle, sPrmpt, bHalt)
+                            DialogHelper.ShowMessage(sTitle, sPrmpt, bHalt)
                             Return 1000001
                         Else
                             frmProg.updateProgress("", "", lvl1Cnt)
@@ -685,7 +685,7 @@ Public Class clsTopology
                             sTitle = StringTable.Word(65812)
                             sPrmpt = StringTable.Word(246443)
                             bHalt = False
-                            DialogHelper.EditBox(sTitle, sPrmpt, bHalt)
+                            DialogHelper.ShowMessage(sTitle, sPrmpt, bHalt)
                             Return 1000001
                         Else
                             frmProg.updateProgress("", "", lvl1Cnt)
@@ -713,7 +713,7 @@ Public Class clsTopology
             eMsg = ex.Message
             sPrmpt = StringTable.Word(246443)
             bHalt = False
-            DialogHelper.EditBox(eMsg, sPrmpt, bHalt)
+            DialogHelper.ShowMessage(eMsg, sPrmpt, bHalt)
             iStatus = 1000099
         End Try
         '
@@ -768,7 +768,7 @@ Public Class clsTopology
                             sTitle = StringTable.Word(65812)
                             sPrmpt = StringTable.Word(246872)
                             bHalt = False
-                            DialogHelper.EditBox(sTitle, sPrmpt, bHalt)
+                            DialogHelper.ShowMessage(sTitle, sPrmpt, bHalt)
                             Return 1000001
                         Else
                             frmProg.updateProgress("", "", bowlCount)
@@ -940,7 +940,7 @@ Public Class clsTopology
             Dim tSt As Integer = 246901
             Dim sPrmpt As String = StringTable.Word(tSt)
             Dim bHalt As Boolean = False
-            DialogHelper.EditBox(eMsg, sPrmpt, bHalt)
+            DialogHelper.ShowMessage(eMsg, sPrmpt, bHalt)
             Return 1000099
         Finally
             bw.Close()

@@ -39,14 +39,14 @@ Partial Module ArcMapHelper
     ''' <summary>
     ''' The installed host's version.
     ''' </summary>
-    Public Function gf() As String
+    Public Function GetHostVersion() As String
         Return GetType(IApplication).Assembly.GetName().Version.ToString()
     End Function
 
     ''' <summary>
     ''' The installed host's folder.
     ''' </summary>
-    Public Function gg() As String
+    Public Function GetHostFolder() As String
         Return IO.Path.GetDirectoryName(GetType(IApplication).Assembly.Location)
     End Function
 
@@ -61,14 +61,6 @@ Partial Module ArcMapHelper
     End Sub
 
     Public Sub ReleaseVariant(ByVal o As Object)
-        ReleaseObject(o)
-    End Sub
-
-    Public Sub FreeComObject(ByVal o As Object)
-        ReleaseObject(o)
-    End Sub
-
-    Public Sub KillKompelMemory(ByVal o As Object)
         ReleaseObject(o)
     End Sub
 

@@ -25,9 +25,5 @@ Module DialogHelper
         Return ShowMessage(message, title, showPrompt)
     End Function
 
-    Public Function EditBox(ByVal message As String, ByVal title As String, ByVal showPrompt As Boolean) As Boolean
-        Return ShowMessage(message, title, showPrompt)
-    End Function
-
 End Module
 End Namespace

@@ -32,7 +32,7 @@ Partial Module FileHelper
     ''' multipoint or polygon) in the spatial reference, with Z and M as asked. Nothing when it
     ''' cannot be created.
     ''' </summary>
-    Public Function NewPolylineFC(ByVal sPath As String, ByVal sShapeFieldName As String, ByVal sShapeType As String, ByVal oSpatRef As ISpatialReference, ByVal sConfigKeyword As String, ByVal bHasZ As Boolean, ByVal bHasM As Boolean) As IFeatureClass
+    Public Function NewShapeFeatureClass(ByVal sPath As String, ByVal sShapeFieldName As String, ByVal sShapeType As String, ByVal oSpatRef As ISpatialReference, ByVal sConfigKeyword As String, ByVal bHasZ As Boolean, ByVal bHasM As Boolean) As IFeatureClass
         Dim eType As esriGeometryType = esriGeometryType.esriGeometryPolyline
         If sShapeType = StringTable.GetString(16461) Then
             eType = esriGeometryType.esriGeometryPoint

@@ -453,7 +453,7 @@ Module PointExporter
             ' Finally also runs on the early Exit Function paths, so the cursor and progress
             ' dialog are released, and the file closed, in every case.
             If binWriter IsNot Nothing Then binWriter.Close()
-            ArcMapHelper.FreeComObject(pFeatCur)
+            ArcMapHelper.ReleaseObject(pFeatCur)
             bCont = ProgressDialogs.DestroyProgressDialog(pProgDlg, pStepPro, dTrackCancel)
         End Try
     End Function

@@ -89,7 +89,7 @@ Partial Module PointGeometryTools
     ''' bLength, the length field, as the two-point case makes them.
     ''' </summary>
     Private Function NewToolClass(ByVal sName As String, ByVal sShapeType As String, ByVal oSpatRef As ISpatialReference, ByVal bLength As Boolean) As IFeatureClass
-        Dim oOutFC As IFeatureClass = FileHelper.NewPolylineFC(sName, StringTable.GetString(54747), sShapeType, oSpatRef, StringTable.GetString(54201), False, False)
+        Dim oOutFC As IFeatureClass = FileHelper.NewShapeFeatureClass(sName, StringTable.GetString(54747), sShapeType, oSpatRef, StringTable.GetString(54201), False, False)
         If oOutFC Is Nothing Then Return Nothing
         FileHelper.VerifyOrCreateFields(oOutFC, StringTable.GetString(64562), StringTable.GetString(64573), 7, 0, "", 0)
         FileHelper.VerifyOrCreateFields(oOutFC, StringTable.GetString(64584), StringTable.GetString(64599), 7, 0, "", 0)

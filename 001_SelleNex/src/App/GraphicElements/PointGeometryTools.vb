@@ -104,7 +104,7 @@ Partial Module PointGeometryTools
                 oLine = New Polyline
                 oLine.FromPoint = oPoint1
                 oLine.ToPoint = oPoint2
-                oOutFC = FileHelper.NewPolylineFC(sOutFName, StringTable.GetString(54747), StringTable.GetString(9340), oSpatRef, StringTable.GetString(54201), False, False)
+                oOutFC = FileHelper.NewShapeFeatureClass(sOutFName, StringTable.GetString(54747), StringTable.GetString(9340), oSpatRef, StringTable.GetString(54201), False, False)
                 If oOutFC Is Nothing Then
                     oOutFC = Nothing
                     Exit Function
@@ -256,7 +256,7 @@ Partial Module PointGeometryTools
                 oLine = New Polyline
                 oLine.FromPoint = oPoint1
                 oLine.ToPoint = oPoint2
-                oOutFC = FileHelper.NewPolylineFC(outFileName, StringTable.GetString(54747), StringTable.GetString(9340), oSpatRef, StringTable.GetString(54201), False, False)
+                oOutFC = FileHelper.NewShapeFeatureClass(outFileName, StringTable.GetString(54747), StringTable.GetString(9340), oSpatRef, StringTable.GetString(54201), False, False)
                 If oOutFC Is Nothing Then
                     Return Nothing
                 End If
