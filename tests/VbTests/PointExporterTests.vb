@@ -33,13 +33,13 @@ Public Class PointExporterTests
 
     ''' <summary>Exports (closing the message box it may show); gives its result, and the file as text:
     ''' the header's x and y bounds, then each record's x y z.</summary>
-    Private Function Export(ByVal fc As IFeatureClass, ByVal elfN As String, ByVal dDensify As Double, ByVal aP As Long,
+    Private Function Export(ByVal fc As IFeatureClass, ByVal sHeightSource As String, ByVal dDensify As Double, ByVal aP As Long,
                             ByRef text As String, Optional ByRef sMessage As String = "") As Integer
         Dim closer As EventHandler = Sub(s, e) Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
         AddHandler Application.Idle, closer
         Dim result As Integer
         Try
-            result = PointExporter.ETM_WritePointCoords(fc, outFile, elfN, Nothing, dDensify, aP, "export", sMessage)
+            result = PointExporter.ETM_WritePointCoords(fc, outFile, sHeightSource, Nothing, dDensify, aP, "export", sMessage)
         Finally
             RemoveHandler Application.Idle, closer
         End Try

@@ -118,7 +118,7 @@ Namespace App.GraphicElements
                 sErrorMsg = ex.Message & GetNewLine()
                 sInfos = "ET_DrawPolygonGraphic"
                 bShowMsgBox = False
-                Dim bRes123 As Boolean = ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
+                ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
             Finally
                 releaseComObject(pMxDoc)
                 pScreenDispl = Nothing
@@ -273,7 +273,7 @@ Namespace App.GraphicElements
                 sErrorMsg = ex.Message & GetNewLine()
                 sInfos = "ETN_DeleteGraphicElements"
                 bShowMsgBox = False
-                Dim bRes123 As Boolean = ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
+                ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
             Finally
                 releaseComObject(pMxDoc)
                 pActView = Nothing
@@ -386,7 +386,7 @@ Namespace App.GraphicElements
                 sErrorMsg = ex.Message & GetNewLine()
                 sInfos = "ET_IsSuitableAll"
                 bShowMsgBox = False
-                Dim bRes123 As Boolean = ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
+                ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
                 ' Any failure, such as a missing editor extension, is reported as "not suitable".
                 ET_IsSuitableAll = False
             Finally
@@ -450,7 +450,7 @@ Namespace App.GraphicElements
                 sErrorMsg = ex.Message & GetNewLine()
                 sInfos = "ET_DrawText1"
                 bShowMsgBox = False
-                Dim bRes123 As Boolean = ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
+                ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
             Finally
                 releaseComObject(pMxDoc)
                 pActView = Nothing
@@ -464,7 +464,7 @@ Namespace App.GraphicElements
         ' 
         ' ************************************************************************
         Public Function ET_GetDefaultSymbol(ByVal sType As String) As ISymbol
-            Dim sPtSym As ISymbol = Nothing
+            Dim pSymbol As ISymbol = Nothing
             Dim pMxApp As IApplication = SharedState.MxApplication
             Dim pMxDoc As IMxDocument = pMxApp.Document
 
@@ -474,13 +474,13 @@ Namespace App.GraphicElements
                 ' Nothing as the element symbol.
                 Select Case sType
                     Case "ESRI_MarkerSymbol"
-                        sPtSym = pDefSymbols.MarkerSymbol
+                        pSymbol = pDefSymbols.MarkerSymbol
                     Case "ESRI_LineSymbol"
-                        sPtSym = pDefSymbols.LineSymbol
+                        pSymbol = pDefSymbols.LineSymbol
                     Case "ESRI_FillSymbol"
-                        sPtSym = pDefSymbols.FillSymbol
+                        pSymbol = pDefSymbols.FillSymbol
                 End Select
-                ET_GetDefaultSymbol = sPtSym
+                ET_GetDefaultSymbol = pSymbol
             Catch ex As Exception
                 Dim sErrorMsg As String
                 Dim sInfos As String
@@ -489,7 +489,7 @@ Namespace App.GraphicElements
                 sErrorMsg = ex.Message & GetNewLine()
                 sInfos = "ET_GetDefaultSymbol"
                 bShowMsgBox = False
-                Dim bRes123 As Boolean = ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
+                ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
                 ET_GetDefaultSymbol = Nothing
             Finally
                 pMxDoc = Nothing
@@ -634,7 +634,7 @@ Namespace App.GraphicElements
                 ET_GroupSelectedGraphics = True
 
             Catch ex As Exception
-                Dim bRes99 As Boolean = ETErrorHandler(ex.Message & GetNewLine(), "ET_GroupSelectedGraphics", False)
+                ETErrorHandler(ex.Message & GetNewLine(), "ET_GroupSelectedGraphics", False)
                 ET_GroupSelectedGraphics = False
             Finally
                 releaseComObject(pMxDoc)
@@ -695,7 +695,7 @@ Namespace App.GraphicElements
                 ET_DeleteSelectedGraphics = True
 
             Catch ex As Exception
-                Dim bRes99 As Boolean = ETErrorHandler(ex.Message & GetNewLine(), "ET_DeleteSelectedGraphics", False)
+                ETErrorHandler(ex.Message & GetNewLine(), "ET_DeleteSelectedGraphics", False)
                 ET_DeleteSelectedGraphics = False
             Finally
                 releaseComObject(pMxDoc)
@@ -879,7 +879,7 @@ Namespace App.GraphicElements
                 sErrorMsg = ex.Message & GetNewLine()
                 sInfos = "ET_SelectGraphicsByName"
                 bShowMsgBox = False
-                Dim bRes123 As Boolean = ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
+                ETErrorHandler(sErrorMsg, sInfos, bShowMsgBox)
                 ET_SelectGraphicsByName = 0&
             Finally
                 releaseComObject(pMxDoc)

@@ -89,7 +89,7 @@ Module PointExporter
     End Sub
 
     ' =========================================================
-    Public Function ETM_WritePointCoords(ByVal pInFeatureClass As IFeatureClass, ByVal outFName As String, ByVal elfN As String, ByRef tSpRef As ISpatialReference, ByVal dDensify As Double, ByVal aP As Long, ByVal sTit As String, ByRef sMessage As String) As Integer
+    Public Function ETM_WritePointCoords(ByVal pInFeatureClass As IFeatureClass, ByVal outFName As String, ByVal sHeightSource As String, ByRef tSpRef As ISpatialReference, ByVal dDensify As Double, ByVal aP As Long, ByVal sTit As String, ByRef sMessage As String) As Integer
 
         Dim pFeature As IFeature
         Dim pFeatCur As IFeatureCursor = Nothing
@@ -110,7 +110,7 @@ Module PointExporter
         Dim bZZ As Boolean
         Dim iField As Integer = 0
         Dim nPt As Integer = 0
-        Dim dTrackCancel As ITrackCancel = Nothing
+        Dim pTrackCancel As ITrackCancel = Nothing
         Try
             Dim res As Boolean
             Dim pDSet As IGeoDataset = pInFeatureClass
@@ -131,11 +131,11 @@ Module PointExporter
             Dim Ymax As Double = PtUR.Y
             Dim Zmax As Single = PtUR.Z
 
-            ' elfN selects the height source. One table string means geometry Z, another means a
+            ' sHeightSource selects the height source. One table string means geometry Z, another means a
             ' constant 0, and any other value is taken as a field name.
-            If elfN = StringTable.setMsgBox(175503) Then
+            If sHeightSource = StringTable.setMsgBox(175503) Then
                 bZZ = True
-            ElseIf elfN = StringTable.setMsgBox(65535) Then ' 2D Standard ZValue = 0
+            ElseIf sHeightSource = StringTable.setMsgBox(65535) Then ' 2D Standard ZValue = 0
                 bZZ = True
                 bZzero = True
                 zVal = 0
@@ -144,7 +144,7 @@ Module PointExporter
             End If
 
             If bZZ = False Then
-                iField = pInFeatureClass.FindField(elfN)
+                iField = pInFeatureClass.FindField(sHeightSource)
                 If iField < 0 Then
                     Dim st1 As String = StringTable.setMsgBox(175538)
                     Dim st2 As String = StringTable.setMsgBox(175599)
@@ -163,7 +163,7 @@ Module PointExporter
             ' When this is False, the point limit aP is enforced in every branch.
             bNoProgress = ConfigReader.bNop()
             Dim sMsg As String = StringTable.setMsgBox(175640)
-            bCont = ProgressDialogs.InitProgressDialog(pProgDlg, pStepPro, dTrackCancel, nPoints, nStep, sTit, sMsg, True)
+            bCont = ProgressDialogs.InitProgressDialog(pProgDlg, pStepPro, pTrackCancel, nPoints, nStep, sTit, sMsg, True)
 
             ' FileMode.Create overwrites any existing file of this name.
             binWriter = New System.IO.BinaryWriter(System.IO.File.Open(outFName, System.IO.FileMode.Create))
@@ -186,7 +186,7 @@ Module PointExporter
                     ' nStep must not be zero, because Mod by zero throws and the export then
                     ' returns -99. Cancel is polled only every nStep features.
                     If idxShp Mod nStep = 0 Then
-                        If dTrackCancel.Continue = False Then
+                        If pTrackCancel.Continue = False Then
                             bCont = False
                             Exit Do
                         Else
@@ -257,7 +257,7 @@ Module PointExporter
                 pFeature = pFeatCur.NextFeature
                 Do While Not pFeature Is Nothing
                     If idxShp Mod nStep = 0 Then
-                        If dTrackCancel.Continue = False Then
+                        If pTrackCancel.Continue = False Then
                             bCont = False
                             Exit Do
                         Else
@@ -311,7 +311,7 @@ Module PointExporter
                 pFeature = pFeatCur.NextFeature
                 Do While Not pFeature Is Nothing
                     If idxShp Mod nStep = 0 Then
-                        If dTrackCancel.Continue = False Then
+                        If pTrackCancel.Continue = False Then
                             bCont = False
                             Exit Do
                         End If
@@ -382,7 +382,7 @@ Module PointExporter
                 pFeature = pFeatCur.NextFeature
                 Do While Not pFeature Is Nothing
                     If idxShp Mod nStep = 0 Then
-                        If dTrackCancel.Continue = False Then
+                        If pTrackCancel.Continue = False Then
                             bCont = False
                             Exit Do
                         End If
@@ -454,7 +454,7 @@ Module PointExporter
             ' dialog are released, and the file closed, in every case.
             If binWriter IsNot Nothing Then binWriter.Close()
             ArcMapHelper.ReleaseObject(pFeatCur)
-            bCont = ProgressDialogs.DestroyProgressDialog(pProgDlg, pStepPro, dTrackCancel)
+            bCont = ProgressDialogs.DestroyProgressDialog(pProgDlg, pStepPro, pTrackCancel)
         End Try
     End Function
 

@@ -31,7 +31,7 @@ Partial Module PointGeometryTools
         Dim oInCursor As IFeatureCursor = Nothing
         Dim oOutBuffer As IFeatureBuffer = Nothing
         Dim oInsertCursor As IFeatureCursor = Nothing
-        Dim oEnvActivePart1 As IEnvelope
+        Dim oExtent As IEnvelope
         Dim oGeoDataset As IGeoDataset
         Dim oSpatRef As ISpatialReference
         Dim sFolderName As String
@@ -39,13 +39,13 @@ Partial Module PointGeometryTools
         Dim dEnvActivePartWidth As Double
         Dim dHeight As Double
         Dim dWidth As Double
-        Dim dEnvActivePartWidth1 As Double
-        Dim dActiveViewDiag As Double
-        Dim asEnvFName As List(Of String)
+        Dim dMinSide As Double
+        Dim dTolerance As Double
+        Dim asFileNames As List(Of String)
         Dim oHEdges As List(Of clsHEdge)
         Dim oTin As clsTin
         Dim iPts As Integer
-        Dim sMessage As String, sSQL As String
+        Dim sMessage As String, sTitle As String
         Dim bStatE As Boolean
         Dim bStatN As Boolean
         Dim oPoint1 As IPoint
@@ -61,24 +61,24 @@ Partial Module PointGeometryTools
             sFolderName = StringTable.GetString(64359)
             sOutFileNameTemp = FileHelper.GetFileNameBase(sOutFName)
             oGeoDataset = CType(pInFC, IGeoDataset)
-            oEnvActivePart1 = oGeoDataset.Extent
-            dEnvActivePartWidth = oEnvActivePart1.Width + oEnvActivePart1.Height
+            oExtent = oGeoDataset.Extent
+            dEnvActivePartWidth = oExtent.Width + oExtent.Height
             oSpatRef = oGeoDataset.SpatialReference
-            dActiveViewDiag = ArcMapHelper.GetTolerance(pInFC)
+            dTolerance = ArcMapHelper.GetTolerance(pInFC)
 
-            dWidth = oEnvActivePart1.Width
-            dHeight = oEnvActivePart1.Height
+            dWidth = oExtent.Width
+            dHeight = oExtent.Height
             ' Takes the smaller side of the layer extent. For a 500 x 200 extent and a dMaxGap of
             ' 300, the gap becomes 200. If every point shares one X or one Y, that side is 0 and
             ' the gap is not clamped.
             If dHeight > dWidth Then
-                dEnvActivePartWidth1 = dWidth
+                dMinSide = dWidth
             Else
-                dEnvActivePartWidth1 = dHeight
+                dMinSide = dHeight
             End If
             ' the gap should not be larger than the smallest dimension of the layer extent
-            If dEnvActivePartWidth1 > 0 AndAlso dMaxGap > dEnvActivePartWidth1 Then
-                dMaxGap = dEnvActivePartWidth1
+            If dMinSide > 0 AndAlso dMaxGap > dMinSide Then
+                dMaxGap = dMinSide
             End If
 
             iPts = pInFC.FeatureCount(Nothing)
@@ -86,9 +86,9 @@ Partial Module PointGeometryTools
             ' never assigned, so the caller gets Nothing.
             If iPts <= 1 Then
                 sMessage = StringTable.GetString(64438)
-                sSQL = StringTable.GetString(64521)
+                sTitle = StringTable.GetString(64521)
                 bStatE = False
-                bStatN = DialogHelper.AddMsgNoArcmap(sMessage, sSQL, bStatE)
+                bStatN = DialogHelper.AddMsgNoArcmap(sMessage, sTitle, bStatE)
                 oOutFC = Nothing
                 Exit Function
             ElseIf iPts = 2 Then
@@ -135,7 +135,7 @@ Partial Module PointGeometryTools
                 oOutBuffer.Value(iAttrIndex3) = oInFeat2.OID
                 oOutBuffer.Shape = oLine
                 ' InsertFeature returns the new row's OID. That value is not used.
-                Dim oNothing As Object = oInsertCursor.InsertFeature(oOutBuffer)
+                oInsertCursor.InsertFeature(oOutBuffer)
                 ETC_ConnectLinearPoints = oOutFC
                 Exit Function
             End If
@@ -143,7 +143,7 @@ Partial Module PointGeometryTools
             oTin = New clsTin
             ' LoadPoints reports success with a negative status. Zero or more aborts with Nothing
             ' and no message from this function.
-            iStat = oTin.LoadPoints(pInFC, dActiveViewDiag, "")
+            iStat = oTin.LoadPoints(pInFC, dTolerance, "")
             If iStat >= 0 Then
                 ETC_ConnectLinearPoints = Nothing
                 Exit Function
@@ -173,8 +173,8 @@ Partial Module PointGeometryTools
             bStatE = oTin.ReleaseData
             System.GC.Collect()
 
-            asEnvFName = New List(Of String)
-            oOutFC = OutputHelper.SaveFeatureClass(oTempFC, sOutFName, asEnvFName, Nothing)
+            asFileNames = New List(Of String)
+            oOutFC = OutputHelper.SaveFeatureClass(oTempFC, sOutFName, asFileNames, Nothing)
             ' If SaveFeatureClass yields nothing, the temporary class is copied to sOutFName with
             ' an empty field map. Only then is the temporary class deleted.
             If oOutFC Is Nothing Then
@@ -186,9 +186,9 @@ Partial Module PointGeometryTools
 
         Catch Exception As Exception
             sMessage = Exception.Message
-            sSQL = StringTable.GetString(64632)
+            sTitle = StringTable.GetString(64632)
             bStatE = False
-            bStatN = DialogHelper.AddMsgNoArcmap(sMessage, sSQL, bStatE)
+            bStatN = DialogHelper.AddMsgNoArcmap(sMessage, sTitle, bStatE)
             ETC_ConnectLinearPoints = Nothing
         Finally
             ArcMapHelper.ReleaseVariant(oInsertCursor)
@@ -218,10 +218,10 @@ Partial Module PointGeometryTools
         Dim iPts As Integer
         Dim oOutFC As IFeatureClass
         Dim sMessage As String
-        Dim sSQL As String
+        Dim sTitle As String
         Dim bStatE As Boolean
-        Dim dMinGap As Double
-        Dim oEnvActivePart As IEnvelope
+        Dim dTolerance As Double
+        Dim oExtent As IEnvelope
         Dim oPoint1 As IPoint
         Dim oPoint2 As IPoint
         Dim oLine As IPolyline
@@ -233,19 +233,19 @@ Partial Module PointGeometryTools
         Try
 
             oGeoDataset = CType(pInFC, IGeoDataset)
-            oEnvActivePart = oGeoDataset.Extent
-            dEnvActivePartWidth = oEnvActivePart.Width + oEnvActivePart.Height
+            oExtent = oGeoDataset.Extent
+            dEnvActivePartWidth = oExtent.Width + oExtent.Height
             oSpatRef = oGeoDataset.SpatialReference
             ' This value is the layer tolerance given to LoadPoints, not the user's cut-off.
             ' dCutOff is passed unclamped, unlike dMaxGap in ETC_ConnectLinearPoints.
-            dMinGap = ArcMapHelper.GetTolerance(pInFC)
+            dTolerance = ArcMapHelper.GetTolerance(pInFC)
 
             iPts = pInFC.FeatureCount(Nothing)
             If iPts <= 1 Then
                 sMessage = StringTable.GetString(64438)
-                sSQL = StringTable.GetString(64521)
+                sTitle = StringTable.GetString(64521)
                 bStatE = False
-                DialogHelper.AddMsgNoArcmap(sMessage, sSQL, bStatE)
+                DialogHelper.AddMsgNoArcmap(sMessage, sTitle, bStatE)
                 Return Nothing
             ElseIf iPts = 2 Then
                 oInCursor = pInFC.Search(Nothing, False)
@@ -283,7 +283,7 @@ Partial Module PointGeometryTools
                 oOutBuffer.Value(iAttrIndex2) = oInFeat.OID
                 oOutBuffer.Value(iAttrIndex13) = oInFeat2.OID
                 oOutBuffer.Shape = oLine
-                Dim oNothing1 As Object = oInsertCursor.InsertFeature(oOutBuffer)
+                oInsertCursor.InsertFeature(oOutBuffer)
                 ' ReverseOrientation leaves the length unchanged. The copy is marked 1 instead of
                 ' 0 and its OIDs are swapped to match the new direction.
                 If bAddDuplicates = True Then
@@ -302,7 +302,7 @@ Partial Module PointGeometryTools
                     oOutBuffer.Value(iAttrIndex2) = oInFeat2.OID
                     oOutBuffer.Value(iAttrIndex13) = oInFeat.OID
                     oOutBuffer.Shape = oLine
-                    Dim oNothing As Object = oInsertCursor.InsertFeature(oOutBuffer)
+                    oInsertCursor.InsertFeature(oOutBuffer)
                 End If
 
                 ET_ConnectToClosestPoint = oOutFC
@@ -313,7 +313,7 @@ Partial Module PointGeometryTools
             oTin = New clsTin
             ' The third argument is a field name from the string table, where the other tools pass
             ' an empty string or the weight field.
-            iStat = oTin.LoadPoints(pInFC, dMinGap, StringTable.GetString(64714))
+            iStat = oTin.LoadPoints(pInFC, dTolerance, StringTable.GetString(64714))
             If iStat >= 0 Then
                 Return Nothing
             End If
@@ -333,9 +333,9 @@ Partial Module PointGeometryTools
 
         Catch Exception As Exception
             sMessage = Exception.Message
-            sSQL = StringTable.GetString(64979)
+            sTitle = StringTable.GetString(64979)
             bStatE = False
-            bStatE = DialogHelper.AddMsgNoArcmap(sMessage, sSQL, bStatE)
+            bStatE = DialogHelper.AddMsgNoArcmap(sMessage, sTitle, bStatE)
             ET_ConnectToClosestPoint = Nothing
             Exit Function
         Finally
@@ -363,21 +363,21 @@ Partial Module PointGeometryTools
         Dim oTin As clsTin
         Dim oOutFC As IFeatureClass
 
-        Dim oEnvActivePart As IEnvelope
-        Dim dActiveViewDiag As Double
+        Dim oExtent As IEnvelope
+        Dim dTolerance As Double
 
         Try
             oGeoDataset = CType(pInFC, IGeoDataset)
-            oEnvActivePart = oGeoDataset.Extent
-            dEnvActivePartWidth = oEnvActivePart.Width + oEnvActivePart.Height
+            oExtent = oGeoDataset.Extent
+            dEnvActivePartWidth = oExtent.Width + oExtent.Height
             oSpatRef = oGeoDataset.SpatialReference
-            dActiveViewDiag = ArcMapHelper.GetTolerance(pInFC)
+            dTolerance = ArcMapHelper.GetTolerance(pInFC)
 
             oHEdges = New List(Of clsHEdge)
             oTin = New clsTin
             ' The whole TIN pipeline depends on LoadPoints. A non-negative status returns Nothing
             ' with no message.
-            iStat = oTin.LoadPoints(pInFC, dActiveViewDiag, "")
+            iStat = oTin.LoadPoints(pInFC, dTolerance, "")
             If iStat < 0 Then
                 ' Edges no longer than dMaxGap are taken as candidates for densifying.
                 oHEdges = oTin.FindDensifyEdges(dMaxGap)
@@ -401,9 +401,9 @@ Partial Module PointGeometryTools
 
         Catch Exception As Exception
             Dim sMessage As String = Exception.Message
-            Dim sSQL As String = StringTable.GetString(65028)
+            Dim sTitle As String = StringTable.GetString(65028)
             bStatE = False
-            DialogHelper.AddMsgNoArcmap(sMessage, sSQL, bStatE)
+            DialogHelper.AddMsgNoArcmap(sMessage, sTitle, bStatE)
             ETC_DensifyPoints = Nothing
         End Try
 
@@ -425,19 +425,19 @@ Partial Module PointGeometryTools
         Dim oTin As clsTin
         Dim oOutFC As IFeatureClass
 
-        Dim oEnvActivePart As IEnvelope
-        Dim dActiveViewDiag As Double
+        Dim oExtent As IEnvelope
+        Dim dTolerance As Double
 
         Try
             oGeoDataset = CType(pInFC, IGeoDataset)
-            oEnvActivePart = oGeoDataset.Extent
-            dEnvActivePartWidth = oEnvActivePart.Width + oEnvActivePart.Height
+            oExtent = oGeoDataset.Extent
+            dEnvActivePartWidth = oExtent.Width + oExtent.Height
             oSpatRef = oGeoDataset.SpatialReference
-            dActiveViewDiag = ArcMapHelper.GetTolerance(pInFC)
+            dTolerance = ArcMapHelper.GetTolerance(pInFC)
 
             oHEdges = New List(Of clsHEdge)
             oTin = New clsTin
-            iStat = oTin.LoadPoints(pInFC, dActiveViewDiag, "")
+            iStat = oTin.LoadPoints(pInFC, dTolerance, "")
             If iStat < 0 Then
                 oHEdges = oTin.FindDensifyEdges(dMaxGap)
                 If oHEdges Is Nothing = False Then
@@ -459,9 +459,9 @@ Partial Module PointGeometryTools
 
         Catch Exception As Exception
             Dim sMessage As String = Exception.Message
-            Dim sSQL As String = StringTable.GetString(65063)
+            Dim sTitle As String = StringTable.GetString(65063)
             bStatE = False
-            DialogHelper.AddMsgNoArcmap(sMessage, sSQL, bStatE)
+            DialogHelper.AddMsgNoArcmap(sMessage, sTitle, bStatE)
             ETC_ConnectRoadPoints = Nothing
         End Try
 
@@ -481,21 +481,21 @@ Partial Module PointGeometryTools
         Dim oTin As clsTin
         Dim oOutFC As IFeatureClass
 
-        Dim oEnvActivePart As IEnvelope
-        Dim dActiveViewDiag As Double
+        Dim oExtent As IEnvelope
+        Dim dTolerance As Double
 
         Try
             oGeoDataset = CType(pInFC, IGeoDataset)
-            oEnvActivePart = oGeoDataset.Extent
-            dEnvActivePartWidth = oEnvActivePart.Width + oEnvActivePart.Height
+            oExtent = oGeoDataset.Extent
+            dEnvActivePartWidth = oExtent.Width + oExtent.Height
             oSpatRef = oGeoDataset.SpatialReference
-            dActiveViewDiag = ArcMapHelper.GetTolerance(pInFC)
+            dTolerance = ArcMapHelper.GetTolerance(pInFC)
 
             oHEdges = New List(Of clsHEdge)
             oTin = New clsTin
             ' The weight field is read while the points load. Its values drive which points
             ' removeDataPointsByWeight drops.
-            iStat = oTin.LoadPoints(pInFC, dActiveViewDiag, sWeightField)
+            iStat = oTin.LoadPoints(pInFC, dTolerance, sWeightField)
             If iStat < 0 Then
                 ' The status is ignored. The points left in the TIN are written out whether or not
                 ' weeding reported success.
@@ -512,9 +512,9 @@ Partial Module PointGeometryTools
 
         Catch Exception As Exception
             Dim sMessage As String = Exception.Message
-            Dim sSQL As String = StringTable.GetString(65106)
+            Dim sTitle As String = StringTable.GetString(65106)
             bStatE = False
-            DialogHelper.AddMsgNoArcmap(sMessage, sSQL, bStatE)
+            DialogHelper.AddMsgNoArcmap(sMessage, sTitle, bStatE)
             ETC_WeedPointsbyWeight = Nothing
         End Try
 
