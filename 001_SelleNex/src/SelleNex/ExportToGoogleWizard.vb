@@ -1,4 +1,4 @@
-Option Strict Off
+﻿Option Strict Off
 Option Explicit On
 
 Imports ESRI.ArcGIS.esriSystem
@@ -12,7 +12,7 @@ Imports App.GraphicElements
 Namespace SelleNex
 ''' <summary>
 ''' A two-page wizard. Page one collects the output name, description, file, feature scope and the
-''' integer passed as label scale. Page two edits one LayersTable row per layer. Settings the grid
+''' number of decimal places. Page two edits one LayersTable row per layer. Settings the grid
 ''' does not show live in layers under the layer name, so a row and its entry are always matched by
 ''' that name.
 ''' </summary>
@@ -74,7 +74,7 @@ Public Class ExportToGoogleWizard
         Dim geoCoordinateSystem As IGeographicCoordinateSystem
         Dim pSRFact As SpatialReferenceEnvironment = New SpatialReferenceEnvironment
         ' Output is always geographic WGS 84 (EPSG 4326), the coordinate system KML uses.
-        geoCoordinateSystem = pSRFact.CreateGeographicCoordinateSystem(4326)
+        geoCoordinateSystem = pSRFact.CreateGeographicCoordinateSystem(esriSRGeoCSType.esriSRGeoCS_WGS1984)
         outSpatRef = geoCoordinateSystem
         ' The false origin sits at the lower-left corner of the longitude and latitude range with
         ' 1,000,000 units per degree, so stored coordinates resolve to 0.000001 degree, about six
@@ -251,24 +251,24 @@ Public Class ExportToGoogleWizard
             Dim strOutputName As String = NameBox.Text
             Dim strOutputDesc As String = DescriptionBox.Text
             Dim strOutputFile As String = txtResult.Text
-            Dim strAltitudeMode As String = String.Empty
+            Dim strFeatureScope As String = String.Empty
 
-            ' Despite its name, this string carries the feature scope chosen on page one.
+            ' The feature scope chosen on page one.
             ' exportLayers compares it against the same four VMsg values to decide which features
             ' to read.
             If AllOption.Checked = True Then
-                strAltitudeMode = StringTable.VMsg(125441)
+                strFeatureScope = StringTable.VMsg(125441)
             ElseIf DefaultOption.Checked = True Then
-                strAltitudeMode = StringTable.VMsg(281749)
+                strFeatureScope = StringTable.VMsg(281749)
             ElseIf SelectedOption.Checked = True Then
-                strAltitudeMode = StringTable.VMsg(281756)
+                strFeatureScope = StringTable.VMsg(281756)
             ElseIf VisibleOption.Checked = True Then
-                strAltitudeMode = StringTable.VMsg(281763)
+                strFeatureScope = StringTable.VMsg(281763)
             End If
-            Dim lngLabelScale As Integer
+            Dim intDecimalPlaces As Integer
             ' validateWP1 only guarantees PrecisionBox is not empty. Text that CInt cannot convert
             ' throws here, and the outer Catch leaves without a message or an export.
-            lngLabelScale = CInt(Me.PrecisionBox.Text)
+            intDecimalPlaces = CInt(Me.PrecisionBox.Text)
 
             Dim pKml As ExportStatusForm
             Dim err As String = String.Empty
@@ -282,7 +282,7 @@ Public Class ExportToGoogleWizard
             ' Shown before export starts.
             DialogHelper.showMsgBox(c1, wizTitle, c2)
 
-            If exportLayers(strOutputName, strOutputDesc, strOutputFile, strAltitudeMode, lngLabelScale, LayersTable, layers) Then
+            If exportLayers(strOutputName, strOutputDesc, strOutputFile, strFeatureScope, intDecimalPlaces, LayersTable, layers) Then
                 pKml.labInfo.Text = StringTable.VMsg(181610)
                 c1 = StringTable.VMsg(54129)
                 c2 = True
@@ -540,7 +540,7 @@ Public Class ExportToGoogleWizard
                                 ' esriFieldType values 0 to 3 are SmallInteger, Integer, Single
                                 ' and Double, so numFields lists the fields offered as a numeric
                                 ' height source.
-                                If pField.Type < 4 Then
+                                If pField.Type < esriFieldType.esriFieldTypeString Then
                                     pKmlLayer.numFields.Add(pField.Name)
                                 End If
                             End If
@@ -591,7 +591,7 @@ Public Class ExportToGoogleWizard
     ''' and folder items, then table folder items, then features. Returns True only when the file is
     ''' complete, and False with a message after an exception or an invalid layer.
     ''' </summary>
-    Private Function exportLayers(ByVal outputName As String, ByVal outputDesc As String, ByVal outputFile As String, ByVal strAltMode As String, ByVal iLblScale As Integer, ByRef outTable As DataTable, ByRef layers As Collection) As Boolean
+    Private Function exportLayers(ByVal outputName As String, ByVal outputDesc As String, ByVal outputFile As String, ByVal strScope As String, ByVal intDecimalPlaces As Integer, ByRef outTable As DataTable, ByRef layers As Collection) As Boolean
 
         Dim pApp As ESRI.ArcGIS.Framework.IApplication
         pApp = SharedState.MxApplication
@@ -746,7 +746,7 @@ Public Class ExportToGoogleWizard
 
                 ' The Default scope reads only the features that pass the layer's definition
                 ' query.
-                If strAltMode = StringTable.VMsg(281749) Then
+                If strScope = StringTable.VMsg(281749) Then
                     '^ Export the features of the layer definition query
                     Dim qDef As String = CType(pLayer, IFeatureLayerDefinition).DefinitionExpression
                     pQueryFilter = New QueryFilter
@@ -754,7 +754,7 @@ Public Class ExportToGoogleWizard
                     pSelectionSet = Nothing
                     pFeatureCount = tmpCS.layerFC.FeatureCount(pQueryFilter)
 
-                ElseIf strAltMode = StringTable.VMsg(281756) Then
+                ElseIf strScope = StringTable.VMsg(281756) Then
                     '^ Export the selection from the selected layer
                     pFtrSel = CType(pLayer, IFeatureSelection)
                     ' The Selected scope uses the layer's current selection. With nothing
@@ -762,7 +762,7 @@ Public Class ExportToGoogleWizard
                     pSelectionSet = pFtrSel.SelectionSet
                     pFeatureCount = pSelectionSet.Count
 
-                ElseIf strAltMode = StringTable.VMsg(281763) Then
+                ElseIf strScope = StringTable.VMsg(281763) Then
                     '^! Export features spatially within current view extent
                     pFtrSel = CType(pLayer, IFeatureSelection)
                     'get the selection set from the current extent
@@ -806,7 +806,7 @@ Public Class ExportToGoogleWizard
                 ' A simple renderer has one symbol, so features are read unsorted. The selection
                 ' scopes search the selection set, and the others search the feature class.
                 If LayerType = StringTable.VMsg(119957) Then
-                    If strAltMode = StringTable.VMsg(281756) Or strAltMode = StringTable.VMsg(281763) Then
+                    If strScope = StringTable.VMsg(281756) Or strScope = StringTable.VMsg(281763) Then
                         Dim pSortCursor As ESRI.ArcGIS.Geodatabase.ICursor = Nothing
                         pSelectionSet.Search(pQueryFilter, False, pSortCursor)
                         pListCursor = pSortCursor
@@ -828,15 +828,15 @@ Public Class ExportToGoogleWizard
                         sortField = CType(Split(tmpCS.styleDictionary.Item(StringTable.VMsg(119914)), StringTable.VMsg(63047), -1)(3), Integer)
                     End If
 
-                    pListCursor = sortLayer(tmpCS.layerFC, ZValue, sortField, strAltMode, pSelectionSet, pQueryFilter)
+                    pListCursor = sortLayer(tmpCS.layerFC, ZValue, sortField, strScope, pSelectionSet, pQueryFilter)
 
                 End If
 
                 '^ Set Altitude mode or not
                 Dim zFromValue As Double = 0.0
-                Dim strAbsoluteAlt As String = String.Empty
-                Dim strAltitudeMode As String = StringTable.VMsg(74181)
-                Dim strExtrude As String = StringTable.VMsg(74181)
+                Dim strAltitudeMode As String = String.Empty
+                Dim strExtrudeFlag As String = StringTable.VMsg(74181)
+                Dim strGroundFlag As String = StringTable.VMsg(74181)
 
                 ' A constant height source takes ZValue as a number. Text that CType cannot
                 ' convert throws and ends the export through the Catch.
@@ -844,31 +844,31 @@ Public Class ExportToGoogleWizard
                     zFromValue = CType(tmpCS.layerZValue, Double)
                 End If
                 ' With a height source, each of the two grid Altitude values gets its own altitude
-                ' string, and the Extrude check is passed through strAltitudeMode. Any other
-                ' Altitude value, or no height source, gets VMsg(216850) and sets strExtrude
+                ' string, and the Extrude check is passed through strExtrudeFlag. Any other
+                ' Altitude value, or no height source, gets VMsg(216850) and sets strGroundFlag
                 ' instead.
                 If tmpCS.layerZFrom <> StringTable.VMsg(174643) Then
                     If tmpCS.settingAltitude = StringTable.VMsg(215250) Then
-                        strAbsoluteAlt = StringTable.VMsg(216800)
+                        strAltitudeMode = StringTable.VMsg(216800)
                         If tmpCS.bExtrude = True Then
-                            strAltitudeMode = StringTable.VMsg(53377)
+                            strExtrudeFlag = StringTable.VMsg(53377)
                         End If
                     ElseIf tmpCS.settingAltitude = StringTable.VMsg(215267) Then
-                        strAbsoluteAlt = StringTable.VMsg(216817)
+                        strAltitudeMode = StringTable.VMsg(216817)
                         If tmpCS.bExtrude = True Then
-                            strAltitudeMode = StringTable.VMsg(53377)
+                            strExtrudeFlag = StringTable.VMsg(53377)
                         End If
                     Else
-                        strAbsoluteAlt = StringTable.VMsg(216850)
-                        strExtrude = StringTable.VMsg(53377)
+                        strAltitudeMode = StringTable.VMsg(216850)
+                        strGroundFlag = StringTable.VMsg(53377)
                     End If
                 Else
-                    strAbsoluteAlt = StringTable.VMsg(216850)
-                    strExtrude = StringTable.VMsg(53377)
+                    strAltitudeMode = StringTable.VMsg(216850)
+                    strGroundFlag = StringTable.VMsg(53377)
                 End If
 
                 Dim pCS2 As New Collection
-                writeLayercs(tmpCS, pListCursor, pFeatureCount, writer, iLblScale, zFromValue, strAbsoluteAlt, strAltitudeMode, strExtrude, pCS2)
+                writeLayercs(tmpCS, pListCursor, pFeatureCount, writer, intDecimalPlaces, zFromValue, strAltitudeMode, strExtrudeFlag, strGroundFlag, pCS2)
 
             Next tmyrow
 
@@ -900,14 +900,7 @@ Public Class ExportToGoogleWizard
             Return True
 
         Catch ex As Exception
-            Dim tempMsg As String
-            Dim attrCaption As String
-            Dim attrPrompt As Boolean
-            tempMsg = StringTable.VMsg(54023) & ex.Message
-            attrCaption = Me.Name
-            attrPrompt = True
-            DialogHelper.showMsgBox(tempMsg, attrCaption, attrPrompt)
-            Me.Name = attrCaption
+            DialogHelper.showMsgBox(StringTable.VMsg(54023) & ex.Message, Me.Name, True)
             Return False
 
         Finally
@@ -934,7 +927,7 @@ Public Class ExportToGoogleWizard
         Dim pFeatureRenderer As IFeatureRenderer
         Dim pLegendInfo As ILegendInfo
         Dim styleDictionary As Dictionary(Of String, String) = New Dictionary(Of String, String)
-        Dim styleDictionaryVB As Dictionary(Of String, String) = New Dictionary(Of String, String)
+        Dim seenLabels As Dictionary(Of String, String) = New Dictionary(Of String, String)
 
         Try
             pGeoFeatureLayer = CType(pFtrLayer, IGeoFeatureLayer)
@@ -1078,9 +1071,9 @@ Public Class ExportToGoogleWizard
                     curLabel = Replace(pClassBreaksRender.Label(i), StringTable.VMsg(63047), "")    'replace the comma with blank
 
                     'Graduated Symbols may have the same lables
-                    If Not styleDictionaryVB.ContainsKey(curLabel) Then
+                    If Not seenLabels.ContainsKey(curLabel) Then
 
-                        styleDictionaryVB.Add(curLabel, StringTable.VMsg(53377))
+                        seenLabels.Add(curLabel, StringTable.VMsg(53377))
 
                         ' The symbol values are prepended below, so sort order ends at position 3,
                         ' lower bound at 4 and upper bound at 5.
@@ -1187,11 +1180,11 @@ cleanup:
 
         Try
             Dim labelSymbol As String = styleDictionary.Item(StringTable.VMsg(119914))
-            Dim fCSym As String = Split(labelSymbol, StringTable.VMsg(63047), -1)(0)
+            Dim rendererTag As String = Split(labelSymbol, StringTable.VMsg(63047), -1)(0)
             Dim labelValue As String = Split(labelSymbol, StringTable.VMsg(63047), -1)(1)
 
-            Dim swiftFields As IFields = pFeature.Fields
-            Dim labelIndex As Integer = swiftFields.FindField(labelValue)
+            Dim featureFields As IFields = pFeature.Fields
+            Dim labelIndex As Integer = featureFields.FindField(labelValue)
 
             If labelIndex = -1 Then
                 getLabelString = String.Empty
@@ -1201,7 +1194,7 @@ cleanup:
             ' Unique values match by the string form of the feature value against the dictionary
             ' keys, so the renderer value and ToString must format alike. An unmatched value falls
             ' back to the default key.
-            If fCSym = StringTable.VMsg(119933) Then
+            If rendererTag = StringTable.VMsg(119933) Then
                 Dim tmpDValue As Object = pFeature.Value(labelIndex).ToString
                 Dim bFound As Boolean = False
 
@@ -1221,13 +1214,13 @@ cleanup:
 
                 strLabel = labelName & StringTable.VMsg(66581) & foundSym
 
-            ElseIf fCSym = StringTable.VMsg(119946) Then
+            ElseIf rendererTag = StringTable.VMsg(119946) Then
                 If pFeature.Value(labelIndex) Is Nothing OrElse IsDBNull(pFeature.Value(labelIndex)) Then
                     getLabelString = String.Empty
                     GoTo ExitSub
                 End If
 
-                Dim swiftFieldValue As Double = CDbl(pFeature.Value(labelIndex))
+                Dim fieldValue As Double = CDbl(pFeature.Value(labelIndex))
                 Dim normValue As String = Split(labelSymbol, StringTable.VMsg(63047), -1)(2)
                 Dim bUseNorm As Boolean
                 Dim normField As Integer
@@ -1235,7 +1228,7 @@ cleanup:
                 If normValue = StringTable.VMsg(282553) Then
                     bUseNorm = False
                 Else
-                    normField = swiftFields.FindField(normValue)
+                    normField = featureFields.FindField(normValue)
 
                     If normField = -1 Then
                         bUseNorm = False
@@ -1264,7 +1257,7 @@ cleanup:
                                 getLabelString = String.Empty
                                 GoTo ExitSub
                             End If
-                            Dim tmpVal As Double = swiftFieldValue / normVal
+                            Dim tmpVal As Double = fieldValue / normVal
                             ' The header key comes first, so the first class has index 1.
                             If ikey = 1 Then
                                 If tmpVal <= tmpMax Then
@@ -1290,7 +1283,7 @@ cleanup:
                             ' Both bounds are inclusive, so a value on a shared break, such as 10
                             ' with 0–10 and 10–20, fits both classes and the first key enumerated
                             ' wins.
-                            If swiftFieldValue >= tmpMin And swiftFieldValue <= tmpMax Then
+                            If fieldValue >= tmpMin And fieldValue <= tmpMax Then
                                 foundSym = fKey
                                 strLabel = labelName & StringTable.VMsg(66581) & foundSym
                                 Exit For
@@ -1339,7 +1332,7 @@ ExitSub:
                 For i = 0 To flds.FieldCount - 1
                     fld = flds.Field(i)
                     ' esriFieldType 4 is String, so text fields qualify here but not in numFields.
-                    If fld.Type < 5 Then
+                    If fld.Type <= esriFieldType.esriFieldTypeString Then
                         sname = fld.Name
                         Exit For
                     End If
@@ -1360,7 +1353,7 @@ ExitSub:
     ''' with the query filter applied in both cases. Returns Nothing after a message on failure.
     ''' </summary>
     Private Function sortLayer(ByVal inFC As IFeatureClass, ByVal sortFieldName As String, _
-                              ByVal ascending As Integer, ByVal strAltMode As String, _
+                              ByVal ascending As Integer, ByVal strScope As String, _
                               ByVal ipFeatureSelection As ISelectionSet, _
                               ByVal ipQueryFilter As IQueryFilter) As IFeatureCursor
 
@@ -1377,7 +1370,7 @@ ExitSub:
             gpSortTool = New TableSort
 
             With gpSortTool
-                If strAltMode = StringTable.VMsg(281756) Or strAltMode = StringTable.VMsg(281763) Then
+                If strScope = StringTable.VMsg(281756) Or strScope = StringTable.VMsg(281763) Then
                     .SelectionSet = ipFeatureSelection
                 Else
                     .Table = ipTable
@@ -1486,7 +1479,7 @@ ExitSub:
             Dim listLeft As Integer
             Dim listTop As Integer
             Dim layerName As String
-            Dim TabString As System.Drawing.Size
+            Dim cellSize As System.Drawing.Size
 
             layerName = LayerGrid.Item(0, initTabRow).Value.ToString
 
@@ -1495,8 +1488,8 @@ ExitSub:
             ' cell.
             listLeft = MainWizard.Left + LayerPage.Left + LayerGrid.Left + cellRectangle.Left
             listTop = MainWizard.Top + LayerPage.Top + LayerGrid.Top + cellRectangle.Top
-            TabString = LayerGrid.Item(initTabColumn, initTabRow).Size
-            width = TabString.Width
+            cellSize = LayerGrid.Item(initTabColumn, initTabRow).Size
+            width = cellSize.Width
 
             '---------------------------------------------------
             '^!Convert the available Vertical Source list to array
@@ -1729,12 +1722,12 @@ ExitSub:
 
                 ElseIf OptionList.Text = StringTable.VMsg(120384) Then
                     'Numeric  
-                    Dim absFChannel As String = LayerGrid.Item(4, initTabRow).Value.ToString
+                    Dim zValueField As String = LayerGrid.Item(4, initTabRow).Value.ToString
 
                     'Remove ZValue if the selected ZFrom value is not a proper field,
                     'because layer is changed, same field name in new layer may be numeric
                     'in previous one, may be text in current layer
-                    If pKMLLayer.numFields.Contains(absFChannel) = False Then
+                    If pKMLLayer.numFields.Contains(zValueField) = False Then
                         ' A field name that is not a numeric field of this layer is cleared.
                         LayerGrid.Item(4, initTabRow).Value = String.Empty
                     End If
@@ -1879,11 +1872,11 @@ ExitSub:
     Private Sub writeLayercs(ByRef curStruct As ArcMapHelper.LayerExportOptions, ByRef pCursor As IFeatureCursor, _
                             ByVal totFeatures As Integer, _
                            ByRef writer As System.Xml.XmlTextWriter, _
-                           ByVal sngLayerScale As Integer, _
+                           ByVal intDecimalPlaces As Integer, _
                            ByVal zFromValue As Double, _
-                           ByVal strAbsoluteAltitude As String, _
                            ByVal strAltitudeMode As String, _
-                           ByVal strExtrude As String, _
+                           ByVal strExtrudeFlag As String, _
+                           ByVal strGroundFlag As String, _
                            ByRef pLabelDictionary As Collection)
 
         ' Writes one folder for the layer and, unless the renderer is simple, a sub-folder per run
@@ -1946,8 +1939,8 @@ ExitSub:
                     End If
                 End If
 
-                ArcMapHelper.WriteKMLFeatures(pUpdateFeature, curStruct, writer, sngLayerScale, zFromValue, _
-                                                    strAbsoluteAltitude, strAltitudeMode, strExtrude, pLabelValue, outSpatRef)
+                ArcMapHelper.WriteKMLFeatures(pUpdateFeature, curStruct, writer, intDecimalPlaces, zFromValue, _
+                                                    strAltitudeMode, strExtrudeFlag, strGroundFlag, pLabelValue, outSpatRef)
 
                 numFeatures += 1
 

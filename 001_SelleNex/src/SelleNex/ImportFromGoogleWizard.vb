@@ -962,7 +962,7 @@ Public Class ImportFromGoogleWizard
             Dim pSpatialReferenceEnvironment As ISpatialReferenceFactory = New SpatialReferenceEnvironment
             ' WGS 84 geographic coordinates, matching the longitude/latitude order that
             ' parseCoords reads.
-            Dim sourceSpatRef As ISpatialReference2 = CType(pSpatialReferenceEnvironment.CreateGeographicCoordinateSystem(4326), ISpatialReference2)
+            Dim sourceSpatRef As ISpatialReference2 = CType(pSpatialReferenceEnvironment.CreateGeographicCoordinateSystem(esriSRGeoCSType.esriSRGeoCS_WGS1984), ISpatialReference2)
             ' The false origin is (-180, -90) at 1,000,000 units per degree. This gives a
             ' resolution of 0.000001 degree, about 0.11 m at the equator.
             sourceSpatRef.SetFalseOriginAndUnits(-180, -90, 1000000)

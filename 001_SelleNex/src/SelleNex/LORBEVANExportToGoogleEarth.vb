@@ -446,38 +446,38 @@ Public Class LORBEVANExportToGoogleEarth
                             End If
                             pGPUt.DecodeFeatureLayer(pTheDataObject, pFC, Nothing)
                             If pFC.ShapeType = esriGeometryType.esriGeometryPolygon Then
-                                Dim cHChg As IGPParameterEdit
+                                Dim pParamEdit As IGPParameterEdit
                                 ' Indices 11 to 14 are line colour, fill colour, line width and
                                 ' the boolean at 14. Polygons enable all four, polylines disable
                                 ' only the fill colour, and points and multipoints disable all
                                 ' four. Other shape types leave them as they were.
-                                cHChg = paramvalues.Element(11)
-                                cHChg.Enabled = True
-                                cHChg = paramvalues.Element(12)
-                                cHChg.Enabled = True
-                                cHChg = paramvalues.Element(13)
-                                cHChg.Enabled = True
-                                cHChg = paramvalues.Element(14)
-                                cHChg.Enabled = True
+                                pParamEdit = paramvalues.Element(11)
+                                pParamEdit.Enabled = True
+                                pParamEdit = paramvalues.Element(12)
+                                pParamEdit.Enabled = True
+                                pParamEdit = paramvalues.Element(13)
+                                pParamEdit.Enabled = True
+                                pParamEdit = paramvalues.Element(14)
+                                pParamEdit.Enabled = True
                             ElseIf pFC.ShapeType = esriGeometryType.esriGeometryPolyline Then
-                                Dim cHChg As IGPParameterEdit
-                                cHChg = paramvalues.Element(11)
-                                cHChg.Enabled = True
-                                cHChg = paramvalues.Element(12)
-                                cHChg.Enabled = False
-                                cHChg = paramvalues.Element(13)
-                                cHChg.Enabled = True
-                                cHChg = paramvalues.Element(14)
-                                cHChg.Enabled = True
+                                Dim pParamEdit As IGPParameterEdit
+                                pParamEdit = paramvalues.Element(11)
+                                pParamEdit.Enabled = True
+                                pParamEdit = paramvalues.Element(12)
+                                pParamEdit.Enabled = False
+                                pParamEdit = paramvalues.Element(13)
+                                pParamEdit.Enabled = True
+                                pParamEdit = paramvalues.Element(14)
+                                pParamEdit.Enabled = True
                             ElseIf pFC.ShapeType = esriGeometryType.esriGeometryPoint Or pFC.ShapeType = esriGeometryType.esriGeometryMultipoint Then
-                                Dim cHChg As IGPParameterEdit
-                                cHChg = paramvalues.Element(11)
-                                cHChg.Enabled = False
-                                cHChg = paramvalues.Element(12)
-                                cHChg.Enabled = False
-                                cHChg = paramvalues.Element(13)
-                                cHChg.Enabled = False
-                                cHChg = paramvalues.Element(14)
+                                Dim pParamEdit As IGPParameterEdit
+                                pParamEdit = paramvalues.Element(11)
+                                pParamEdit.Enabled = False
+                                pParamEdit = paramvalues.Element(12)
+                                pParamEdit.Enabled = False
+                                pParamEdit = paramvalues.Element(13)
+                                pParamEdit.Enabled = False
+                                pParamEdit = paramvalues.Element(14)
                                 Dim pensureVisble As IGPBoolean = New ESRI.ArcGIS.Geoprocessing.GPBoolean
                                 pensureVisble.Value = True
                                 ' For points and multipoints the boolean at index 14 is forced to
@@ -485,7 +485,7 @@ Public Class LORBEVANExportToGoogleEarth
                                 ' same loop, so that forced value then also enables indices 15 and
                                 ' 16.
                                 pGPUt.PackGPValue(CType(pensureVisble, ESRI.ArcGIS.Geodatabase.IGPValue), CType(paramvalues.Element(14), ESRI.ArcGIS.Geoprocessing.IGPParameter))
-                                cHChg.Enabled = False
+                                pParamEdit.Enabled = False
                             End If
                             ' m_bHasZ is set only when the input layer exists. Index 0 is handled
                             ' before index 5 in this loop, so the Z check at index 5 sees the
@@ -508,21 +508,21 @@ Public Class LORBEVANExportToGoogleEarth
                             ' Returning here ends the loop, so parameters after index 1 keep only
                             ' the standard checks in this pass.
                             If (pFileInfo.Attributes And FileAttributes.ReadOnly) > 0 Then
-                                pMessages.ReplaceError(CInt(p), 2, inParam.DisplayName & " Parameter: Path " & pFileInfo.Name & " is read only")
+                                pMessages.ReplaceError(p, 2, inParam.DisplayName & " Parameter: Path " & pFileInfo.Name & " is read only")
                                 Return pMessages
                             End If
                         Else
-                            pMessages.ReplaceError(CInt(p), 2, inParam.DisplayName & " Parameter: Path " & pFileInfo.Name & " does not exist")
+                            pMessages.ReplaceError(p, 2, inParam.DisplayName & " Parameter: Path " & pFileInfo.Name & " does not exist")
                             Return pMessages
                         End If
 
                         'check if file exists, warning message
                         Dim pTemp As String = UCase(Right(pFileName, 4))
                         If pTemp <> ".KMZ" And pTemp <> ".KML" Then
-                            pMessages.ReplaceError(CInt(p), 2, "Output name must end in .kmz or .kml")
+                            pMessages.ReplaceError(p, 2, "Output name must end in .kmz or .kml")
                         Else
                             If pGPUt.Exists(pTheDataObject) Then
-                                pMessages.ReplaceWarning(CInt(p), "Output file already exists and will be overwritten ")
+                                pMessages.ReplaceWarning(p, "Output file already exists and will be overwritten ")
                             End If
                         End If
                     ElseIf p = 2 Then
@@ -562,7 +562,7 @@ Public Class LORBEVANExportToGoogleEarth
                             pParam.Enabled = True
 
                             If m_bHasZ = False Then
-                                pMessages.ReplaceError(CInt(p), 2, "Layer does not contain Z values.  Low transparency option only works with feature classes that contain Z values.")
+                                pMessages.ReplaceError(p, 2, "Layer does not contain Z values.  Low transparency option only works with feature classes that contain Z values.")
                             End If
                         ElseIf stext = "obsc_Medium_Transparency" Then
                             Dim pParam As IGPParameterEdit
@@ -634,7 +634,7 @@ Public Class LORBEVANExportToGoogleEarth
                         Dim pValue2 As IGPValue = pGPUt.UnpackGPValue(paramInfo2)
                         Dim pLayerName3 As String = pValue2.GetAsText()
                         If pLayerName3 = "obsc_Low_Transparency" Then
-                            pMessages.ReplaceError(CInt(p), 2, inParam.DisplayName & " Transparency is Medium, 1:250,000")
+                            pMessages.ReplaceError(p, 2, inParam.DisplayName & " Transparency is Medium, 1:250,000")
                         End If
 
                     ElseIf p = 7 Then
@@ -642,7 +642,7 @@ Public Class LORBEVANExportToGoogleEarth
                         Dim pValue2 As IGPValue = pGPUt.UnpackGPValue(paramInfo2)
                         Dim pLayerName3 As String = pValue2.GetAsText()
                         If pLayerName3 = "obsc_Medium_Transparency" Then
-                            pMessages.ReplaceError(CInt(p), 2, inParam.DisplayName & " Transparency is Medium, 1:250,000")
+                            pMessages.ReplaceError(p, 2, inParam.DisplayName & " Transparency is Medium, 1:250,000")
                         End If
                     End If
                 End If
@@ -667,7 +667,7 @@ Public Class LORBEVANExportToGoogleEarth
         Dim bLabel As Boolean
         Dim dLineWidth As Double
         Dim intTransparency As Integer
-        Dim inParamzZ_Value As Double
+        Dim dFlyPosition As Double
         Dim pFC As IFeatureClass = Nothing
 
         Try
@@ -756,9 +756,9 @@ Public Class LORBEVANExportToGoogleEarth
                 pTheDataObject = pGPUt.UnpackGPValue(pTheDataObject)
             End If
             If IsNumeric(pTheDataObject.GetAsText()) = True Then
-                inParamzZ_Value = CDbl(pTheDataObject.GetAsText())
+                dFlyPosition = CDbl(pTheDataObject.GetAsText())
             Else
-                inParamzZ_Value = 0
+                dFlyPosition = 0
             End If
 
             param = pParams.Element(8)
@@ -993,7 +993,7 @@ Public Class LORBEVANExportToGoogleEarth
             ' layerZValue holds the fly position number for the medium option and the Z field name
             ' for the low option. For the other options it is not set here.
             If strTransparency = "obsc_Medium_Transparency" Then
-                bagLayer.layerZValue = inParamzZ_Value.ToString()
+                bagLayer.layerZValue = dFlyPosition.ToString()
             ElseIf strTransparency = "obsc_Low_Transparency" Then
                 bagLayer.layerZValue = strZ_Value
             End If
@@ -1161,8 +1161,8 @@ Public Class LORBEVANExportToGoogleEarth
 
             Dim flyToAltitude As Double = 0.0
             Dim strAltitudeMode As String = String.Empty
-            Dim strfolder As String = "0"
-            Dim strfolder2 As String = "0"
+            Dim strExtrudeFlag As String = "0"
+            Dim strGroundFlag As String = "0"
 
             If layerBag.layerZFrom = "obsc_Medium_Transparency" Then
                 ' Only the medium option supplies a fly-to altitude. layerZValue came from
@@ -1171,26 +1171,26 @@ Public Class LORBEVANExportToGoogleEarth
             End If
 
             ' The high option, or any altitude setting other than the two known ones, uses the
-            ' third mode and sets strfolder2. Clamped and relative set strfolder only when
+            ' third mode and sets strGroundFlag. Clamped and relative set strExtrudeFlag only when
             ' extrusion is on.
             If layerBag.layerZFrom <> "obsc_High_Transparency" Then
                 If layerBag.settingAltitude = "obsc_Clamped" Then
                     strAltitudeMode = "obsc_ClampLower"
                     If layerBag.bExtrude Then
-                        strfolder = "1"
+                        strExtrudeFlag = "1"
                     End If
                 ElseIf layerBag.settingAltitude = "obsc_Relative" Then
                     strAltitudeMode = "obsc_Weight"
                     If layerBag.bExtrude Then
-                        strfolder = "1"
+                        strExtrudeFlag = "1"
                     End If
                 Else
                     strAltitudeMode = "param_Folder_Name"
-                    strfolder2 = "1"
+                    strGroundFlag = "1"
                 End If
             Else
                 strAltitudeMode = "param_Folder_Name"
-                strfolder2 = "1"
+                strGroundFlag = "1"
             End If
 
             Dim shapeFeature As IFeature
@@ -1230,7 +1230,7 @@ Public Class LORBEVANExportToGoogleEarth
                     Exit Do
                 End If
 
-                ArcMapHelper.WriteKMLFeatures(shapeFeature, layerBag, kmlDoc, inIntDecimalPlaces, flyToAltitude, strAltitudeMode, strfolder, strfolder2, featurename, spatRef)
+                ArcMapHelper.WriteKMLFeatures(shapeFeature, layerBag, kmlDoc, inIntDecimalPlaces, flyToAltitude, strAltitudeMode, strExtrudeFlag, strGroundFlag, featurename, spatRef)
 
                 ' next feature
                 shapeFeature = shapeFeatCursor.NextFeature
