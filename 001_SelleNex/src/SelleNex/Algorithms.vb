@@ -269,7 +269,7 @@ Module Algorithms
         Dim xDist, yDist, radDist As Double
         Dim cnt As Integer
         Dim desiredAngle As Double
-        Dim xCenter, yCenter, x, y As Double
+        Dim xOffset, yOffset, x, y As Double
         Const angle_incr As Double = 0.02 ' rads
         Dim pi As Double = 4 * Atan(1)
 
@@ -302,8 +302,8 @@ Module Algorithms
                         ' desired angle
                         desiredAngle = startAngle + (cnt * angle_incr)
                         ' get points on arc or within domain and add them to List
-                        xCenter = radDist * Cos(desiredAngle) : yCenter = radDist * Sin(desiredAngle)
-                        x = cenPnt.x + xCenter : y = cenPnt.y + yCenter
+                        xOffset = radDist * Cos(desiredAngle) : yOffset = radDist * Sin(desiredAngle)
+                        x = cenPnt.x + xOffset : y = cenPnt.y + yOffset
 
                         ringPointList.Add(New clsTopPnt(x, y, 0))
                         numOfPnts = numOfPnts + 1
@@ -324,8 +324,8 @@ Module Algorithms
                         ' desired angle
                         desiredAngle = startAngle - (cnt * angle_incr)
                         ' get points on arc or within domain and add them to List
-                        xCenter = radDist * Cos(desiredAngle) : yCenter = radDist * Sin(desiredAngle)
-                        x = cenPnt.x + xCenter : y = cenPnt.y + yCenter
+                        xOffset = radDist * Cos(desiredAngle) : yOffset = radDist * Sin(desiredAngle)
+                        x = cenPnt.x + xOffset : y = cenPnt.y + yOffset
                         ringPointList.Add(New clsTopPnt(x, y, 0))
                         numOfPnts = numOfPnts + 1
                     Next cnt
@@ -348,8 +348,8 @@ Module Algorithms
                         ' desired angle
                         desiredAngle = endAngle - (cnt * angle_incr)
                         ' get points on arc or within domain and add them to List
-                        xCenter = radDist * Cos(desiredAngle) : yCenter = radDist * Sin(desiredAngle)
-                        x = cenPnt.x + xCenter : y = cenPnt.y + yCenter
+                        xOffset = radDist * Cos(desiredAngle) : yOffset = radDist * Sin(desiredAngle)
+                        x = cenPnt.x + xOffset : y = cenPnt.y + yOffset
 
                         ringPointList.Add(New clsTopPnt(x, y, 0))
                         numOfPnts = numOfPnts + 1
@@ -368,8 +368,8 @@ Module Algorithms
                         ' desired angle
                         desiredAngle = endAngle + (cnt * angle_incr)
                         ' get points on arc or within domain and add them to List
-                        xCenter = radDist * Cos(desiredAngle) : yCenter = radDist * Sin(desiredAngle)
-                        x = cenPnt.x + xCenter : y = cenPnt.y + yCenter
+                        xOffset = radDist * Cos(desiredAngle) : yOffset = radDist * Sin(desiredAngle)
+                        x = cenPnt.x + xOffset : y = cenPnt.y + yOffset
 
                         ringPointList.Add(New clsTopPnt(x, y, 0))
                         numOfPnts = numOfPnts + 1

@@ -413,21 +413,21 @@ Namespace SelleNex
 		''' <summary>
 		''' Running register. It starts with all 32 bits set, written as -1.
 		''' </summary>
-		Private myCRCBit As Integer = -1
+		Private myRegister As Integer = -1
 		''' <summary>
 		''' Holds the polynomial the table is built from, not a running value.
 		''' </summary>
-		Private myCRCValue As Integer
+		Private myPolynomial As Integer
 
 		Public Sub New()
 			' Four bytes, matching the array HashFinal returns.
 			HashSizeValue = 32
-			myCRCValue = Crc32Hash.DefaultPolynomial
+			myPolynomial = Crc32Hash.DefaultPolynomial
 			Initialize()
 		End Sub
 		Public Sub New(ByVal Polynomial As Integer)
 			HashSizeValue = 32
-			myCRCValue = Polynomial
+			myPolynomial = Polynomial
 			Initialize()
 		End Sub
 
@@ -435,26 +435,26 @@ Namespace SelleNex
 			For i As Integer = ibStart To ibStart + cbSize - 1
 				' The index is always 0 to 255, since it is the low byte of the register XOR the
 				' input byte.
-				Dim tmp As Integer = (myCRCBit And 255) Xor array(i)
+				Dim tmp As Integer = (myRegister And 255) Xor array(i)
 				' Logical shift right by 8 on a signed Integer. Clearing the low byte first makes
 				' the division exact, and the final mask drops the copied sign bits. Example: -1
 				' becomes -256, then -1, then 16777215.
-				myCRCBit = ((myCRCBit And &HFFFFFF00) \ 256) And &HFFFFFF
-				myCRCBit = myCRCBit Xor myTable(tmp)
+				myRegister = ((myRegister And &HFFFFFF00) \ 256) And &HFFFFFF
+				myRegister = myRegister Xor myTable(tmp)
 			Next i
 		End Sub
 
 		Protected Overrides Function HashFinal() As Byte()
 			' Not applies the final XOR of all 32 bits. BitConverter uses the machine's byte
 			' order, so on little-endian hardware the low byte comes first.
-			Dim CRCCode() As Byte = BitConverter.GetBytes(Not myCRCBit)
+			Dim CRCCode() As Byte = BitConverter.GetBytes(Not myRegister)
 			Return CRCCode
 		End Function
 
 		Public Overrides Sub Initialize()
 			' Reset to all ones so a new hash does not continue from the previous one's register.
-			myCRCBit = -1
-			myTable = genTable(myCRCValue)
+			myRegister = -1
+			myTable = genTable(myPolynomial)
 		End Sub
 
 		Private Shared Function genTable(ByVal Polynomial As Integer) As Integer()

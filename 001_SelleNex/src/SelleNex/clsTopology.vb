@@ -230,7 +230,7 @@ Public Class clsTopology
                 ' removals have a count of 0 and are passed over.
                 If cNode.Value.Count = 1 Then   ' the node is a dangle so remove it
                     nodeIDParent = cNode.Key
-                    opSuccess = cre(nodeIDParent, keyDList)
+                    opSuccess = removeDangleChain(nodeIDParent, keyDList)
                 End If
                 loopCount += 1
             Next
@@ -278,7 +278,7 @@ Public Class clsTopology
         Dim iTop, iPrev, iNext, ringDir As Integer
         Dim iExtCnt, iIntCnt, iFlatCnt As Integer
         Dim iRingCnt, iNestCnt As Integer
-        Dim cRing, oRing, innerRing As clsTopRing
+        Dim cRing, oRing, enclosingRing As clsTopRing
         Dim eMsg As String
         Dim sPrmpt, sTitle As String
         Dim bHalt As Boolean
@@ -653,7 +653,7 @@ Public Class clsTopology
                     End If
                 End If
                 ' Only orientations 1 and -1 are used later. A -1 ring is written as a polygon by
-                ' createPolygons, and a 1 ring is attached by crf as a hole of a -1 ring. Any
+                ' createPolygons, and a 1 ring is attached by findEnclosingRing as a hole of a -1 ring. Any
                 ' other value, as with a flat ring, gives the ring neither role.
                 ringDir = Algorithms.orientation(ringPList(iPrev), ringPList(iTop), ringPList(iNext))
                 cRing.ringOrientation = ringDir
@@ -693,12 +693,12 @@ Public Class clsTopology
                     End If
                 End If
 
-                ' Only 1 rings look for an enclosing ring. A 1 ring for which crf returns Nothing,
+                ' Only 1 rings look for an enclosing ring. A 1 ring for which findEnclosingRing returns Nothing,
                 ' whether none is found or on error, is attached to nothing and is never written.
                 If oRing.ringOrientation = 1 Then ' find the ring that encloses this one
-                    innerRing = crf(oRing)
+                    enclosingRing = findEnclosingRing(oRing)
                     iRingCnt += 1
-                    If innerRing IsNot Nothing Then
+                    If enclosingRing IsNot Nothing Then
                         iNestCnt += 1
                     End If
                 End If
@@ -725,15 +725,15 @@ Public Class clsTopology
         ' therefore reaches the caller instead of the Catch. Once it is open, Finally closes it on
         ' every path, which leaves a partly written file after an error.
         Dim bw As New BinaryWriter(File.Open(outFileName, FileMode.Create))
-        Dim iStep, iProgDelta, bowlCount, subBowlCount As Integer
+        Dim iStep, iProgDelta, loopCount, polyCount As Integer
         Dim ringUA As Boolean
         Dim progressNotifier As Boolean
         Dim loopBack As Boolean
         Dim activeInnerBoundaries As Integer
-        Dim interBone1 As List(Of clsTopPnt)
-        Dim btBone As List(Of clsTopPnt)
-        Dim btBone2 As List(Of clsTopPnt) = New List(Of clsTopPnt)
-        btBone = New List(Of clsTopPnt)
+        Dim segPnts As List(Of clsTopPnt)
+        Dim polyRecords As List(Of clsTopPnt)
+        Dim ringPnts As List(Of clsTopPnt) = New List(Of clsTopPnt)
+        polyRecords = New List(Of clsTopPnt)
         loopBack = False
         activeInnerBoundaries = 0
         progressNotifier = Not (frmProg Is Nothing)
@@ -758,12 +758,12 @@ Public Class clsTopology
                 System.Windows.Forms.Application.DoEvents()
             End If
 
-            bowlCount = 0
-            subBowlCount = 0
-            For Each bowl As clsTopRing In _pList
+            loopCount = 0
+            polyCount = 0
+            For Each faceRing As clsTopRing In _pList
                 '
                 If progressNotifier Then
-                    If bowlCount Mod iProgDelta = 0 Then
+                    If loopCount Mod iProgDelta = 0 Then
                         If frmProg.cancelPressed Then
                             sTitle = StringTable.Word(65812)
                             sPrmpt = StringTable.Word(246872)
@@ -771,66 +771,66 @@ Public Class clsTopology
                             DialogHelper.ShowMessage(sTitle, sPrmpt, bHalt)
                             Return 1000001
                         Else
-                            frmProg.updateProgress("", "", bowlCount)
+                            frmProg.updateProgress("", "", loopCount)
                         End If
                     End If
                 End If
                 '
-                btBone.Clear()
-                btBone2.Clear()
-                If bowl.ringOrientation = -1 Then
-                    outerEdge = bowl.startEdge
+                polyRecords.Clear()
+                ringPnts.Clear()
+                If faceRing.ringOrientation = -1 Then
+                    outerEdge = faceRing.startEdge
                     cEdge = outerEdge
                     loopBack = True
                     ringUA = False
                     Do While loopBack
-                        interBone1 = _segDict.Item(cEdge.segmentID)
+                        segPnts = _segDict.Item(cEdge.segmentID)
                         If cEdge.edgeDirection Then
-                            For idx = 0 To interBone1.Count - 1
-                                If btBone2.Count > 0 Then
-                                    If Not (interBone1.Item(idx).x = btBone2.Item(btBone2.Count - 1).x And interBone1.Item(idx).y = btBone2.Item(btBone2.Count - 1).y) Then
-                                        btBone2.Add(interBone1.Item(idx))
-                                        If interBone1.Item(idx).pType <> 0 Then
+                            For idx = 0 To segPnts.Count - 1
+                                If ringPnts.Count > 0 Then
+                                    If Not (segPnts.Item(idx).x = ringPnts.Item(ringPnts.Count - 1).x And segPnts.Item(idx).y = ringPnts.Item(ringPnts.Count - 1).y) Then
+                                        ringPnts.Add(segPnts.Item(idx))
+                                        If segPnts.Item(idx).pType <> 0 Then
                                             ringUA = True
                                         End If
                                     End If
                                 Else
-                                    btBone2.Add(interBone1.Item(idx))
-                                    If interBone1.Item(idx).pType <> 0 Then
+                                    ringPnts.Add(segPnts.Item(idx))
+                                    If segPnts.Item(idx).pType <> 0 Then
                                         ringUA = True
                                     End If
                                 End If
                             Next
                         Else
-                            For idx = interBone1.Count - 1 To 0 Step -1
+                            For idx = segPnts.Count - 1 To 0 Step -1
                                 '
-                                If btBone2.Count > 0 Then
-                                    If Not (interBone1.Item(idx).x = btBone2.Item(btBone2.Count - 1).x And interBone1.Item(idx).y = btBone2.Item(btBone2.Count - 1).y) Then
-                                        If interBone1.Item(idx).pType <> 0 Then
+                                If ringPnts.Count > 0 Then
+                                    If Not (segPnts.Item(idx).x = ringPnts.Item(ringPnts.Count - 1).x And segPnts.Item(idx).y = ringPnts.Item(ringPnts.Count - 1).y) Then
+                                        If segPnts.Item(idx).pType <> 0 Then
                                             ringUA = True
-                                            If interBone1.Item(idx).pType = 1 Then
+                                            If segPnts.Item(idx).pType = 1 Then
                                                 ' Walking a segment backwards swaps arc types 1 and
                                                 ' 2. This matches the opposite 90 degree turns used
                                                 ' for reverse edges in constructPolygons. Forward
                                                 ' walks copy points as stored.
-                                                btBone2.Add(New clsTopPnt(interBone1.Item(idx).x, interBone1.Item(idx).y, 2))
-                                            ElseIf interBone1.Item(idx).pType = 2 Then
-                                                btBone2.Add(New clsTopPnt(interBone1.Item(idx).x, interBone1.Item(idx).y, 1))
+                                                ringPnts.Add(New clsTopPnt(segPnts.Item(idx).x, segPnts.Item(idx).y, 2))
+                                            ElseIf segPnts.Item(idx).pType = 2 Then
+                                                ringPnts.Add(New clsTopPnt(segPnts.Item(idx).x, segPnts.Item(idx).y, 1))
                                             End If
                                         Else
-                                            btBone2.Add(interBone1.Item(idx))
+                                            ringPnts.Add(segPnts.Item(idx))
                                         End If
                                     End If
                                 Else
-                                    If interBone1.Item(idx).pType <> 0 Then
+                                    If segPnts.Item(idx).pType <> 0 Then
                                         ringUA = True
-                                        If interBone1.Item(idx).pType = 1 Then
-                                            btBone2.Add(New clsTopPnt(interBone1.Item(idx).x, interBone1.Item(idx).y, 2))
-                                        ElseIf interBone1.Item(idx).pType = 2 Then
-                                            btBone2.Add(New clsTopPnt(interBone1.Item(idx).x, interBone1.Item(idx).y, 1))
+                                        If segPnts.Item(idx).pType = 1 Then
+                                            ringPnts.Add(New clsTopPnt(segPnts.Item(idx).x, segPnts.Item(idx).y, 2))
+                                        ElseIf segPnts.Item(idx).pType = 2 Then
+                                            ringPnts.Add(New clsTopPnt(segPnts.Item(idx).x, segPnts.Item(idx).y, 1))
                                         End If
                                     Else
-                                        btBone2.Add(interBone1.Item(idx))
+                                        ringPnts.Add(segPnts.Item(idx))
                                     End If
                                 End If
                             Next
@@ -840,66 +840,66 @@ Public Class clsTopology
                             loopBack = False
                         End If
                     Loop
-                    For idx = 0 To btBone2.Count - 1
+                    For idx = 0 To ringPnts.Count - 1
                         ' Unlike constructPolygons, the closing point is kept here, so each ring's
                         ' list ends with its first point repeated.
-                        btBone.Add(btBone2(idx))
+                        polyRecords.Add(ringPnts(idx))
 
                     Next
                     ' A (0, 0, -1) record ends each ring. createTopology drops every point with a
                     ' zero coordinate or type -1, so no ring point written here can equal this
                     ' marker.
-                    btBone.Add(New clsTopPnt(dZero, dZero, iMinusOne))
-                    If bowl.innerRingList.Count > 0 Then
-                        For Each bowl2 As clsTopRing In bowl.innerRingList
-                            btBone2.Clear()
+                    polyRecords.Add(New clsTopPnt(dZero, dZero, iMinusOne))
+                    If faceRing.innerRingList.Count > 0 Then
+                        For Each holeRing As clsTopRing In faceRing.innerRingList
+                            ringPnts.Clear()
                             ringUA = False
-                            outerEdge = bowl2.startEdge
+                            outerEdge = holeRing.startEdge
                             cEdge = outerEdge
                             loopBack = True
                             Do While loopBack
-                                interBone1 = _segDict.Item(cEdge.segmentID)
+                                segPnts = _segDict.Item(cEdge.segmentID)
                                 If cEdge.edgeDirection Then
-                                    For idx = 0 To interBone1.Count - 1
-                                        If btBone2.Count > 0 Then
-                                            If Not (interBone1.Item(idx).x = btBone2.Item(btBone2.Count - 1).x And interBone1.Item(idx).y = btBone2.Item(btBone2.Count - 1).y) Then
-                                                btBone2.Add(interBone1.Item(idx))
-                                                If interBone1.Item(idx).pType <> 0 Then
+                                    For idx = 0 To segPnts.Count - 1
+                                        If ringPnts.Count > 0 Then
+                                            If Not (segPnts.Item(idx).x = ringPnts.Item(ringPnts.Count - 1).x And segPnts.Item(idx).y = ringPnts.Item(ringPnts.Count - 1).y) Then
+                                                ringPnts.Add(segPnts.Item(idx))
+                                                If segPnts.Item(idx).pType <> 0 Then
                                                     ringUA = True
                                                 End If
                                             End If
                                         Else
-                                            btBone2.Add(interBone1.Item(idx))
-                                            If interBone1.Item(idx).pType <> 0 Then
+                                            ringPnts.Add(segPnts.Item(idx))
+                                            If segPnts.Item(idx).pType <> 0 Then
                                                 ringUA = True
                                             End If
                                         End If
                                     Next
                                 Else
-                                    For idx = interBone1.Count - 1 To 0 Step -1
-                                        If btBone2.Count > 0 Then
-                                            If Not (interBone1.Item(idx).x = btBone2.Item(btBone2.Count - 1).x And interBone1.Item(idx).y = btBone2.Item(btBone2.Count - 1).y) Then
-                                                If interBone1.Item(idx).pType <> 0 Then
+                                    For idx = segPnts.Count - 1 To 0 Step -1
+                                        If ringPnts.Count > 0 Then
+                                            If Not (segPnts.Item(idx).x = ringPnts.Item(ringPnts.Count - 1).x And segPnts.Item(idx).y = ringPnts.Item(ringPnts.Count - 1).y) Then
+                                                If segPnts.Item(idx).pType <> 0 Then
                                                     ringUA = True
-                                                    If interBone1.Item(idx).pType = 1 Then
-                                                        btBone2.Add(New clsTopPnt(interBone1.Item(idx).x, interBone1.Item(idx).y, 2))
-                                                    ElseIf interBone1.Item(idx).pType = 2 Then
-                                                        btBone2.Add(New clsTopPnt(interBone1.Item(idx).x, interBone1.Item(idx).y, 1))
+                                                    If segPnts.Item(idx).pType = 1 Then
+                                                        ringPnts.Add(New clsTopPnt(segPnts.Item(idx).x, segPnts.Item(idx).y, 2))
+                                                    ElseIf segPnts.Item(idx).pType = 2 Then
+                                                        ringPnts.Add(New clsTopPnt(segPnts.Item(idx).x, segPnts.Item(idx).y, 1))
                                                     End If
                                                 Else
-                                                    btBone2.Add(interBone1.Item(idx))
+                                                    ringPnts.Add(segPnts.Item(idx))
                                                 End If
                                             End If
                                         Else
-                                            If interBone1.Item(idx).pType <> 0 Then
+                                            If segPnts.Item(idx).pType <> 0 Then
                                                 ringUA = True
-                                                If interBone1.Item(idx).pType = 1 Then
-                                                    btBone2.Add(New clsTopPnt(interBone1.Item(idx).x, interBone1.Item(idx).y, 2))
-                                                ElseIf interBone1.Item(idx).pType = 2 Then
-                                                    btBone2.Add(New clsTopPnt(interBone1.Item(idx).x, interBone1.Item(idx).y, 1))
+                                                If segPnts.Item(idx).pType = 1 Then
+                                                    ringPnts.Add(New clsTopPnt(segPnts.Item(idx).x, segPnts.Item(idx).y, 2))
+                                                ElseIf segPnts.Item(idx).pType = 2 Then
+                                                    ringPnts.Add(New clsTopPnt(segPnts.Item(idx).x, segPnts.Item(idx).y, 1))
                                                 End If
                                             Else
-                                                btBone2.Add(interBone1.Item(idx))
+                                                ringPnts.Add(segPnts.Item(idx))
                                             End If
                                         End If
                                     Next
@@ -909,27 +909,27 @@ Public Class clsTopology
                                     loopBack = False
                                 End If
                             Loop
-                            For idx = 0 To btBone2.Count - 1
-                                btBone.Add(btBone2(idx))
+                            For idx = 0 To ringPnts.Count - 1
+                                polyRecords.Add(ringPnts(idx))
 
                             Next
-                            btBone.Add(New clsTopPnt(dZero, dZero, iMinusOne))
+                            polyRecords.Add(New clsTopPnt(dZero, dZero, iMinusOne))
                         Next
                     End If
                     ' A second marker closes the polygon. For example, an outer ring of 5 points
                     ' (closing point included) with one hole of 4 points gives a count of 5 + 1 +
                     ' 4 + 1 + 1 = 12.
-                    btBone.Add(New clsTopPnt(dZero, dZero, iMinusOne))
-                    bw.Write(btBone.Count)
+                    polyRecords.Add(New clsTopPnt(dZero, dZero, iMinusOne))
+                    bw.Write(polyRecords.Count)
 
-                    For idx = 0 To btBone.Count - 1
-                        bw.Write(btBone.Item(idx).x)
-                        bw.Write(btBone.Item(idx).y)
-                        bw.Write(btBone.Item(idx).pType)
+                    For idx = 0 To polyRecords.Count - 1
+                        bw.Write(polyRecords.Item(idx).x)
+                        bw.Write(polyRecords.Item(idx).y)
+                        bw.Write(polyRecords.Item(idx).pType)
                     Next
-                    subBowlCount += 1
+                    polyCount += 1
                 End If
-                bowlCount += 1
+                loopCount += 1
             Next
             If progressNotifier Then
                 frmProg.Hide()
@@ -948,7 +948,7 @@ Public Class clsTopology
     End Function
     '
     '
-    Private Function cre(ByRef nodeIDParent As String, ByRef keyDList As List(Of String)) As Boolean
+    Private Function removeDangleChain(ByRef nodeIDParent As String, ByRef keyDList As List(Of String)) As Boolean
         ' trace the removal of an edge network from a node that is a dangle
         '
         Dim isSuccess As Boolean
@@ -975,7 +975,7 @@ Public Class clsTopology
             keyDList.Add(nodeIDParent)      '  node key to be removed from the dictionary later
             ' recursive call
             If nDangleNodeEdges.Count = 1 Then
-                cre(nDangleNodeID, keyDList)
+                removeDangleChain(nDangleNodeID, keyDList)
             End If
             Return True
         Catch ex As Exception
@@ -985,16 +985,16 @@ Public Class clsTopology
 
     End Function
     '
-    Private Function crf(ByRef outerRing As clsTopRing) As clsTopRing
+    Private Function findEnclosingRing(ByRef outerRing As clsTopRing) As clsTopRing
         ' find the smallest ring that contains this ring
         '
-        Dim innerLvl1Ring, tRing As clsTopRing
-        Dim ccwILR, outerBound As Boolean
+        Dim enclosingRing, tRing As clsTopRing
+        Dim inserted, outerBound As Boolean
         Dim testPoint As clsTopPnt
-        Dim lvl1Rings As New List(Of clsTopRing)
+        Dim candidateRings As New List(Of clsTopRing)
         Dim breakRef As Integer
         '
-        innerLvl1Ring = Nothing : ccwILR = False
+        enclosingRing = Nothing : inserted = False
         Try
             For Each tRing In _pList
                 If tRing.ringOrientation = -1 Then
@@ -1003,17 +1003,17 @@ Public Class clsTopology
                     ' candidate because it is not a -1 ring.
                     outerBound = tRing.xMin < outerRing.xMin And tRing.xMax > outerRing.xMax And tRing.yMin < outerRing.yMin And tRing.yMax > outerRing.yMax
                     If outerBound Then ' compare the extents to idfy the smallest rings that contain this one, and avoid testing all others
-                        ccwILR = False
-                        For breakRef = 0 To lvl1Rings.Count - 1
+                        inserted = False
+                        For breakRef = 0 To candidateRings.Count - 1
                             ' Candidates are kept in ascending extentArea, so the containment test
                             ' meets the smallest enclosing ring first.
-                            If tRing.extentArea < lvl1Rings.Item(breakRef).extentArea Then
-                                lvl1Rings.Insert(breakRef, tRing)
-                                ccwILR = True
+                            If tRing.extentArea < candidateRings.Item(breakRef).extentArea Then
+                                candidateRings.Insert(breakRef, tRing)
+                                inserted = True
                             End If
                         Next
-                        If Not ccwILR Then
-                            lvl1Rings.Add(tRing)
+                        If Not inserted Then
+                            candidateRings.Add(tRing)
                         End If
                     End If
                 End If
@@ -1023,18 +1023,18 @@ Public Class clsTopology
             testPoint = _segDict.Item(outerRing.startEdge.segmentID)(0)
             ' remember that a ring is defined as its startEdge (segment) and startNode- the node emanating from the segment
             ' use the smallest to commence this test for greatest hit probability
-            For Each tRing In lvl1Rings
+            For Each tRing In candidateRings
                 ' The test point is one end of a segment of this ring.
                 outerBound = tRing.contains(testPoint, _segDict)
                 If outerBound Then  ' this test point lies within tRing and tRing is thus a bounding ring for outerRing
-                    innerLvl1Ring = tRing
-                    innerLvl1Ring.innerRingList.Add(outerRing)
+                    enclosingRing = tRing
+                    enclosingRing.innerRingList.Add(outerRing)
                     ' The first -1 ring found to contain the point takes this ring as a hole.
                     ' Later candidates are not tested, so a ring gets at most one parent.
                     Exit For
                 End If
             Next
-            Return innerLvl1Ring
+            Return enclosingRing
 
         Catch ex As Exception
             Return Nothing

@@ -11,7 +11,7 @@ Module LineRasterizer
         Try
             Dim oPointList As New List(Of clsXYZ)
             Dim oPoint As clsXYZ
-            Dim nXstart, nYstart, nZstart As Double
+            Dim nXstart, nZstart, nYstart As Double
             Dim nXend, nYend, nZend As Double
             Dim nStep As Integer
             Dim nSide As Integer
@@ -28,19 +28,17 @@ Module LineRasterizer
             Dim nStepX As Integer
             Dim nCellX, nCellY As Integer
 
-            ' Note the naming: nZstart and nYend hold y values, while nYstart and nZend hold z
-            ' values.
             nXstart = x1
-            nZstart = y1
-            nYstart = z1
+            nYstart = y1
+            nZstart = z1
             nXend = x2
             nYend = y2
             nZend = z2
             ' Swaps the endpoints so x never decreases from start to end.
             If x1 > x2 Then
                 nXstart = x2
-                nZstart = y2
-                nYstart = z2
+                nYstart = y2
+                nZstart = z2
                 nXend = x1
                 nYend = y1
                 nZend = z1
@@ -50,17 +48,17 @@ Module LineRasterizer
             ' z 10 to 16 give z 10, 12, 14, 16.
             If Math.Floor(nXstart) = Math.Floor(nXend) Then
                 nCurX = CInt(Math.Floor(nXstart))
-                nCurY = CInt(Math.Floor(nZstart))
+                nCurY = CInt(Math.Floor(nYstart))
                 nStepX = CInt(Math.Floor(nYend))
                 nStep = nStepX - nCurY
                 If nStep <> 0 Then
-                    nDeltaZ = (nZend - nYstart) / Math.Abs(nStep)
+                    nDeltaZ = (nZend - nZstart) / Math.Abs(nStep)
                 Else
                     nDeltaZ = 0
                 End If
                 nSide = 1
-                If nZstart > nYend Then nSide = -1
-                nCurZ = nYstart
+                If nYstart > nYend Then nSide = -1
+                nCurZ = nZstart
                 Dim nYi, nYe, ny As Integer
                 nYi = nCurY
                 nYe = nStepX
@@ -73,19 +71,19 @@ Module LineRasterizer
             End If
 
             ' Single row: columns are walked inclusively, with z spread evenly per column.
-            If Math.Floor(nZstart) = Math.Floor(nYend) Then
-                nXYStep = CInt(Math.Floor(nZstart))
+            If Math.Floor(nYstart) = Math.Floor(nYend) Then
+                nXYStep = CInt(Math.Floor(nYstart))
                 nCurX = CInt(Math.Floor(nXstart))
                 nCurY = CInt(Math.Floor(nXend))
                 nXZStep = nCurY - nCurX
                 If nXZStep <> 0 Then
-                    nDeltaA = (nZend - nYstart) / (nXZStep)
+                    nDeltaA = (nZend - nZstart) / (nXZStep)
                 Else
                     nDeltaA = 0
                 End If
                 nSide = 1
                 If nXstart > nXend Then nSide = -1
-                nAngle = nYstart
+                nAngle = nZstart
                 Dim nXi, nXe, nx As Integer
                 nXi = nCurX
                 nXe = nCurY
@@ -99,11 +97,11 @@ Module LineRasterizer
 
             ' Both floors differ here, so the end x is greater than the start x and the slope is
             ' finite.
-            nJY = (nYend - nZstart) / (nXend - nXstart)
-            nJZ = nYstart
+            nJY = (nYend - nYstart) / (nXend - nXstart)
+            nJZ = nZstart
             nJX = nXend - nXstart
             If nJX <> 0 Then
-                nJXY = (nZend - nYstart) / nJX
+                nJXY = (nZend - nZstart) / nJX
             Else
                 nJXY = 0
             End If
@@ -111,7 +109,7 @@ Module LineRasterizer
             ' From (0.5,0.5,10) to (2.5,1.5,30) this emits (0,0,10), (1,0,15), (1,1,20), (2,1,25).
             Do While nXstart < nXend
                 nCellX = CInt(Math.Floor(nXstart))
-                nCellY = CInt(Math.Floor(nZstart))
+                nCellY = CInt(Math.Floor(nYstart))
                 oPoint = New clsXYZ(nCellX, nCellY, CSng(nJZ))
                 oPointList.Add(oPoint)
                 ' Distance to the next vertical grid line; at an exact integer x this is a full
@@ -121,14 +119,14 @@ Module LineRasterizer
 
                 ' If y stays in this row up to that line, step to the line; otherwise stop at the
                 ' row edge first.
-                If Int(Math.Floor(nZstart + nJXX)) = nCellY Then
+                If Int(Math.Floor(nYstart + nJXX)) = nCellY Then
                     nXstart = nXstart + nJDX
-                    nZstart = nZstart + nJXX
+                    nYstart = nYstart + nJXX
                     nJZ = nJZ + nJXY * nJDX
                 ElseIf nJY < 0 Then
                     ' Steps just past the row edge, so the next cell is the row below and this
                     ' cell is not listed twice.
-                    nJXX = nCellY - nZstart - 0.0000000001
+                    nJXX = nCellY - nYstart - 0.0000000001
                     ' Forces a minimal move so the loop still advances when y sits exactly on a
                     ' row edge.
                     If nJXX > -0.0000000001 Then
@@ -136,16 +134,16 @@ Module LineRasterizer
                     End If
                     nJDX = nJXX / nJY
                     nXstart = nXstart + nJDX
-                    nZstart = nZstart + nJXX
+                    nYstart = nYstart + nJXX
                     nJZ = nJZ + nJXY * nJDX
                 Else
-                    nJXX = nCellY + 1 - nZstart
+                    nJXX = nCellY + 1 - nYstart
                     If nJXX < 0.0000000001 Then
                         nJXX = 0.0000000001
                     End If
                     nJDX = nJXX / nJY
                     nXstart = nXstart + nJDX
-                    nZstart = nZstart + nJXX
+                    nYstart = nYstart + nJXX
                     nJZ = nJZ + nJXY * nJDX
                 End If
 
