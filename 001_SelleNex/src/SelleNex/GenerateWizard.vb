@@ -28,8 +28,8 @@ Public Class GenerateWizard
     ''' <summary>
     ''' Name and type of the last clicked row.
     ''' </summary>
-    Dim pFG_Column_Wert0 As String = String.Empty
-    Dim pFG_Column_Wert3 As String = String.Empty
+    Dim pFG_RowName As String = String.Empty
+    Dim pFG_RowType As String = String.Empty
     ''' <summary>
     ''' Fixes the item order in TypeComboBox. The item text, not the index, is passed to the creator
     ''' and compared in cmbEdge_SelectedIndexChanged.
@@ -43,14 +43,14 @@ Public Class GenerateWizard
 
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
 
-        Dim L_FILE_POINT As Integer = TypeComboBox.Items.Add(StringTable.LookupString(9340))
+        TypeComboBox.Items.Add(StringTable.LookupString(9340))
         TypeComboBox.Items.Add(StringTable.LookupString(9173))
-        Dim L_FILE_POLYGON As Integer = TypeComboBox.Items.Add(StringTable.LookupString(16461))
-        Dim L_FILE_3DPOINT As Integer = TypeComboBox.Items.Add(StringTable.LookupString(142529))
-        Dim L_FILE_3DLINE As Integer = TypeComboBox.Items.Add(StringTable.LookupString(125828))
-        Dim L_FILE_3DPOLYGON As Integer = TypeComboBox.Items.Add(StringTable.LookupString(142431))
-        Dim L_FILE_MULTIPOINT As Integer = TypeComboBox.Items.Add(StringTable.LookupString(142469))
-        Dim L_FILE_3DMULTIPOINT As Integer = TypeComboBox.Items.Add(StringTable.LookupString(142503))
+        TypeComboBox.Items.Add(StringTable.LookupString(16461))
+        TypeComboBox.Items.Add(StringTable.LookupString(142529))
+        TypeComboBox.Items.Add(StringTable.LookupString(125828))
+        TypeComboBox.Items.Add(StringTable.LookupString(142431))
+        TypeComboBox.Items.Add(StringTable.LookupString(142469))
+        TypeComboBox.Items.Add(StringTable.LookupString(142503))
         TypeComboBox.Items.Add(StringTable.LookupString(142450))
         TypeComboBox.Items.Add(StringTable.LookupString(142486))
         TypeComboBox.Items.Add(StringTable.LookupString(142516))
@@ -125,7 +125,7 @@ Public Class GenerateWizard
             Dim pClose As Boolean = CloseCheckBox.Checked
             ' The delimiter is detected from the file again here rather than reused from the field
             ' step.
-            Dim pDelimiter As String = Wizard_LD_Countline(txtSource.Text)
+            Dim pDelimiter As String = GuessDelimiter(txtSource.Text)
             Dim pOption As Dictionary(Of String, String) = New Dictionary(Of String, String)
             Dim pField As Boolean = AttachCheckBox.Checked
             If pField = True Then
@@ -142,8 +142,8 @@ Public Class GenerateWizard
             End If
             errString = String.Empty
 
-            Dim pGenerateOptionFile As New ExportStatusForm()
-            pGenerateOptionFile.Text = pTitle
+            Dim statusForm As New ExportStatusForm()
+            statusForm.Text = pTitle
             Call DialogHelper.ModErrorBox(StringTable.LookupString(200070), pTitle, True)
             '--------------------------------------------------------
             'Generate Feature Class and add to Actual Dataframe
@@ -152,26 +152,26 @@ Public Class GenerateWizard
             ' Nothing means creation failed; only a created class is added to the focus map.
             If pNewFC IsNot Nothing Then
                 LayerLookup.LoadFeaturetoMap(pNewFC, pMap)
-                pGenerateOptionFile.labInfo.Text = StringTable.LookupString(181610)
+                statusForm.labInfo.Text = StringTable.LookupString(181610)
                 Call DialogHelper.ModErrorBox(StringTable.LookupString(54129), pTitle, True)
                 Call DialogHelper.ModErrorBox(StringTable.LookupString(54038), "", False)
             Else
                 If errString = String.Empty Then
-                    pGenerateOptionFile.labInfo.Text = StringTable.LookupString(248487)
+                    statusForm.labInfo.Text = StringTable.LookupString(248487)
                 Else
-                    pGenerateOptionFile.labInfo.Text = errString
+                    statusForm.labInfo.Text = errString
                 End If
                 Call DialogHelper.ModErrorBox(StringTable.LookupString(54023), pTitle, True)
                 Call DialogHelper.ModErrorBox(StringTable.LookupString(54038), "", False)
             End If
 
-            pGenerateOptionFile.StartPosition = FormStartPosition.Manual
-            pGenerateOptionFile.Left = Me.Left
-            pGenerateOptionFile.Top = Me.Top
-            pGenerateOptionFile.Owner = Me.Owner
+            statusForm.StartPosition = FormStartPosition.Manual
+            statusForm.Left = Me.Left
+            statusForm.Top = Me.Top
+            statusForm.Owner = Me.Owner
             ' The status form is modal and placed over this wizard, which closes only after it is
             ' dismissed.
-            Dim pntDlg As DialogResult = pGenerateOptionFile.ShowDialog()
+            Dim pntDlg As DialogResult = statusForm.ShowDialog()
             Me.Close()
             Me.Finalize()
         Catch ex As Exception
@@ -229,7 +229,7 @@ Public Class GenerateWizard
     Private Sub GenerateNameResult_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs)
         Dim txt As TextBox = eventSender
         Dim KeyChar As Char = eventArgs.KeyChar
-        eventArgs.Handled = ArcMapHelper.LIB_File1_KeyPress(txt, KeyChar, False)
+        eventArgs.Handled = ArcMapHelper.GetNumericKey(txt, KeyChar, False)
     End Sub
 
     Private Sub lstOptions_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
@@ -259,20 +259,20 @@ Public Class GenerateWizard
             Dim pLineWidth As Integer = pSize.Width
             '-------------------------------------------------------------------
             Dim pFG_Column_Text As String = String.Empty
-            Dim pFG_Column_Wert1 As String() = New String(3) {StringTable.LookupString(68402), StringTable.LookupString(68437), StringTable.LookupString(68428), StringTable.LookupString(68415)}
+            Dim typeNames As String() = New String(3) {StringTable.LookupString(68402), StringTable.LookupString(68437), StringTable.LookupString(68428), StringTable.LookupString(68415)}
             '-------------------------------------------------------------------
             pFG_Column = e.ColumnIndex
             pFG_Row = e.RowIndex
             '-------------------------------------------------------------------
-            pFG_Column_Wert0 = String.Empty
-            pFG_Column_Wert3 = String.Empty
+            pFG_RowName = String.Empty
+            pFG_RowType = String.Empty
             If FieldGrid(0, pFG_Row).Value IsNot Nothing Then
-                pFG_Column_Wert0 = FieldGrid(0, pFG_Row).Value.ToString
+                pFG_RowName = FieldGrid(0, pFG_Row).Value.ToString
             End If
 
 
             If FieldGrid(1, pFG_Row).Value IsNot Nothing Then
-                pFG_Column_Wert3 = FieldGrid(1, pFG_Row).Value.ToString
+                pFG_RowType = FieldGrid(1, pFG_Row).Value.ToString
             End If
             '------------------------------------------------------------------
 
@@ -286,7 +286,7 @@ Public Class GenerateWizard
             FieldListBox.Visible = False
             '-------------------------------------------------------------------
 
-            If Len(Trim(pFG_Column_Wert0)) = 0 Then
+            If Len(Trim(pFG_RowName)) = 0 Then
                 Exit Sub
             End If
             '-------------------------------------------------------------------
@@ -309,7 +309,7 @@ Public Class GenerateWizard
                     Case 1
                         '-------------------------------------------------------------------
                         With Me.OptionListBox
-                            .DataSource = pFG_Column_Wert1
+                            .DataSource = typeNames
                             ' Four items at 15 pixels each give a height of 60.
                             Dim pHEIGHT As Integer = .Items.Count * 15 'Sets height of control.
                             .Location = New System.Drawing.Point(pLeft, pTop) 'Move to new location.
@@ -373,33 +373,33 @@ Public Class GenerateWizard
         Dim KeyChar As Char = e.KeyChar
         If pFG_Column = 0 Then
             'Value0
-            e.Handled = ArcMapHelper.LIB_File4_KeyPress(txt, KeyChar)
+            e.Handled = ArcMapHelper.FieldNameKeyPress(txt, KeyChar)
         ElseIf pFG_Column = 2 Then
             'Value
-            If Len(Trim(pFG_Column_Wert0)) = 0 Then
+            If Len(Trim(pFG_RowName)) = 0 Then
                 e.Handled = True
                 Exit Sub
             End If
-            e.Handled = ArcMapHelper.LIB_File3_KeyPress(txt, KeyChar)
+            e.Handled = ArcMapHelper.GetKeyAscii(txt, KeyChar)
         ElseIf pFG_Column = 3 Then
-            If Len(Trim(pFG_Column_Wert0)) = 0 Then
+            If Len(Trim(pFG_RowName)) = 0 Then
                 e.Handled = True
                 Exit Sub
             End If
-            If pFG_Column_Wert3 = StringTable.LookupString(70659) Or pFG_Column_Wert3 = StringTable.LookupString(68415) Then
-                e.Handled = ArcMapHelper.LIB_File3_KeyPress(txt, KeyChar)
+            If pFG_RowType = StringTable.LookupString(70659) Or pFG_RowType = StringTable.LookupString(68415) Then
+                e.Handled = ArcMapHelper.GetKeyAscii(txt, KeyChar)
             Else
                 e.Handled = True
             End If
         ElseIf pFG_Column = 1 Then
             'Value
-            e.Handled = ArcMapHelper.LIB_File4_KeyPress(txt, KeyChar)
+            e.Handled = ArcMapHelper.FieldNameKeyPress(txt, KeyChar)
         End If
 
     End Sub
 
     Private Sub cmdSource_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSource.Click
-        txtSource.Text = SharedState.Lib_File11_Click(StringTable.LookupString(289597), Me)
+        txtSource.Text = SharedState.PickTextFile(StringTable.LookupString(289597), Me)
 
         If txtSource.Text <> vbNullString Then
             PreviewButton.Enabled = True
@@ -433,7 +433,7 @@ Public Class GenerateWizard
     Private Sub Command1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles PreviewButton.Click
         Dim pView As New PreviewForm
 
-        pView.txtPreview.Text = Lib_File6_Preview(txtSource.Text)
+        pView.txtPreview.Text = ReadPreviewText(txtSource.Text)
 
         Dim pntDlg As DialogResult = pView.ShowDialog()
         pView.Dispose()
@@ -443,7 +443,7 @@ Public Class GenerateWizard
     ''' Builds the preview text. Leading blank lines are skipped, then up to 26 lines are appended,
     ''' each followed by the 175461 string. Any exception returns an empty string.
     ''' </summary>
-    Private Function Lib_File6_Preview(ByVal pPath As String) As String
+    Private Function ReadPreviewText(ByVal pPath As String) As String
         Dim File_Data_1 As String
         Dim File_Data_2 As String = String.Empty
         Dim sFile As TextReader
@@ -465,7 +465,7 @@ Public Class GenerateWizard
                         File_Data_1 = sFile.ReadLine() ' Read in a line 
                         If File_Data_1 Is Nothing Then
                             Dim ret As [MsgBoxResult] = MsgBox(StringTable.LookupString(289628), MsgBoxStyle.OkOnly)
-                            Lib_File6_Preview = ""
+                            ReadPreviewText = ""
                         End If
 
                     Loop
@@ -486,12 +486,12 @@ Public Class GenerateWizard
             Else
                 ' If not found
                 Dim ret As [MsgBoxResult] = MsgBox(StringTable.LookupString(289683), MsgBoxStyle.OkOnly)
-                Lib_File6_Preview = ""
+                ReadPreviewText = ""
             End If
 
-            Lib_File6_Preview = File_Data_2
+            ReadPreviewText = File_Data_2
         Catch
-            Lib_File6_Preview = String.Empty
+            ReadPreviewText = String.Empty
         Finally
             If sFile IsNot Nothing Then sFile.Close()
         End Try
@@ -522,7 +522,7 @@ Public Class GenerateWizard
 
             End If
 
-            pSpatialReference = ArcMapHelper.LIB_File40_SpatialReference(pTempSpatialReference, pTempSpatialReference.HasXYPrecision, pTempSpatialReference.HasZPrecision, pTempSpatialReference.HasMPrecision, Me.Handle.ToInt32)
+            pSpatialReference = ArcMapHelper.PickSpatialReference(pTempSpatialReference, pTempSpatialReference.HasXYPrecision, pTempSpatialReference.HasZPrecision, pTempSpatialReference.HasMPrecision, Me.Handle.ToInt32)
 
             If Not pSpatialReference Is Nothing Then
                 ReferenceLabel.Text = pSpatialReference.Name
@@ -550,7 +550,7 @@ Public Class GenerateWizard
     ''' these back to the same three separators in the same order. A missing file, an all-blank file
     ''' or any exception yields 144104.
     ''' </summary>
-    Private Function Wizard_LD_Countline(ByVal pPath As String) As String
+    Private Function GuessDelimiter(ByVal pPath As String) As String
         Dim L2 As Integer
         Dim sMinfo As FileInfo = New FileInfo(pPath)
         Dim stringReader As StreamReader = Nothing
@@ -576,7 +576,7 @@ Public Class GenerateWizard
                     Do While Len(line) = 0 And Not stringReader.EndOfStream
                         line = stringReader.ReadLine()
                         If Len(line) = 0 And stringReader.EndOfStream = True Then
-                            Wizard_LD_Countline = StringTable.LookupString(144104)
+                            GuessDelimiter = StringTable.LookupString(144104)
                             Exit Function
                         End If 'Next Record
                     Loop
@@ -593,7 +593,7 @@ Public Class GenerateWizard
                     '------------------------------------------------------------------------------------------
                     'Entfernt die Leer 
                     'Teilt die Linie mit den drei Trennzeichen
-                    line = ArcMapHelper.LIB_File2_KillSpace(line)
+                    line = ArcMapHelper.RemoveSpaces(line)
                     oString = Split(line, StringTable.LookupString(66437))
                     M0 = UBound(oString)
                     oString = Split(line, StringTable.LookupString(67101))
@@ -608,7 +608,7 @@ Public Class GenerateWizard
                         ' When the decimal separator equals the 66437 separator, that separator
                         ' gets no vote, because decimal numbers would otherwise count as delimited
                         ' fields.
-                        If ArcMapHelper.LIB_File7() = StringTable.LookupString(66437) Then
+                        If ArcMapHelper.GetDecimalSeparator() = StringTable.LookupString(66437) Then
                             M0 = 0
                         End If
                         'Check for the Bigger Value
@@ -630,7 +630,7 @@ Public Class GenerateWizard
                 Next i
             Else
                 '' If not found
-                Wizard_LD_Countline = StringTable.LookupString(144104)
+                GuessDelimiter = StringTable.LookupString(144104)
                 Exit Function
             End If
 
@@ -638,21 +638,21 @@ Public Class GenerateWizard
             ' returns 217414.
             If L0 > L1 Then
                 If L0 > L2 Then
-                    Wizard_LD_Countline = StringTable.LookupString(144104)
+                    GuessDelimiter = StringTable.LookupString(144104)
                 Else
-                    Wizard_LD_Countline = StringTable.LookupString(217414)
+                    GuessDelimiter = StringTable.LookupString(217414)
                 End If
             Else
                 If L1 > L2 Then
-                    Wizard_LD_Countline = StringTable.LookupString(144115)
+                    GuessDelimiter = StringTable.LookupString(144115)
 
                 Else
 
-                    Wizard_LD_Countline = StringTable.LookupString(217414)
+                    GuessDelimiter = StringTable.LookupString(217414)
                 End If
             End If
         Catch
-            Wizard_LD_Countline = StringTable.LookupString(144104)
+            GuessDelimiter = StringTable.LookupString(144104)
         Finally
             If stringReader IsNot Nothing Then stringReader.Close()
         End Try
@@ -696,8 +696,8 @@ Public Class GenerateWizard
                 'Entfernt die Leer 
                 '----------------------
 
-                File_Data_1 = ArcMapHelper.LIB_File2_KillSpace(File_Data_1)
-                pWert = ArcMapHelper.LIB_File2_KillSpace(pWert)
+                File_Data_1 = ArcMapHelper.RemoveSpaces(File_Data_1)
+                pWert = ArcMapHelper.RemoveSpaces(pWert)
 
                 Wizard_LD_FindAttribute_G = File_Data_1
                 Exit Function
@@ -720,7 +720,7 @@ Public Class GenerateWizard
         Dim pString As String
         Dim pValue2 As String
         Dim pSecondLine As String = String.Empty
-        pDecimal = ArcMapHelper.LIB_File7()
+        pDecimal = ArcMapHelper.GetDecimalSeparator()
         Dim pFields As Dictionary(Of String, String)
         Dim pKey As String
         Dim pDelimiter As String
@@ -728,7 +728,7 @@ Public Class GenerateWizard
         Dim pCounter As Integer
         If AttachCheckBox.Checked = True Then
 
-            pDelimiter = Wizard_LD_Countline(txtSource.Text)
+            pDelimiter = GuessDelimiter(txtSource.Text)
             pHeader = Wizard_LD_FindAttribute_G(txtSource.Text, pSecondLine)
             ' If BuildFieldMap returns Nothing, the box is unchecked and the grid is left as it
             ' was.
@@ -746,30 +746,30 @@ Public Class GenerateWizard
                     ' with length 177188. Anything else gives 68402. Example: "12345" gives 68437
                     ' and "123456" gives 68428. IsNumeric follows the current culture.
                     If pValue2 = StringTable.LookupString(289712) Then
-                        ' pFG_Column_Wert3 is used as scratch here. After filling, it holds the
+                        ' pFG_RowType is used as scratch here. After filling, it holds the
                         ' last row's type until the next cell click, and Flex_KeyPress reads it.
-                        pFG_Column_Wert3 = StringTable.LookupString(68402)
+                        pFG_RowType = StringTable.LookupString(68402)
                         FieldGrid(2, pCounter).Value = StringTable.LookupString(258320)
                     ElseIf IsNumeric(pValue2) Then
                         If InStr(pValue2, pDecimal) > 0 Then
-                            pFG_Column_Wert3 = StringTable.LookupString(68415)
+                            pFG_RowType = StringTable.LookupString(68415)
                             FieldGrid(3, pCounter).Value = 2
                             FieldGrid(2, pCounter).Value = StringTable.LookupString(258320)
                         ElseIf Len(pValue2) > 5 Then
-                            pFG_Column_Wert3 = StringTable.LookupString(68428)
+                            pFG_RowType = StringTable.LookupString(68428)
                             FieldGrid(2, pCounter).Value = StringTable.LookupString(258320)
                         Else
-                            pFG_Column_Wert3 = StringTable.LookupString(68437)
+                            pFG_RowType = StringTable.LookupString(68437)
                             FieldGrid(2, pCounter).Value = StringTable.LookupString(177188)
                         End If
                     Else
-                        pFG_Column_Wert3 = StringTable.LookupString(68402)
+                        pFG_RowType = StringTable.LookupString(68402)
                         FieldGrid(2, pCounter).Value = StringTable.LookupString(258320)
                     End If
                     'Field name
                     FieldGrid(0, pCounter).Value = pString
                     'Field type
-                    FieldGrid(1, pCounter).Value = pFG_Column_Wert3
+                    FieldGrid(1, pCounter).Value = pFG_RowType
                     pCounter = pCounter + 1
                 Next
             Else
@@ -795,10 +795,10 @@ Public Class GenerateWizard
     ''' suffix 98, because Add then throws.
     ''' </summary>
     Friend Function BuildFieldMap(ByVal pHeader As String, ByVal pFirstLine As String, ByVal pDelimiter As String) As Dictionary(Of String, String)
-        Dim pLongLAT As Boolean
+        Dim columnCountsMatch As Boolean
         Dim i As Integer
         Dim la As Long
-        Dim pNewBez As New Dictionary(Of String, String)
+        Dim fieldMap As New Dictionary(Of String, String)
 
         Try
             Dim oString() As String
@@ -822,14 +822,14 @@ Public Class GenerateWizard
             ' to a column. Every field then gets the 289712 marker, which chkAtt_Click turns into
             ' a 68402 type.
             If UBound(oString) <> UBound(oString1) Then
-                pLongLAT = False
+                columnCountsMatch = False
             Else
-                pLongLAT = True
+                columnCountsMatch = True
             End If
 
             For i = 0 To UBound(oString)
                 pFieldClass = oString(i)
-                pFieldClass = ArcMapHelper.LIB_File2_KillSpace(pFieldClass)
+                pFieldClass = ArcMapHelper.RemoveSpaces(pFieldClass)
                 ' Long names are cut to 10 characters. A duplicate is rebuilt from the first 8
                 ' plus a counter, which stays within 10 characters up to suffix 98. Example:
                 ' "TEMPERATURE" gives "TEMPERATUR", and a second one gives "TEMPERAT1".
@@ -837,10 +837,10 @@ Public Class GenerateWizard
                     pField = Microsoft.VisualBasic.Left(pFieldClass, 10)
                     If InStr(pField, StringTable.LookupString(67168)) <> 0 Then pField = Replace(pField, StringTable.LookupString(67168), StringTable.LookupString(67104))
 
-                    If pNewBez.ContainsKey(pField) Then
+                    If fieldMap.ContainsKey(pField) Then
                         'Attribute name should be unique. If it has already been used, add a numeric suffix.
                         la = 1
-                        Do While pNewBez.ContainsKey(pField)
+                        Do While fieldMap.ContainsKey(pField)
                             pField = Replace(Microsoft.VisualBasic.Left(pFieldClass, 8), StringTable.LookupString(67168), StringTable.LookupString(67104)) & la
                             la = la + 1
                             If la > 98 Then Exit Do
@@ -863,32 +863,32 @@ Public Class GenerateWizard
                     pField = pFieldClass
                     If InStr(pField, StringTable.LookupString(67168)) <> 0 Then pField = Replace(pField, StringTable.LookupString(67168), StringTable.LookupString(67104))
 
-                    If pNewBez.ContainsKey(pField) Then
+                    If fieldMap.ContainsKey(pField) Then
                         'Attribute name should be unique. If it has already been used, add a numeric suffix.
                         la = 1
-                        Do While pNewBez.ContainsKey(pField)
+                        Do While fieldMap.ContainsKey(pField)
                             pField = Replace(pFieldClass, StringTable.LookupString(67168), StringTable.LookupString(67104)) & la
                             la = la + 1
                             If la > 98 Then Exit Do
                         Loop
                     End If
                 End If
-                If pLongLAT = True Then
-                    pNewBez.Add(pField, oString1(i))
+                If columnCountsMatch = True Then
+                    fieldMap.Add(pField, oString1(i))
                 Else
-                    pNewBez.Add(pField, StringTable.LookupString(289712))
+                    fieldMap.Add(pField, StringTable.LookupString(289712))
                 End If
 
 
             Next
 
-            BuildFieldMap = pNewBez
+            BuildFieldMap = fieldMap
         Catch
             BuildFieldMap = Nothing
         Finally
             ' Clears only the local variable; the dictionary already assigned to BuildFieldMap is
             ' still returned.
-            pNewBez = Nothing
+            fieldMap = Nothing
         End Try
     End Function
 

@@ -72,7 +72,7 @@ Public Class ImportFromGoogleWizard
 
     End Sub
 
-    Private Sub frmImportHTMLtable_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub ImportFromGoogleWizard_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim KeyCode As Keys = eventArgs.KeyCode
         If KeyCode = System.Windows.Forms.Keys.F1 Then
             ' F1 reaches the form before the focused control because KeyPreview is set.
@@ -200,7 +200,7 @@ Public Class ImportFromGoogleWizard
     ''' Returns False for a rejected extension, an exception thrown here or a level that ended on
     ''' an error. Per-placemark failures are reported in message boxes and still return True.
     ''' </summary>
-    Friend Function LoadKmlSource(ByVal infile As String, ByVal ptmasterFeaturewfile As String, ByVal category As String, ByVal loadResult As Boolean, ByVal m_Map As IMap) As Boolean
+    Friend Function LoadKmlSource(ByVal infile As String, ByVal workspacePath As String, ByVal category As String, ByVal loadResult As Boolean, ByVal m_Map As IMap) As Boolean
 
         Dim xmlsettings As New System.Xml.XmlReaderSettings
         xmlsettings.CheckCharacters = True
@@ -218,12 +218,12 @@ Public Class ImportFromGoogleWizard
 
             ' The test looks only at the last three characters, ignoring case. Any name ending in
             ' KML or KMZ passes, with or without a dot.
-            Dim catagoryStr As String = UCase(Strings.Right(infile, 3))
+            Dim fileExtension As String = UCase(Strings.Right(infile, 3))
 
-            If catagoryStr <> "KMZ" And catagoryStr <> "KML" Then
+            If fileExtension <> "KMZ" And fileExtension <> "KML" Then
                 DialogHelper.ShowMessage("File format is not correct. It is not an XML, KML or KMZ file.", "ImportFromGoogleWizard", False)
                 Return False
-            ElseIf catagoryStr = "KMZ" Then
+            ElseIf fileExtension = "KMZ" Then
                 Dim baseDirString As String = LicenseStore.GetWorkFolder()
                 Dim zipFileInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(infile)
                 ' The folder is named after the file without its last four characters. Example:
@@ -306,7 +306,7 @@ Public Class ImportFromGoogleWizard
                 ' Processing starts at the root's first child. Elements of the root other than
                 ' that child are not visited.
                 Dim rootNode As XmlNode = documentElement.FirstChild
-                Dim returnValue As Boolean = DoProccessChildNodes(rootNode, ptmasterFeaturewfile, category)
+                Dim returnValue As Boolean = DoProccessChildNodes(rootNode, workspacePath, category)
                 If Not returnValue Then importOK = False
 
             Next
@@ -348,7 +348,7 @@ Public Class ImportFromGoogleWizard
     ''' as each placemark is reached. Returns False if anything here throws, which abandons the
     ''' remaining children at this level after a message, or if a nested level returned False.
     ''' </summary>
-    Private Function DoProccessChildNodes(ByRef rootNode As XmlNode, ByVal infilePath As String, ByVal category As String) As Boolean
+    Private Function DoProccessChildNodes(ByRef rootNode As XmlNode, ByVal workspacePath As String, ByVal category As String) As Boolean
         Dim nsmgr As New XmlNamespaceManager(xmlNode_Current_Namespace)
         nsmgr.AddNamespace("Placemark", xmlNode_Current_URI)
 
@@ -367,7 +367,7 @@ Public Class ImportFromGoogleWizard
         Dim outputPointsDebugString As String = String.Empty
         pFc = Nothing
         Dim errorsShapeNonDefinedTypes As Integer = 0
-        Dim errorsShapeImMemmory As Integer = 0
+        Dim errorsShapeMissing As Integer = 0
         Dim currentClass As Integer = 0
         Dim pProgressDlg As IProgressDialog2 = Nothing
         Dim childFailed As Boolean = False
@@ -451,7 +451,7 @@ Public Class ImportFromGoogleWizard
                     ' With the limit passed and nzFlag False, nested levels are skipped entirely.
                     If Not nzFlag And progressCounter > 100 Then
                     Else
-                        Dim childResult As Boolean = DoProccessChildNodes(currNode, infilePath, category)
+                        Dim childResult As Boolean = DoProccessChildNodes(currNode, workspacePath, category)
                         If Not childResult Then childFailed = True
                     End If
 
@@ -464,8 +464,8 @@ Public Class ImportFromGoogleWizard
                     currentClass += 1
                     dataSetKey = String.Empty
                     schemaName = String.Empty
-                    Dim dataClassName As String = String.Empty
-                    Dim toSchema As String = String.Empty
+                    Dim placemarkName As String = String.Empty
+                    Dim placemarkDescription As String = String.Empty
                     Dim geometryType As String = String.Empty
 
                     Dim pGcPoints As IGeometryCollection = New GeometryBag
@@ -475,18 +475,18 @@ Public Class ImportFromGoogleWizard
                     Dim trueExtendedDataDic As New Dictionary(Of String, String)
                     Dim schemaDic As New Dictionary(Of String, String)
                     Dim pGc As IGeometryCollection = Nothing
-                    Dim multiLayerGeomtryDic As New Dictionary(Of IGeometryCollection, String)
+                    Dim multiGeometryParts As New Dictionary(Of IGeometryCollection, String)
 
                     Dim geometryNode As XmlNode = currNode.SelectSingleNode("Placemark:name", nsmgr)
                     If geometryNode IsNot Nothing Then
-                        dataClassName = Trim(geometryNode.InnerText)
+                        placemarkName = Trim(geometryNode.InnerText)
                     Else
-                        dataClassName = String.Empty
+                        placemarkName = String.Empty
                     End If
 
                     geometryNode = currNode.SelectSingleNode(StringTable.GetString(291317), nsmgr)
                     If geometryNode IsNot Nothing Then
-                        toSchema = Trim(geometryNode.InnerText)
+                        placemarkDescription = Trim(geometryNode.InnerText)
                     End If
 
                     ' Only the first geometry kind found is used, checked in this order: Point,
@@ -530,7 +530,7 @@ Public Class ImportFromGoogleWizard
                                             If pGc Is Nothing Then
                                                 errorsShapeNonDefinedTypes = errorsShapeNonDefinedTypes + 1
                                             Else
-                                                multiLayerGeomtryDic.Add(pGc, multiGeometryType)
+                                                multiGeometryParts.Add(pGc, multiGeometryType)
                                             End If
                                         ElseIf innerGeometry.Name = StringTable.GetString(120488) Then
                                             multiGeometryType = StringTable.GetString(9340)
@@ -538,7 +538,7 @@ Public Class ImportFromGoogleWizard
                                             If pGc Is Nothing Then
                                                 errorsShapeNonDefinedTypes = errorsShapeNonDefinedTypes + 1
                                             Else
-                                                multiLayerGeomtryDic.Add(pGc, multiGeometryType)
+                                                multiGeometryParts.Add(pGc, multiGeometryType)
                                             End If
                                         ElseIf innerGeometry.Name = StringTable.GetString(9173) Then
                                             multiGeometryType = StringTable.GetString(9173)
@@ -546,12 +546,12 @@ Public Class ImportFromGoogleWizard
                                             If pGc Is Nothing Then
                                                 errorsShapeNonDefinedTypes = errorsShapeNonDefinedTypes + 1
                                             Else
-                                                multiLayerGeomtryDic.Add(pGc, multiGeometryType)
+                                                multiGeometryParts.Add(pGc, multiGeometryType)
                                             End If
                                         End If
                                     Next
                                 Else
-                                    errorsShapeImMemmory = errorsShapeImMemmory + 1
+                                    errorsShapeMissing = errorsShapeMissing + 1
                                 End If
                             End If
                         End If
@@ -584,12 +584,12 @@ Public Class ImportFromGoogleWizard
                                 If modeValueCollection.Count > 0 Then
                                     extendedDataDic = getDataElements(modeValueCollection)
                                     If extendedDataDic.Count > 0 Then
-                                        Dim multiLayerGeomerty As Boolean = False
-                                        Dim multiLayerIterator As Integer = 1
+                                        Dim schemaMatched As Boolean = False
+                                        Dim schemaNumber As Integer = 1
                                         For Each valueProperti As String In extendedDataDic.Keys
                                             trueExtendedDataDic.Add(valueProperti, StringTable.GetString(120731))
                                         Next
-                                        schemaName = tableName & StringTable.GetString(63047) & multiLayerIterator.ToString
+                                        schemaName = tableName & StringTable.GetString(63047) & schemaNumber.ToString
                                         schemaKind = StringTable.GetString(291573)
                                         ' A stored schema with the same tableName is reused when
                                         ' every one of its field names is in the new set.
@@ -603,19 +603,19 @@ Public Class ImportFromGoogleWizard
                                                 Dim nameParts() As String = Split(pD, StringTable.GetString(63047))
                                                 If nameParts(0) = tableName Then
                                                     Dim trueSDEDataDic As Dictionary(Of String, String) = kmlSchemaExtendedData(pD)
-                                                    multiLayerGeomerty = equalDictionary(trueSDEDataDic, trueExtendedDataDic)
-                                                    If multiLayerGeomerty Then
+                                                    schemaMatched = equalDictionary(trueSDEDataDic, trueExtendedDataDic)
+                                                    If schemaMatched Then
                                                         schemaName = pD
                                                         Exit For
                                                     End If
                                                     ' Only valid while tableName itself contains no
                                                     ' separator text. Otherwise nameParts(0) never
                                                     ' equals tableName.
-                                                    multiLayerIterator = CInt(nameParts(1)) + 1
-                                                    schemaName = tableName & StringTable.GetString(63047) & multiLayerIterator.ToString
+                                                    schemaNumber = CInt(nameParts(1)) + 1
+                                                    schemaName = tableName & StringTable.GetString(63047) & schemaNumber.ToString
                                                 End If
                                             Next
-                                            If Not multiLayerGeomerty Then
+                                            If Not schemaMatched Then
                                                 kmlSchemaExtendedData.Add(schemaName, trueExtendedDataDic)
                                             End If
                                         Else
@@ -635,14 +635,14 @@ Public Class ImportFromGoogleWizard
                     End If
 
                     If geometryType = StringTable.GetString(120461) Then
-                        For Each multiGeometryClass As IGeometryCollection In multiLayerGeomtryDic.Keys
+                        For Each multiGeometryClass As IGeometryCollection In multiGeometryParts.Keys
                             Dim geometryPart As IGeometryCollection = multiGeometryClass
-                            Dim partType As String = multiLayerGeomtryDic(multiGeometryClass)
+                            Dim partType As String = multiGeometryParts(multiGeometryClass)
                             dataSetKey = tableName & StringTable.GetString(63047) & partType & StringTable.GetString(63047) & schemaName
                             If kmlDataSets.ContainsKey(dataSetKey) Then
                                 pFc = kmlDataSets(dataSetKey)
                             Else
-                                pFc = getAutoImportDataset(infilePath, category, tableName, partType, schemaName, schemaKind)
+                                pFc = getAutoImportDataset(workspacePath, category, tableName, partType, schemaName, schemaKind)
                                 kmlDataSets.Add(dataSetKey, pFc)
                             End If
                             If schemaName <> String.Empty Then
@@ -656,14 +656,14 @@ Public Class ImportFromGoogleWizard
                             Else
                                 schemaDic = Nothing
                             End If
-                            setFcComplete(pFc, partType, dataClassName, toSchema, geometryPart, extendedDataDic, schemaDic)
+                            setFcComplete(pFc, partType, placemarkName, placemarkDescription, geometryPart, extendedDataDic, schemaDic)
                         Next
                     ElseIf geometryType <> String.Empty Then
                         dataSetKey = tableName & StringTable.GetString(63047) & geometryType & StringTable.GetString(63047) & schemaName
                         If kmlDataSets.ContainsKey(dataSetKey) Then
                             pFc = kmlDataSets(dataSetKey)
                         Else
-                            pFc = getAutoImportDataset(infilePath, category, tableName, geometryType, schemaName, schemaKind)
+                            pFc = getAutoImportDataset(workspacePath, category, tableName, geometryType, schemaName, schemaKind)
                             kmlDataSets.Add(dataSetKey, pFc)
                         End If
                         If schemaName <> String.Empty Then
@@ -677,7 +677,7 @@ Public Class ImportFromGoogleWizard
                         Else
                             schemaDic = Nothing
                         End If
-                        setFcComplete(pFc, geometryType, dataClassName, toSchema, pGc, extendedDataDic, schemaDic)
+                        setFcComplete(pFc, geometryType, placemarkName, placemarkDescription, pGc, extendedDataDic, schemaDic)
                     End If
 
                     ' setFcComplete also increments this counter on each successful insert. A
@@ -702,7 +702,7 @@ Public Class ImportFromGoogleWizard
             If errorsShapeNonDefinedTypes > 0 Then
                 DialogHelper.ShowMessage(StringTable.GetString(291943), StringTable.GetString(292030), False)
             End If
-            If errorsShapeImMemmory > 0 Then
+            If errorsShapeMissing > 0 Then
                 DialogHelper.ShowMessage(StringTable.GetString(292053), StringTable.GetString(292030), False)
             End If
 
@@ -949,7 +949,7 @@ Public Class ImportFromGoogleWizard
     ''' <summary>
     ''' Creates a new feature class, or returns Nothing after showing a message when creation fails.
     ''' </summary>
-    Private Function getAutoImportDataset(ByVal sdePath As String, ByVal category As String, ByVal dataClass As String, ByVal geometryTypeX As String, ByVal schemaKey As String, ByVal schemaKind As String) As IFeatureClass
+    Private Function getAutoImportDataset(ByVal workspacePath As String, ByVal category As String, ByVal dataClass As String, ByVal geometryTypeX As String, ByVal schemaKey As String, ByVal schemaKind As String) As IFeatureClass
         Dim nameExists As Boolean
         Dim pFeatureClass As IFeatureClass = Nothing
         Dim pFeatureWorkspace As IFeatureWorkspace = Nothing
@@ -984,7 +984,7 @@ Public Class ImportFromGoogleWizard
                 End If
 
                 'open the workspace from the output path
-                pFeatureWorkspace = CType(pWorkspaceFactory.OpenFromFile(sdePath, 0), IFeatureWorkspace)
+                pFeatureWorkspace = CType(pWorkspaceFactory.OpenFromFile(workspacePath, 0), IFeatureWorkspace)
                 Dim workspace As IWorkspace2 = CType(pFeatureWorkspace, IWorkspace2)
                 theFCname = dataClass
 
@@ -1006,7 +1006,7 @@ Public Class ImportFromGoogleWizard
                 Dim gdbFactoryType As Type = GetType(ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory)
                 Dim gdbFactory As Object = Activator.CreateInstance(gdbFactoryType)
                 pWorkspaceFactory = CType(gdbFactory, IWorkspaceFactory)
-                pFeatureWorkspace = CType(pWorkspaceFactory.OpenFromFile(sdePath, 0), IFeatureWorkspace)
+                pFeatureWorkspace = CType(pWorkspaceFactory.OpenFromFile(workspacePath, 0), IFeatureWorkspace)
                 theFCname = dataClass
                 nameExists = CType(pFeatureWorkspace, IWorkspace2).NameExists(esriDatasetType.esriDTFeatureClass, dataClass)
 
@@ -1232,7 +1232,7 @@ Public Class ImportFromGoogleWizard
     ''' placemark name (stored in up to 100 characters) and the description text (stored in up to
     ''' 250 characters).
     ''' </summary>
-    Private Sub setFcComplete(ByVal pFc As IFeatureClass, ByVal toSchemaOriginalName As String, ByVal schemaOriginal As String, ByVal extendedDataOriginalName As String, ByVal pGc As IGeometryCollection, ByRef extendedDic As Dictionary(Of String, String), ByRef schemaDic As Dictionary(Of String, String))
+    Private Sub setFcComplete(ByVal pFc As IFeatureClass, ByVal geometryType As String, ByVal placemarkName As String, ByVal placemarkDescription As String, ByVal pGc As IGeometryCollection, ByRef extendedDic As Dictionary(Of String, String), ByRef schemaDic As Dictionary(Of String, String))
         Dim pFcursor As IFeatureCursor = Nothing
         Dim pFeatBuff As IFeatureBuffer = Nothing
         Dim gField As IField = Nothing
@@ -1247,7 +1247,7 @@ Public Class ImportFromGoogleWizard
             pFcursor = pFc.Insert(True)
             pFeatBuff = pFc.CreateFeatureBuffer
 
-            If toSchemaOriginalName = StringTable.GetString(16461) Then
+            If geometryType = StringTable.GetString(16461) Then
                 Dim pPtColl As IPoint = New ESRI.ArcGIS.Geometry.Point
                 ' Only the first point of the parsed collection is used; any further coordinates
                 ' are ignored.
@@ -1266,7 +1266,7 @@ Public Class ImportFromGoogleWizard
                     pFeatBuff.Shape = pPtColl
                 End If
 
-            ElseIf toSchemaOriginalName = StringTable.GetString(9340) Then
+            ElseIf geometryType = StringTable.GetString(9340) Then
                 Dim lineShape As IPolyline = New Polyline
                 Dim resultpolyLine As IPointCollection = New Polyline
                 For namePolyLineField As Integer = 0 To pGc.GeometryCount - 1
@@ -1277,7 +1277,7 @@ Public Class ImportFromGoogleWizard
                 p0.ZAware = True
                 pFeatBuff.Shape = lineShape
 
-            ElseIf toSchemaOriginalName = StringTable.GetString(9173) Then
+            ElseIf geometryType = StringTable.GetString(9173) Then
                 Dim polygonShape As IPolygon = New Polygon
                 Dim resultpolyGon As IGeometryCollection = New Polygon
                 For namePolyGonField As Integer = 0 To pGc.GeometryCount - 1
@@ -1322,10 +1322,10 @@ Public Class ImportFromGoogleWizard
             globalTempInstert += globalTimer1 - globalTimer0
 
             If nameIndex <> -1 Then
-                pFeatBuff.Value(nameIndex) = Strings.Left(schemaOriginal, 100)
+                pFeatBuff.Value(nameIndex) = Strings.Left(placemarkName, 100)
             End If
             If descIndex <> -1 Then
-                pFeatBuff.Value(descIndex) = Strings.Left(extendedDataOriginalName, 250)
+                pFeatBuff.Value(descIndex) = Strings.Left(placemarkDescription, 250)
             End If
 
             If Not extendedDic Is Nothing Then

@@ -9,7 +9,7 @@ Partial Module ArcMapHelper
     ''' <summary>
     ''' The text without its blanks; "" for Nothing.
     ''' </summary>
-    Public Function LIB_File2_KillSpace(ByVal pText As String) As String
+    Public Function RemoveSpaces(ByVal pText As String) As String
         If pText Is Nothing Then Return String.Empty
         Return pText.Replace(" ", String.Empty)
     End Function
@@ -17,23 +17,15 @@ Partial Module ArcMapHelper
     ''' <summary>
     ''' The decimal separator of the current culture, the one IsNumeric reads.
     ''' </summary>
-    Public Function LIB_File7() As String
+    Public Function GetDecimalSeparator() As String
         Return Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
-    End Function
-
-    Public Function LIB_File1_KeyPress(ByVal txtBox As TextBox, ByVal keyChr As Char, ByVal integerOnly As Boolean) As Boolean
-        Return GetNumericKey(txtBox, keyChr, integerOnly)
-    End Function
-
-    Public Function LIB_File3_KeyPress(ByVal txtBox As TextBox, ByVal keyChr As Char) As Boolean
-        Return GetKeyAscii(txtBox, keyChr)
     End Function
 
     ''' <summary>
     ''' Key filter of a field name: True discards the key. Letters, digits, "_" and control keys
     ''' are kept.
     ''' </summary>
-    Public Function LIB_File4_KeyPress(ByVal txtBox As TextBox, ByVal keyChr As Char) As Boolean
+    Public Function FieldNameKeyPress(ByVal txtBox As TextBox, ByVal keyChr As Char) As Boolean
         Return Not (Char.IsLetterOrDigit(keyChr) OrElse keyChr = "_"c OrElse Char.IsControl(keyChr))
     End Function
 
@@ -42,7 +34,7 @@ Partial Module ArcMapHelper
     ''' a projection (.prj) file. Gives the one picked, or Nothing when cancelled. The precision flags
     ''' are the host dialog's and change nothing here.
     ''' </summary>
-    Public Function LIB_File40_SpatialReference(ByVal sr As ISpatialReference, ByVal hasXY As Boolean, ByVal hasZ As Boolean, ByVal hasM As Boolean, ByVal hwnd As Integer) As ISpatialReference
+    Public Function PickSpatialReference(ByVal sr As ISpatialReference, ByVal hasXY As Boolean, ByVal hasZ As Boolean, ByVal hasM As Boolean, ByVal hwnd As Integer) As ISpatialReference
         Using dlg As New OpenFileDialog With {.Title = sr.Name, .Filter = "Projection files (*.prj)|*.prj"}
             If dlg.ShowDialog(Control.FromHandle(New IntPtr(hwnd))) <> DialogResult.OK Then Return Nothing
             Dim pFactory As ISpatialReferenceFactory = New SpatialReferenceEnvironment

@@ -11,7 +11,7 @@ Partial Module SharedState
     ''' <summary>
     ''' Lets the user pick a text file; gives its path, or "" when cancelled.
     ''' </summary>
-    Friend Function Lib_File11_Click(ByVal caption As String, ByVal owner As Form) As String
+    Friend Function PickTextFile(ByVal caption As String, ByVal owner As Form) As String
         Using dlg As New OpenFileDialog With {.Title = caption, .Filter = "Text files (*.txt;*.csv)|*.txt;*.csv|All files (*.*)|*.*", .CheckFileExists = True}
             If dlg.ShowDialog(owner) <> DialogResult.OK Then Return String.Empty
             Return dlg.FileName
