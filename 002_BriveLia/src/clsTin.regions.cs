@@ -17,9 +17,9 @@ namespace SelleNex
         /// The outlines of the groups of points that TIN edges no longer than dDist join (the
         /// triangles whose three edges are that short), with their holes when bHoles is set.
         /// </summary>
-        public int writeClusterzPolygons(double dDist, string outFileName, bool bHoles, ref frmRun frmProg)
+        public int writeClusterPolygons(double dDist, string outFileName, bool bHoles, ref frmRun frmProg)
         {
-            return writeRegions(outFileName, "writeClusterzPolygons", ref frmProg,
+            return writeRegions(outFileName, "writeClusterPolygons", ref frmProg,
                 t => isDataTriangle(t) && t.he.edgeLength(ref _vList) <= dDist && t.he.nextHE.edgeLength(ref _vList) <= dDist
                     && t.he.nextHE.nextHE.edgeLength(ref _vList) <= dDist,
                 h => true, (c, border) => true, bHoles);

@@ -203,7 +203,7 @@ namespace CsTests
             {
                 var tin = new clsTin();
                 Assert.Equal(-1, tin.CreateTin(Points(xy.ToArray()), 0.001, ref _noForm));
-                Assert.Equal(-2, tin.writeClusterzPolygons(1.5, Out, holes, ref _noForm));
+                Assert.Equal(-2, tin.writeClusterPolygons(1.5, Out, holes, ref _noForm));
                 var recs = Records(Out).OrderBy(r => r[0][0]).ToList();
                 Assert.Equal(holes ? 2 : 1, recs[0].Count);
                 Assert.Equal(36, Area(recs[0][0]), 6);

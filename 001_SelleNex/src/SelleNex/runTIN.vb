@@ -282,7 +282,7 @@ Public Module runTIN
             clsTheTin = New SelleNex.clsTin
             tiEr = clsTheTin.CreateTin(binFileName, dFuzzy, myProgress)
             ' bHoles and dDist go only to the cluster writer. The build uses dFuzzy.
-            If tiEr = -1 Then tiEr = clsTheTin.writeClusterzPolygons(dDist, outBinName, bHoles, myProgress)
+            If tiEr = -1 Then tiEr = clsTheTin.writeClusterPolygons(dDist, outBinName, bHoles, myProgress)
             If bP = True Then
                 myProgress.Close()
                 myProgress.Dispose()
